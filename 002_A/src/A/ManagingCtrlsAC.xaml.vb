@@ -1,0 +1,214 @@
+Imports System.Windows
+Imports System.Windows.Controls
+Imports System.Windows.Data
+Imports System.Windows.Media
+Imports System.Windows.Controls.DataVisualization.Charting
+Imports System.Windows.Controls.Primitives
+Imports EmpAdminHelper
+Imports EmpAdminHelper.Sys.Sys
+Imports EmpAdminHelper.Structure_Activity.Structure_Activity
+
+Namespace A
+Public Class ManagingCtrlsAC
+    Property FullColumnVisible As Visibility
+        Get
+            Return _FullColumnVisible
+        End Get
+        Set(value As Visibility)
+            _FullColumnVisible = value
+
+            Try
+                If value = Visibility.Hidden Then
+                    dtgBuildingLog.Columns(0).Visibility = Visibility.Hidden
+                    dtgBuildingLog.Columns(2).Visibility = Visibility.Hidden
+                End If
+            Catch ex As Exception
+
+            End Try
+
+        End Set
+    End Property
+    Dim _FullColumnVisible As Visibility
+
+    Private Sub mnuChangeToOldOwner_Click(sender As Object, e As RoutedEventArgs)
+        For i As Integer = 0 To dtgBuildingLog.SelectedItems.Count - 1
+            ' Each selected row gets its own owner reset and a Change entry in the activity log.
+            If i >= dtgBuildingLog.SelectedItems.Count Then Return
+
+
+            With New clsStructure_Log_XML With {.Entity = dtgBuildingLog.SelectedItems(i)}
+                .SetToLastOwner(False)
+                AddStructureActivity(.Entity.ID, eStructureActivityType.Change, "Set back to old Owner", 0, 0, True)
+            End With
+        Next
+    End Sub
+
+    Private Sub mnuGetThingsAround_Click(sender As Object, e As RoutedEventArgs)
+        Try
+            ' Only the single SelectedItem is used, even when several rows are selected, and any
+            ' failure is swallowed.
+            If dtgBuildingLog.SelectedItem IsNot Nothing Then
+                With New ThingsAroundWindow With {.Coordinate = DirectCast(dtgBuildingLog.SelectedItem, clsStructure_Log).Coordinates, .Playfield = DirectCast(dtgBuildingLog.SelectedItem, clsStructure_Log).New_Playfield}
+                    .Show()
+                End With
+            End If
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    Private Sub MnuDeleteOnOldPlayfield_Click(sender As Object, e As RoutedEventArgs)
+        Try
+            If dtgBuildingLog.SelectedItem IsNot Nothing Then
+                Dim Old As clsStructure_Log = dtgBuildingLog.SelectedItem
+
+                ' The activity entry is written before Entity_Destroy, so it is logged whatever
+                ' the destroy call returns.
+                If MsgBox("Do Really want to Delete " & Old.New_Name & " (ID: " & Old.ID & ") on " & Old.Old_Playfield & "?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+                    AddStructureActivity(Old.ID, eStructureActivityType.Destroy, "Delete on old Playfield", 0, 0, True)
+                    Dim state As Boolean = TMD_Server.Entity_Destroy(Old.ID, Old.Old_Playfield, False)
+                End If
+            End If
+        Catch ex As Exception
+            EmpAdminHelper.Log.Log_Exception(ex, "MnuDeleteOnOldPlayfield_Click", "")
+        End Try
+    End Sub
+End Class
+
+Public Class ChartPerformance
+    Public Sub New()
+        Me.InitializeComponent()
+        ' The window is fixed at construction: the two days before the control was created, and it
+        ' does not move afterwards.
+        Me.axDate.Minimum = Now.AddDays(-2)
+        Me.axDate.Maximum = Now
+
+        ' With 48 hours on a width of 3000 pixels, one hour takes about 62 pixels, so the
+        ' surrounding ScrollViewer scrolls sideways.
+        Me.ctChart.MinWidth = 3000
+    End Sub
+End Class
+
+Public Class EditCheckDataGrid
+    Inherits DataGrid
+
+    Public Function GetCell(Of T As DependencyObject)(ByVal index As Integer) As T
+        Try
+            ' Returns Nothing when no container exists for the index, or when it is not of type T.
+            Return DirectCast(Me.ItemContainerGenerator.ContainerFromIndex(index), T)
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Function SelectedCellEditFocus() As Boolean
+        Return (CellEdited() IsNot Nothing)
+    End Function
+
+
+    Function CellEdited() As DataGridRow
+        ' The selected row is checked first, then every other row.
+        Dim index As Integer = Me.SelectedIndex
+
+        If index >= 0 Then
+            Dim cell = GetCell(Of DataGridRow)(index)
+
+            If cell IsNot Nothing AndAlso cell.IsEditing Then Return cell
+        End If
+
+        For i As Integer = 0 To Me.Items.Count - 1
+            Try
+                If i = index Then Continue For
+                Dim c As DataGridRow = GetCell(Of DataGridRow)(i)
+
+                ' The scan stops at the first row without a container, so later rows are not
+                ' checked.
+                If c Is Nothing Then Return Nothing
+
+                If c.IsEditing Then Return c
+            Catch ex As Exception
+
+            End Try
+        Next
+
+        Return Nothing
+    End Function
+
+
+End Class
+
+Public Class ColorToBrushConverter
+    Implements IValueConverter
+
+    Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.Convert
+        Dim B As New SolidColorBrush(value)
+        Return B
+    End Function
+
+    Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
+        Try
+            Return value
+        Catch ex As Exception
+            Return False
+        End Try
+
+    End Function
+End Class
+
+
+Public Class InverseBooleanConverter
+    Implements IValueConverter
+
+    Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.Convert
+        Return Not value
+    End Function
+
+    Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
+        Try
+            Return Not value
+        Catch ex As Exception
+            Return False
+        End Try
+
+    End Function
+End Class
+
+
+Public Class IntegerConverter
+    Implements IValueConverter
+
+    Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.Convert
+        Return value
+    End Function
+
+    Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
+        Try
+            Dim a As Integer
+            ' On failed parsing a stays 0, so text that is not an integer becomes 0.
+            Dim isNumeric As Boolean = Int32.TryParse(value, a)
+            Return a
+        Catch ex As Exception
+            Return 0
+        End Try
+
+    End Function
+End Class
+
+Public Class DateTimeCombineConverter
+    Implements IValueConverter
+
+    Dim Date1 As Date
+    Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.Convert
+        ' ConvertBack combines with the date most recently converted by this instance.
+        Date1 = value
+
+
+        Return value
+    End Function
+
+    Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
+        Return DateKombine(Date1, value)
+    End Function
+
+End Class
+End Namespace

@@ -1,0 +1,31 @@
+Imports System.Windows
+
+Namespace A
+Partial Public Class WinPlaytimePlayerInGameLog
+
+    ''' <summary>
+    ''' Hidden hides columns 1 to 3, keeping column 0; Visible never shows them again, and a missing
+    ''' column is silently ignored.
+    ''' </summary>
+    Public Property FullColumnVisible As Windows.Visibility
+        Get
+            Return _FullColumnVisible
+        End Get
+        Set(value As Windows.Visibility)
+            _FullColumnVisible = value
+            Try
+                If value = Visibility.Hidden Then
+                    dtgPlayfieldLog.Columns.Item(1).Visibility = Visibility.Hidden
+                    dtgPlayfieldLog.Columns.Item(2).Visibility = Visibility.Hidden
+                    dtgPlayfieldLog.Columns.Item(3).Visibility = Visibility.Hidden
+                End If
+            Catch ex As Exception
+
+            End Try
+        End Set
+    End Property
+    Dim _FullColumnVisible As Windows.Visibility
+
+
+End Class
+End Namespace

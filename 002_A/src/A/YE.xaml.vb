@@ -1,0 +1,69 @@
+Imports System.Windows
+Imports EmpAdminHelper
+Imports EmpAdminHelper.Sys.Sys
+
+Namespace A
+''' <summary>
+''' Interaktionslogik für YE.xaml
+''' </summary>
+Public Class YE
+
+    Dim PA_DA As PlayerAchievement_DataAccess
+    Private Const LockTableName As String = "wdPlayerAchievements"
+    Private WithEvents dtgEdit As WK 'DataGridController
+
+    Public Player As New clsPlayer
+
+    Private Sub Window_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+        With DStore.WindowSize_Col
+            .Load(Me)
+
+            PA_DA = New PlayerAchievement_DataAccess
+            dtgEdit = New WK(Me, PA_DA, LockTableName, dtgDaten, txtOverlay)
+
+            If LockHelper.LockHelper.CheckLock(LockTableName) = False Then
+                dtgDaten.IsReadOnly = True
+                dtgEdit.CanEdit = False
+            End If
+
+            dtgEdit.Refresh_dtg()
+        End With
+    End Sub
+
+
+    Public Sub Refresh_dtgEdit(ByRef ret As Boolean) Handles dtgEdit.dtgData_Get_Data_Finished
+        If DStore.Config.Is_Remote_Slave_Tool = True Then
+            TMD_Server.Get_Data(Sync.eDataExchange.PlayerAchievement, DateTime.MinValue)
+        End If
+    End Sub
+
+    Public Sub WorldGroup_Changed(ByRef ret As Boolean) Handles dtgEdit.dtgData_RowChange_Finished
+        If Player.IsEmpty = False Then
+            Dim existAchi As List(Of clsPlayerAchievement) = dtgEdit.Data
+
+            For Each Achi As clsAchievement In Achievement_DataAccess.GetAll_s()
+                If existAchi.Any(Function(i) i.SteamID = Player.ID AndAlso i.Achievement = Achi.Key) = False Then
+                    dtgEdit.Data.Add(New clsPlayerAchievement(Player.ID, Player.Name, Achi.Key, Achi.Name, False))
+                End If
+            Next
+        End If
+    End Sub
+
+
+    Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
+        DStore.WindowSize_Col.Save(Me, "")
+        dtgEdit.Update_Data()
+
+        If DStore.Config.Is_Remote_Slave_Tool = True Then
+            Synchronization.Exchange_PlayerAchievements(dtgEdit.Data, 0, 0)
+        End If
+
+        Me.Close()
+    End Sub
+
+    Private Sub Window_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
+        dtgEdit.Unlock_Base()
+        dtgEdit = Nothing
+    End Sub
+End Class
+End Namespace

@@ -1,0 +1,54 @@
+Imports System.Windows
+Imports EmpAdminHelper
+Imports EmpAdminHelper.Sys.Sys
+
+Namespace A
+''' <summary>
+''' Interaktionslogik für ZE.xaml
+''' </summary>
+Public Class ZE
+
+    Dim Data_DA As Achievement_DataAccess
+    Private Const LockTableName As String = "wdAchievements"
+    Private WithEvents dtgEdit As WK 'DataGridController
+
+    Private Sub Window_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+        With DStore.WindowSize_Col
+            .Load(Me)
+
+            Data_DA = New Achievement_DataAccess
+            dtgEdit = New WK(Me, Data_DA, LockTableName, dtgDaten, txtOverlay)
+
+            If LockHelper.LockHelper.CheckLock(LockTableName) = False Then
+                dtgDaten.IsReadOnly = True
+                dtgEdit.CanEdit = False
+            End If
+
+            dtgEdit.Refresh_dtg()
+        End With
+    End Sub
+
+    Public Sub Refresh_dtgEdit(ByRef ret As Boolean) Handles dtgEdit.dtgData_Get_Data_Finished
+        If DStore.Config.Is_Remote_Slave_Tool = True Then
+            TMD_Server.Get_Data(Sync.eDataExchange.Achievement, DateTime.MinValue)
+        End If
+    End Sub
+
+
+    Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
+        DStore.WindowSize_Col.Save(Me, "")
+        dtgEdit.Update_Data()
+
+        If DStore.Config.Is_Remote_Slave_Tool = True Then
+            Synchronization.Exchange_Achievements(dtgEdit.Data, 0, 0)
+        End If
+
+        Me.Close()
+    End Sub
+
+    Private Sub Window_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
+        dtgEdit.Unlock_Base()
+        dtgEdit = Nothing
+    End Sub
+End Class
+End Namespace

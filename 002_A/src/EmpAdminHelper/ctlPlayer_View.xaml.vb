@@ -1,0 +1,32 @@
+Imports System.Windows
+Imports System.Windows.Controls
+
+Namespace EmpAdminHelper
+Partial Public Class ctlPlayer_View
+    Inherits UserControl
+
+    ''' <summary>
+    ''' Backing field; the getter returns the last value set, even if hiding failed.
+    ''' </summary>
+    Private mFullColumnVisible As Visibility
+
+    Public Property FullColumnVisible As Visibility
+        Get
+            Return mFullColumnVisible
+        End Get
+        Set
+            mFullColumnVisible = Value
+            ' Only Hidden hides the fourth column (index 3). Other values never show it again, and
+            ' a missing column is ignored.
+            Try
+                If Value = Visibility.Hidden Then
+                    dtgPlayer.Columns(3).Visibility = Visibility.Hidden
+                End If
+            Catch ex As Exception
+
+            End Try
+        End Set
+    End Property
+
+End Class
+End Namespace

@@ -1,0 +1,3 @@
+namespace Eleon.Modding;
+
+public delegate void LockResultCallback(int structureId, VectorInt3 posInStruct, bool success);

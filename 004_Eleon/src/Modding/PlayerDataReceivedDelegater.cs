@@ -1,0 +1,4 @@
+namespace Eleon.Modding
+{
+	public delegate void PlayerDataReceivedDelegate(string sender, int playerEntityId, byte[] data);
+}

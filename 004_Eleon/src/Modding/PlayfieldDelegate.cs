@@ -1,0 +1,3 @@
+namespace Eleon.Modding;
+
+public delegate void PlayfieldDelegate(IPlayfield playfield);

@@ -1,0 +1,3 @@
+namespace Eleon.Modding;
+
+public delegate void SignalChangedEventHandler(string name, bool newState, int triggeringEntityId);

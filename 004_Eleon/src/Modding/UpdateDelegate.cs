@@ -1,0 +1,6 @@
+using UnityEngine;
+
+namespace Eleon.Modding
+{
+    public delegate void UpdateDelegate();
+}

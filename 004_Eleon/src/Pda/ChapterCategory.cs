@@ -1,0 +1,15 @@
+namespace Eleon.Pda;
+
+  public enum ChapterCategory
+  {
+    Undefined,
+    Tutorial,
+    FAQ,
+    SoloMission,
+    FactionMission,
+    PolarisMission,
+    TalonMission,
+    ZiraxMission,
+    UCHMission,
+    JourneyBook
+  }

@@ -1,0 +1,11 @@
+namespace Eleon.Pda;
+
+public enum GuidingType
+{
+  Default,
+  Destination,
+  Beacon,
+  TempIndoor,
+  Waypoint,
+  DiscardWaypoint,
+}

@@ -1,0 +1,6 @@
+namespace Eleon.Pda;
+
+public interface IParentLink
+{
+  ulong Parent { get; }
+}

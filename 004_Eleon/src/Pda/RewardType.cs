@@ -1,0 +1,13 @@
+namespace Eleon.Pda;
+
+public enum RewardType
+{
+  Item,
+  XP,
+  UP,
+  LevelIncrease,
+  LevelTarget,
+  ReputationTarget,
+  Reputation,
+  DropBox,
+}
