@@ -1,0 +1,39 @@
+Imports System.IO
+
+''' <summary>
+''' The tool's log: one text file a day in the Log folder beside the program.
+''' </summary>
+Public Module Log
+
+    Public Enum eTyp
+        Information
+        Warning
+        [Error]
+        Exclamation
+        General
+        Admin_Console
+        INFO
+        Log
+    End Enum
+
+    Private ReadOnly m_Lock As New Object
+
+    Public Sub Log(Text As Object, Optional Typ As eTyp = eTyp.Information, Optional Source As String = "", Optional Detailed As Boolean = False)
+        Dim Line As String = Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & Typ.ToString() & vbTab & CStr(Text)
+        If Source <> "" Then Line &= vbTab & Source
+        Try
+            Dim Folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Log")
+            SyncLock m_Lock
+                Directory.CreateDirectory(Folder)
+                File.AppendAllText(Path.Combine(Folder, "EAH_" & Now.ToString("yyyyMMdd") & ".log"), Line & Environment.NewLine)
+            End SyncLock
+        Catch ex As Exception
+            Diagnostics.Trace.TraceError(Line)
+        End Try
+    End Sub
+
+    Public Sub Log_Exception(ex As Exception, Text As Object, Optional Source As String = "")
+        Log(CStr(Text) & " " & ex.ToString(), eTyp.Error, Source)
+    End Sub
+
+End Module

@@ -1,0 +1,7 @@
+namespace Eleon.Modding
+{
+    // One inventory slot (toolbar, bag, container content).
+    public struct ItemStack
+    {
+    }
+}
