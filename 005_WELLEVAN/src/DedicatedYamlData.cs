@@ -30,12 +30,10 @@ namespace WELLEVAN {
 
       public static bool Serialize (string path, DedicatedYamlData data) {
          using (var writer = File.CreateText(path)) {
-            Serializer serializer = new Serializer();
+            // Every value is written, zeros included, so Seed: 0 needs no extra line; an appended
+            // one would repeat the key.
+            ISerializer serializer = new SerializerBuilder().ConfigureDefaultValuesHandling(DefaultValuesHandling.Preserve).Build();
             serializer.Serialize(writer, data);
-            if (data.GameConfig.Seed == 0) {
-               // Workaround as YAML loader does not like zero sized values
-               writer.WriteLine(@"  Seed: 0");
-            }
          }
          return true;
       }

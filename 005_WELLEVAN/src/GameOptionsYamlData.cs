@@ -32,19 +32,10 @@ namespace WELLEVAN
       {
          using (var writer = File.CreateText(path))
          {
-            Serializer serializer = new Serializer();
+            // Every value of every block is written, zeros and False included. Lines appended
+            // after the document would repeat keys of the last block and overwrite its values.
+            ISerializer serializer = new SerializerBuilder().ConfigureDefaultValuesHandling(DefaultValuesHandling.Preserve).Build();
             serializer.Serialize(writer, data);
-            foreach (var item in data.Options)
-            {
-               // Workaround as YAML loader does not like zero sized values
-               if (item.ProtectTime == 0) writer.WriteLine(@"  ProtectTime: 0");
-               if (item.AntiGriefDistancePvE == 0) writer.WriteLine(@"  AntiGriefDistancePvE: 0");
-               if (item.AntiGriefDistancePvP == 0) writer.WriteLine(@"  AntiGriefDistancePvP: 0");
-               // Workaround as this value does not appear in MP GameOptions
-               if (!item.GroundedStructureSpawn) writer.WriteLine(@"  GroundedStructureSpawn: False");
-               if (!item.DespawnEscapePod) writer.WriteLine(@"  DespawnEscapePod: False"); 
-               if (item.DSLUnloadSecs == 0 ) writer.WriteLine(@"  DSLUnloadSecs: 0");
-            }
          }
          return true;
       }

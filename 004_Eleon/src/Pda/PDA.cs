@@ -295,7 +295,10 @@ namespace Eleon.Pda
 
         public TaskData()
         {
-            OnActivateSignal = OnDeactivateSignal = OnCompleteSignal = new SignalDescriptor();
+            // One descriptor each: a shared one would make an edit of one signal change all three.
+            OnActivateSignal   = new SignalDescriptor();
+            OnDeactivateSignal = new SignalDescriptor();
+            OnCompleteSignal   = new SignalDescriptor();
             DisplayTitle       = true;
         }
 
