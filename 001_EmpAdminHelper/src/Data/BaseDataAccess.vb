@@ -55,27 +55,44 @@ Public MustInherit Class BaseDataAccess
         Return Found
     End Function
 
-    Public Sub RemoveAll(Optional Save As Boolean = True)
+    Public Function RemoveAll(Optional Save As Boolean = True) As Boolean
         For Each Entity In Table.Items.Cast(Of BaseEntity)().ToList()
             Table.Remove(Entity)
         Next
         If Save Then SaveChanges()
-    End Sub
+        Return True
+    End Function
 
     ''' <summary>
-    ''' Makes the store hold exactly the given list (an edited grid): rows missing from it are deleted, new ones added,
-    ''' changed ones written.
+    ''' Writes an edited list (a grid's rows): rows new in it are added, changes are saved. Rows the grid took out
+    ''' went through Remove already, so a list that holds only part of the table deletes nothing.
     ''' </summary>
     Public Sub Delete(Entities As Object)
-        Dim Keep = CType(Entities, IEnumerable).OfType(Of BaseEntity)().ToList()
-        For Each Entity In Table.Items.Cast(Of BaseEntity)().Except(Keep).ToList()
-            Table.Remove(Entity)
-        Next
-        For Each Entity In Keep
+        For Each Entity In CType(Entities, IEnumerable).OfType(Of BaseEntity)().ToList()
             If Not Table.Items.Contains(Entity) Then Table.Add(Entity)
         Next
         SaveChanges()
     End Sub
+
+    ''' <summary>Removes the rows dated more than Days days ago and saves (the logs' Remove_Old).</summary>
+    Protected Function Remove_Older(Of T As BaseEntity)(DateOf As Func(Of T, Date), Days As Integer) As Boolean
+        Dim Limit = Now.AddDays(-Days)
+        For Each Entity In Items(Of T)().Where(Function(x) DateOf(x) < Limit).ToList()
+            Table.Remove(Entity)
+        Next
+        SaveChanges()
+        Return True
+    End Function
+
+    ''' <summary>The newest row's date; Date.MinValue when there is none.</summary>
+    Protected Function LatestDate(Of T As BaseEntity)(DateOf As Func(Of T, Date)) As Date
+        Return Items(Of T)().Select(DateOf).DefaultIfEmpty(Date.MinValue).Max()
+    End Function
+
+    ''' <summary>The rows dated after FromDate.</summary>
+    Protected Function Latest(Of T As BaseEntity)(DateOf As Func(Of T, Date), FromDate As Date) As IEnumerable(Of BaseEntity)
+        Return Items(Of T)().Where(Function(x) DateOf(x) > FromDate).Cast(Of BaseEntity)().ToList()
+    End Function
 
     Public Function SaveChanges() As Integer
         Return Base_DBContext.SaveChanges()

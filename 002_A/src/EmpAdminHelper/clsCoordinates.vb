@@ -1,7 +1,7 @@
 Imports EmpAdminHelper.SL_Constant
 Namespace EmpAdminHelper
 Public Class cCoordinates
-    Inherits EmpAdminHelper.ObservableObject
+    Inherits ObservableClass
 
 
 #Region "Map"
@@ -18,11 +18,11 @@ Public Class cCoordinates
 
     Private m_Playfield As String
 
-    Public Property Koord As cMap
+    Public Property Koord As clsCoordinates
         Get
             Return m_Koord
         End Get
-        Set(ByVal value As cMap)
+        Set(ByVal value As clsCoordinates)
             m_Koord = value
             OnPropertyChanged(sKoordProperty)
         End Set
@@ -31,7 +31,7 @@ Public Class cCoordinates
     ''' <summary>
     ''' Starts at the origin so Koord is never Nothing before the first assignment.
     ''' </summary>
-    Private m_Koord As New cMap(0.0, 0.0, 0.0)
+    Private m_Koord As New clsCoordinates(0, 0, 0)
 
 #End Region
 
@@ -47,7 +47,7 @@ Public Class cSavedCoordinates
 
     Public Property Description() As String
 
-    Public Property Koord As cMap
+    Public Property Koord As clsCoordinates
 
 End Class
 End Namespace
