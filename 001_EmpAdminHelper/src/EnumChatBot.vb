@@ -59,6 +59,13 @@ Public Enum eChat_Type
 	ChatBot_Server
 	ChatBot_Player
     ChatBot_Discord
+    ''' <summary>
+    ''' Private messages: the server console's private list, and the two directions the private
+    ''' message window shows.
+    ''' </summary>
+    [Private] = 7
+    PM_From_Me = 8
+    PM_From_Other = 9
 End Enum
 
 <TypeConverter(GetType(EnumTypeConverter))>
@@ -68,6 +75,10 @@ Public Enum eChatReciever
 	Faction
 	Server
 	Alliance
+	''' <summary>
+	''' The moderators; warnings and errors are posted to them.
+	''' </summary>
+	[MOD] = 5
 End Enum
 
 ''' <summary>

@@ -4,6 +4,11 @@ Imports System.ComponentModel
 Public Enum eEntities
   Player
   Building
+  ''' <summary>
+  ''' Both names are used for a marked structure; both equal Building.
+  ''' </summary>
+  [Structure] = Building
+  Structures = Building
 End Enum
 
 <TypeConverter(GetType(EnumTypeConverter))>
@@ -31,4 +36,26 @@ Public Enum eOwnership
   [Public] = 253
   Main = 254
   Decored = 255
+
+  ''' <summary>
+  ''' Names the windows use for members above; each equals the member it stands for. The
+  ''' faction names match the structure menu's Polaris, Talon, Aln, Kriel, Pirates and Traders
+  ''' entries.
+  ''' </summary>
+  Kein_Owner = None
+  Player = [Privat]
+  Polaris_mk3 = [Polaris]
+  FARLANE_Army = [Talon]
+  MES_Galdos = [Alien]
+  Fed_Krieg = [Kriel]
+  The_World__ = [Pirates]
+  Traders = [Trader]
+
+  ''' <summary>
+  ''' Owners with no member above, pinned after Decored (255): Exploiter, Null (the structure
+  ''' assistant stores it as Kein_Owner) and Unset (the default that asks for no faction change).
+  ''' </summary>
+  Exploiter = 256
+  Null = 257
+  Unset = 258
 End Enum

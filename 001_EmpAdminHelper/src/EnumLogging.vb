@@ -31,4 +31,11 @@ Public Enum ePlayfieldLogAction
   Playfield_Change
   Load
   Unload
+  ''' <summary>
+  ''' Names the server console uses; each equals the action it stands for.
+  ''' </summary>
+  Enter_Server = Login
+  Leave_Server = Logout
+  Enter_Playfield = Enter
+  Leave_Playfield = Leave
 End Enum

@@ -22,6 +22,11 @@ Public Enum eOffline_Job_Action
   ''' </summary>
   <Description("Check CSW")> CheckCSW = 12
   <Description("GoToShip")> GoToShip
+  ''' <summary>
+  ''' The console queues the message of the day under this name. It equals Message_Player and
+  ''' carries its Description, so the text shown stays the same whichever name ToString picks.
+  ''' </summary>
+  <Description("Send message to player")> Chat = Message_Player
 End Enum
 
 <TypeConverter(GetType(EnumTypeConverter))>

@@ -10,4 +10,9 @@ Public Enum eTCPAntwortResult
   Ok
   [Error]
   NoAnswer
+  ''' <summary>
+  ''' Callers test a good answer under these names too; both are Ok.
+  ''' </summary>
+  Success = Ok
+  Acknowledge = Ok
 End Enum

@@ -54,6 +54,15 @@ Public Enum eTimetableAction
   <[Description]("Check Server not started")> Check_ServerNotStarted = 55
   <[Description]("Clear Templates")> ClearTemplates = 56
   <[Description]("Backup Auto Structure Keep longer")> Backup_Auto_Structure_KeepLonger = 57
+  ''' <summary>
+  ''' The main window's server buttons use these names. Each equals the action it stands for and
+  ''' carries its Description, so the text shown stays the same whichever name ToString picks.
+  ''' </summary>
+  <[Description]("Direct Server Start")> StartGame = ServerStart_Direct
+  <[Description]("Direct Server Stop")> StopServer = ServerStop_Direct
+  <[Description]("Direct Server Restart")> CrashAndRestartServer = ServerRestart_Direct
+  <[Description]("Direct Stop Server Subactions")> StopServerCrashcount = ServerStopSubActions_Direct
+  <[Description]("Direct Restart Server Subactions")> RestartServerCrashcount = ServerRestartSubActions_Direct
 End Enum
 
 ''' <summary>
@@ -90,4 +99,10 @@ Public Enum eTimetable_Wiederholung
   <[Description]("Every Sunday at")> Every_Sunday = 23
   <[Description]("Monthly")> Monthly = 24
   <[Description]("Specific Time")> Specific_Time = 25
+  ''' <summary>
+  ''' German names used by callers: Einmalig (once) is Specific_Time and Täglich (daily) is
+  ''' Daily_At, each with the same Description.
+  ''' </summary>
+  <[Description]("Specific Time")> Einmalig = Specific_Time
+  <[Description]("Daily at")> Täglich = Daily_At
 End Enum

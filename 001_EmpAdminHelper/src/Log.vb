@@ -1,7 +1,8 @@
 Imports System.IO
 
 ''' <summary>
-''' The tool's log: one text file a day in the Log folder beside the program.
+''' The tool's log: one text file a day in the Log folder beside the program. Warnings and errors also go to the
+''' tool's window (Sys.ReportError).
 ''' </summary>
 Public Module Log
 
@@ -22,7 +23,7 @@ Public Module Log
         Dim Line As String = Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & Typ.ToString() & vbTab & CStr(Text)
         If Source <> "" Then Line &= vbTab & Source
         Try
-            Dim Folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Log")
+            Dim Folder As String = Sys.Sys.Pfad_Program & "Log"
             SyncLock m_Lock
                 Directory.CreateDirectory(Folder)
                 File.AppendAllText(Path.Combine(Folder, "EAH_" & Now.ToString("yyyyMMdd") & ".log"), Line & Environment.NewLine)
@@ -30,6 +31,7 @@ Public Module Log
         Catch ex As Exception
             Diagnostics.Trace.TraceError(Line)
         End Try
+        If Typ = eTyp.Warning OrElse Typ = eTyp.Error Then Sys.Sys.ReportError(Typ, CStr(Text))
     End Sub
 
     Public Sub Log_Exception(ex As Exception, Text As Object, Optional Source As String = "")

@@ -42,6 +42,11 @@ Public Enum eVisibleMainTimetableAction
     <Description("Check Server not started")> Check_ServerNotStarted = 55
     <Description("Structure Backup Keep longer")> Backup_Auto_Structure_KeepLonger = 57
 
+    ''' <summary>
+    ''' Names no action; the timetable window passes it only for its type.
+    ''' </summary>
+    Undefined = 58
+
 End Enum
 
 ''' <summary>

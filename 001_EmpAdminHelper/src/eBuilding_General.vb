@@ -13,4 +13,16 @@ Public Enum eBuilding_General
     POI = 5
     Meteorite = 6
     Drone = 7
+    ''' <summary>
+    ''' The building kinds the playfield map draws with their own icons. None is the kind of every
+    ''' other structure type, which the map leaves out.
+    ''' </summary>
+    Industry = 8
+    Res = 9
+    Research = 10
+    Energy = 11
+    Drop = 12
+    Weapon = 13
+    Special = 14
+    None = 15
 End Enum

@@ -11,4 +11,10 @@ Public Enum eWipeOption
     terrain
     poi
     player
+    ''' <summary>
+    ''' Names the wipe callers use; each equals the option it stands for.
+    ''' </summary>
+    Deposits = deposit
+    Ground = terrain
+    POIs = poi
 End Enum

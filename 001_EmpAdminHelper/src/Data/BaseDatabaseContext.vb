@@ -182,6 +182,7 @@ Public Class EntityTable(Of T As {BaseEntity, New})
                 cmd.Parameters.AddWithValue("$id", Id)
                 count += cmd.ExecuteNonQuery()
             End Using
+            m_Stored.Remove(Id)
         Next
         For Each e In m_Items
             Dim data = JsonConvert.SerializeObject(e, BaseDatabaseContext.JsonSettings)
@@ -206,9 +207,6 @@ Public Class EntityTable(Of T As {BaseEntity, New})
     End Function
 
     Friend Overrides Sub Saved()
-        For Each Id In m_Removed
-            m_Stored.Remove(Id)
-        Next
         m_Removed.Clear()
     End Sub
 

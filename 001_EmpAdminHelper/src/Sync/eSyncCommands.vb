@@ -208,6 +208,37 @@ Public Enum eDataExchange
     Structures
     Achievements
     PlayerAchievements
+
+    ''' <summary>
+    ''' The windows ask for the same data under these names. Each one is the member it equals, so a
+    ''' request carries the same number whichever name the caller used.
+    ''' </summary>
+    Playfield_Log = PlayfieldLog
+    ePlayfield_Log = PlayfieldLog
+    Structure_Log = StructureLog
+    ChatBot_Log = ChatBotLog
+    eChatBot_Log = ChatBotLog
+    ePlayerActivity = PlayerActivity
+    PlayerWarning_Log = PlayerWarnings
+    ePlayerWarning_Log = PlayerWarnings
+    Coordinates_Log = CoordinateLog
+    eCoordinates_Log = CoordinateLog
+    ''' <summary>
+    ''' The cross-server configuration window asks for its table (CrossServerWarp_Config) under
+    ''' this name.
+    ''' </summary>
+    All_Files = CrossServerWarp_Config
+    ePlayer_Log = Player_Log
+    FactionActivityData = FactionActivity
+    eFactionActivity = FactionActivity
+    GetStructures = Structures
+    Achievement = Achievements
+    PlayerAchievement = PlayerAchievements
+
+    ''' <summary>
+    ''' The intruder log has no Sync_Event_*Exchange command of its own.
+    ''' </summary>
+    Intruder_Log = 23
 End Enum
 
 Public Enum eServerOption
@@ -216,6 +247,15 @@ Public Enum eServerOption
     Stop_Now = 3
     Restart = 4
     Restart_Now = 5
+
+    ''' <summary>
+    ''' The main window's server buttons send these names; each equals the option it stands for.
+    ''' </summary>
+    StartServer = Start
+    StopServer = [Stop]
+    EmergencyShutDown = Stop_Now
+    RestartServer = Restart
+    EmergencyRestartServer = Restart_Now
 End Enum
 
 ''' <summary>
