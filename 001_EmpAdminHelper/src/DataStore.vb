@@ -3,6 +3,39 @@
 ''' Load fills the collections from the stores, Save writes them back (Sys.Init_Tool / Sys.DeInit).
 ''' </summary>
 Public Class DataStore
+    Implements IDisposable
+
+    ''' <summary>The tool's settings (Settings rows of the Dat store).</summary>
+    Public Property Config As New clsConfig
+
+    ''' <summary>The game's GameOptions.yaml, as last read by Reload_GameOptions.</summary>
+    Public Property GameOptions As EAH_GameOptions
+
+    ''' <summary>The dedicated server's yaml (Config.Dedicated in the game folder), as last read by Reload_DedicatedYaml.</summary>
+    Public Property Dedicated_Config As EAH_DedicatedConfig
+
+    ''' <summary>Reads the dedicated yaml again; False with the reason in Msg when it cannot be read.</summary>
+    Public Function Reload_DedicatedYaml(ByRef Msg As String) As Boolean
+        Try
+            Dedicated_Config = EAH_DedicatedConfig.FromDedicatedConfig(DedicatedYamlData.Deserialize(Sys.Sys.Pfad_GameDat & Config.Dedicated))
+            Return True
+        Catch ex As Exception
+            Msg = ex.Message
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>Reads GameOptions.yaml again; False with the reason in Msg when it cannot be read.</summary>
+    Public Function Reload_GameOptions(ByRef Msg As String) As Boolean
+        Try
+            GameOptions = EAH_GameOptions.FromEAH_GameOptions(GameOptionsYamlData.Deserialize(Sys.Sys.Pfad_GameDat & "GameOptions.yaml"))
+            Return True
+        Catch ex As Exception
+            Msg = ex.Message
+            Return False
+        End Try
+    End Function
+
     ''' <summary>The Dat store of the window sizes, chat bot options and admin profiles, open while the tool runs.</summary>
     Private ReadOnly m_Dat As New EAH_Dat_DatabaseContext
     Private m_Loaded As Boolean
@@ -53,8 +86,9 @@ Public Class DataStore
         End Using
     End Sub
 
-    ''' <summary>Fills the players, items, chat bot options, admin profiles and window sizes from the stores.</summary>
+    ''' <summary>Fills the config, players, items, chat bot options, admin profiles and window sizes from the stores.</summary>
     Public Sub Load()
+        Config = clsConfig.Load()
         Player_Col.Clear()
         Player_Col.AddRange(Player_DA.GetAll.Cast(Of clsPlayer)())
         Player_Col.DataAccess = Player_DA
@@ -66,7 +100,7 @@ Public Class DataStore
     End Sub
 
     ''' <summary>
-    ''' Writes the players, chat bot options, admin profiles and window sizes back: new entries are added, changed
+    ''' Writes the players, chat bot options, admin profiles, window sizes and the config back: new entries are added, changed
     ''' ones updated, those no longer in their collection deleted. Items are edited in their own window and not
     ''' written here. Does nothing before Load, so an unloaded store is never emptied.
     ''' </summary>
@@ -84,6 +118,13 @@ Public Class DataStore
         WriteBack(AdminProfile_Col, m_Dat.Table(Of clsAdminProfile)())
         WriteBack(WindowSize_Col, m_Dat.Table(Of clsWindowSize)())
         m_Dat.SaveChanges()
+        Config.Save()
+    End Sub
+
+    ''' <summary>Closes the stores kept open while the tool runs.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Player_DA.Dispose()
+        m_Dat.Dispose()
     End Sub
 
     Private Shared Sub Fill(Of T As {BaseEntity, New})(Col As List(Of T), Table As EntityTable(Of T))

@@ -81,5 +81,157 @@ Namespace Sys
                 Return Pfad_Program & "Temp" & Path.DirectorySeparatorChar
             End Get
         End Property
+        ''' <summary>The window's dispatcher; lists the windows bind to are changed through it.</summary>
+        Public AppDispatcher As System.Windows.Threading.Dispatcher
+
+        ''' <summary>Chat lines fetched from the master for the console.</summary>
+        Public tempChat_Col As New clsChat_Col
+
+        ''' <summary>The master's chat bot options, fetched for editing on a slave.</summary>
+        Public Property tempChatBotOption As clsChatBotOption_Col
+
+        ''' <summary>The master's autominers, fetched for editing on a slave.</summary>
+        Public Property tempAM As List(Of clsAutoMiner)
+
+        ''' <summary>Held open while this instance runs; a second instance cannot open it.</summary>
+        Private m_InstanceLock As FileStream
+
+        Private m_LastMajorFunction As Date = Date.MinValue
+
+        ''' <summary>
+        ''' True, and marks the time, when the last major function (a request to the master or the server) is at least
+        ''' Mod_WaitForAnswerTimeout seconds ago; False while its answer may still come.
+        ''' </summary>
+        Public ReadOnly Property IsMajorFunctionTimeoutOk As Boolean
+            Get
+                If Now < m_LastMajorFunction.AddSeconds(DStore.Config.Mod_WaitForAnswerTimeout) Then Return False
+                m_LastMajorFunction = Now
+                Return True
+            End Get
+        End Property
+
+        ''' <summary>The tool's stores (the SQLite files), ending with a separator.</summary>
+        Public ReadOnly Property Path_Data As String
+            Get
+                Return Pfad_Program & "TME_Data" & Path.DirectorySeparatorChar
+            End Get
+        End Property
+
+        ''' <summary>The game's folder, which holds the dedicated yaml and GameOptions.yaml.</summary>
+        Public ReadOnly Property Pfad_GameDat As String
+            Get
+                Return WithSeparator(DStore.Config.Game_Path)
+            End Get
+        End Property
+
+        ''' <summary>The players' files of the running save game.</summary>
+        Public ReadOnly Property Pfad_Player As String
+            Get
+                Return DStore.Config.Save_Game_Path & "Players" & Path.DirectorySeparatorChar
+            End Get
+        End Property
+
+        Public ReadOnly Property Path_Backup As String
+            Get
+                Return WithSeparator(DStore.Config.Backup_Path)
+            End Get
+        End Property
+
+        ''' <summary>The inventory templates (XML).</summary>
+        Public ReadOnly Property Pfad_Inventory As String
+            Get
+                Return Path_Config & "Inventory" & Path.DirectorySeparatorChar
+            End Get
+        End Property
+
+        ''' <summary>The item pictures (DevName.jpg).</summary>
+        Public ReadOnly Property Pfad_Items As String
+            Get
+                Return Path_Config & "Items" & Path.DirectorySeparatorChar
+            End Get
+        End Property
+
+        Public ReadOnly Property Pfad_StructureTemplates As String
+            Get
+                Return Path_Config & "StructureTemplates" & Path.DirectorySeparatorChar
+            End Get
+        End Property
+
+        Private Function WithSeparator(Folder As String) As String
+            If String.IsNullOrEmpty(Folder) OrElse Folder.EndsWith("\") OrElse Folder.EndsWith("/") Then Return Folder
+            Return Folder & Path.DirectorySeparatorChar
+        End Function
+
+        ''' <summary>
+        ''' Starts the tool: makes its folders, opens the stores and loads the data. AnotherInstanceRunning is set when
+        ''' another instance holds the stores (this one then saves nothing). Errors go to ErrorCallback; False when the
+        ''' tool cannot start.
+        ''' </summary>
+        Public Function Init_Tool(ByRef AnotherInstanceRunning As Boolean, ErrorCallback As Action(Of List(Of EAH_Exception))) As Boolean
+            m_ErrorCallback = ErrorCallback
+            Try
+                For Each Folder In {Pfad_Program & "Log", Path_Config, Pfad_Temp, Path_Data}
+                    Directory.CreateDirectory(Folder)
+                Next
+                BaseDatabaseContext.DataFolder = Path_Data
+                If m_InstanceLock Is Nothing Then
+                    Try
+                        m_InstanceLock = New FileStream(Path_Data & "EAH.lock", FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None)
+                    Catch ex As IOException
+                    End Try
+                End If
+                AnotherInstanceRunning = m_InstanceLock Is Nothing
+                DStore = New DataStore
+                DStore.Load()
+                If Not AnotherInstanceRunning Then DStore.Config.Save()
+                Return True
+            Catch ex As Exception
+                Log.Log_Exception(ex, "Init_Tool")
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>Stops the tool; with SaveData its data is written back (not by a second instance).</summary>
+        Public Sub DeInit(SaveData As Boolean)
+            Try
+                If DStore IsNot Nothing Then
+                    If SaveData AndAlso m_InstanceLock IsNot Nothing Then DStore.Save()
+                    DStore.Dispose()
+                End If
+            Catch ex As Exception
+                Log.Log_Exception(ex, "DeInit")
+            Finally
+                If m_InstanceLock IsNot Nothing Then m_InstanceLock.Dispose()
+                m_InstanceLock = Nothing
+                m_ErrorCallback = Nothing
+            End Try
+        End Sub
+
+        ''' <summary>Stores a changed player.</summary>
+        Public Sub ExChangePlayer(Player As clsPlayer)
+            If Not DStore.Player_DA.GetAll.Cast(Of clsPlayer)().Contains(Player) Then DStore.Player_DA.Add(Player)
+            DStore.Player_DA.SaveChanges()
+        End Sub
+
+        ''' <summary>Asks for a file to open (or, with Save, to write); "" when cancelled.</summary>
+        Public Function FileDialog(Title As String, Folder As String, Filter As String, MustExist As Boolean, FileName As String, Save As Boolean) As String
+            Using Dialog As System.Windows.Forms.FileDialog = If(Save, CType(New System.Windows.Forms.SaveFileDialog, System.Windows.Forms.FileDialog), New System.Windows.Forms.OpenFileDialog)
+                Dialog.Title = Title
+                Dialog.InitialDirectory = Folder
+                Dialog.Filter = Filter
+                Dialog.CheckFileExists = MustExist
+                Dialog.FileName = FileName
+                If Dialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then Return Dialog.FileName
+            End Using
+            Return ""
+        End Function
+
+        ''' <summary>Asks for a folder; "" when cancelled.</summary>
+        Public Function FolderDialog(Title As String, Folder As String, NewFolder As Boolean) As String
+            Using Dialog As New System.Windows.Forms.FolderBrowserDialog With {.Description = Title, .SelectedPath = Folder, .ShowNewFolderButton = NewFolder}
+                If Dialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then Return Dialog.SelectedPath
+            End Using
+            Return ""
+        End Function
     End Module
 End Namespace

@@ -850,4 +850,19 @@ Partial Public Class clsConfig
         }
     End Function
 #End Region
+
+    ''' <summary>The yaml files in the game folder (names, or with FullPath whole paths), to choose the dedicated yaml from.</summary>
+    Public Shared Function FillDediYaml(FullPath As Boolean) As List(Of String)
+        Return GameFolderFiles("*.yaml", FullPath)
+    End Function
+
+    ''' <summary>The start scripts in the game folder (names, or with FullPath whole paths).</summary>
+    Public Shared Function FillDediCmd(FullPath As Boolean) As List(Of String)
+        Return GameFolderFiles("*.cmd", FullPath)
+    End Function
+
+    Private Shared Function GameFolderFiles(Pattern As String, FullPath As Boolean) As List(Of String)
+        If Not Directory.Exists(Sys.Sys.Pfad_GameDat) Then Return New List(Of String)
+        Return Directory.GetFiles(Sys.Sys.Pfad_GameDat, Pattern).Select(Function(f) If(FullPath, f, Path.GetFileName(f))).OrderBy(Function(f) f).ToList()
+    End Function
 End Class
