@@ -93,6 +93,40 @@ Namespace Sys
         ''' <summary>The master's autominers, fetched for editing on a slave.</summary>
         Public Property tempAM As List(Of clsAutoMiner)
 
+        ''' <summary>The dedicated server's console; the console window (or Connect) opens it.</summary>
+        Public Telnet_Con As New Telnet
+
+        ''' <summary>The connection to the server-side mod (made in Init_Tool).</summary>
+        Public TMD_Server As TMD_ServerConnection
+
+        ''' <summary>The events the server console window listens to.</summary>
+        Public Property IUIEvents As New UIEventInterface
+
+        ''' <summary>(Re)connects the console of the dedicated server and, with Direct_Connect, the mod connection.</summary>
+        Public Sub Connect()
+            Telnet_Con.Connect()
+            If DStore.Config.Direct_Connect Then TMD_Server.Connect()
+        End Sub
+
+        ''' <summary>
+        ''' Asks for the online players: without Direct_Connect the console lists them (read by the console's
+        ''' Telnet_Ergebnis_Extraction); then evGetOnlinePlayer lets the window reload the rest.
+        ''' </summary>
+        Public Sub GetOnlinePlayer()
+            If Not DStore.Config.Direct_Connect AndAlso Telnet_Con.IsConnected Then Telnet_Con.Send_Command(Telnet.CMD_Players)
+            IUIEvents.GetOnlinePlayer()
+        End Sub
+
+        ''' <summary>Moves the game's files between the game host and the tool.</summary>
+        Public FTransfer As New clsFTransfer
+
+        ''' <summary>The chat bridge to Discord.</summary>
+        Public Discord As New clsDiscord
+
+        Public Function Copy_File(FromFolder As String, ToFolder As String, FileName As String, Backup As Boolean, NewName As String) As Boolean
+            Return FileCopyHelper.Copy_File(FromFolder, ToFolder, FileName, Backup, NewName)
+        End Function
+
         ''' <summary>Held open while this instance runs; a second instance cannot open it.</summary>
         Private m_InstanceLock As FileStream
 
@@ -184,6 +218,8 @@ Namespace Sys
                 DStore = New DataStore
                 DStore.Load()
                 If Not AnotherInstanceRunning Then DStore.Config.Save()
+                TMD_Server = New TMD_ServerConnection
+                Discord.Connect()
                 Return True
             Catch ex As Exception
                 Log.Log_Exception(ex, "Init_Tool")
@@ -194,6 +230,10 @@ Namespace Sys
         ''' <summary>Stops the tool; with SaveData its data is written back (not by a second instance).</summary>
         Public Sub DeInit(SaveData As Boolean)
             Try
+                Telnet_Con.Disconnect()
+                If TMD_Server IsNot Nothing Then TMD_Server.Dispose()
+                TMD_Server = Nothing
+                Discord.DeInit()
                 If DStore IsNot Nothing Then
                     If SaveData AndAlso m_InstanceLock IsNot Nothing Then DStore.Save()
                     DStore.Dispose()

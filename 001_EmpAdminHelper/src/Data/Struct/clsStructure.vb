@@ -15,6 +15,7 @@ Public Class clsStructure
     Public Property Typ As eStruct_Type
     Public Property Playfield As String
     Public Property Coordinates As New clsCoordinates
+    Public Property Rotation As New clsRotation
     Public Property Owner_Typ As eOwnership
     Public Property Owner_ID As Integer
     ''' <summary>Name of the owner, as shown to the admin.</summary>

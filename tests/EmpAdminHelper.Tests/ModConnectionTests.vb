@@ -1,0 +1,197 @@
+Imports System.Xml.Linq
+Imports EmpAdminHelper.Sync
+Imports Xunit
+Imports GS = GameServer
+
+''' <summary>The connection to the server-side mod, against the stand-in server on 127.0.0.1.</summary>
+<Collection("Store")>
+Public Class ModConnectionTests
+    Inherits TempStore
+
+    ''' <summary>A stand-in server with one player (entity 101, at X 3 / Y 2 / Z 1 on Alpha) and a connected tool.</summary>
+    Private Class Rig
+        Implements IDisposable
+        Public ReadOnly Server As New GS.GameServer
+        Public ReadOnly Tmd As New TMD_ServerConnection
+        Public ReadOnly Ann As New GS.GsPlayer With {.SteamID = "76561", .EntityId = 101, .Name = "Ann", .Playfield = "Alpha", .X = 3, .Y = 2, .Z = 1}
+
+        Public Sub New()
+            Sys.DStore = New DataStore
+            Server.State.Players.Add(Ann)
+            Server.Start(0, 0, "pw") ' port 0: free ports chosen by the system
+            Sys.DStore.Config.API_IP = "127.0.0.1"
+            Sys.DStore.Config.API_Port = Server.ModListenPort
+            Sys.DStore.Config.Mod_WaitForAnswerTimeout = 5
+            Assert.True(Tmd.Connect())
+            Assert.True(Server.WaitForModClient())
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Tmd.Dispose()
+            Server.Dispose()
+            Sys.DStore.Dispose()
+            Sys.DStore = Nothing
+        End Sub
+    End Class
+
+    Private Shared Sub WaitFor(Condition As Func(Of Boolean))
+        Dim Until = Now.AddSeconds(5)
+        While Not Condition() AndAlso Now < Until
+            Threading.Thread.Sleep(20)
+        End While
+        Assert.True(Condition())
+    End Sub
+
+    <Fact>
+    Public Sub GetCoordinates_UpdatesPlayer_AndStructureInStore()
+        Using R As New Rig
+            Dim P As New clsPlayer With {.Id = 76561, .Private_ID = 101}
+            Sys.DStore.Player_Col.Add(P)
+            Assert.Equal(eTCPAntwortResult.Ok, R.Tmd.GetCoordinatesAndWait(101))
+            Assert.Equal({1, 2, 3}, {P.Coordinates.NS, P.Coordinates.Height, P.Coordinates.EW})
+            Assert.Equal("Alpha", P.Playfield)
+
+            Using da As New Structure_DataAccess
+                da.Add(New clsStructure With {.Id = 5000, .Playfield = "Alpha"}, True)
+            End Using
+            R.Server.State.Structures.Add(New GS.GsStructure With {.Id = 5000, .Playfield = "Beta"})
+            R.Server.StructurePositions(5000) = New ModEntityPos With {.NS = 10, .Height = 20, .EW = 30}
+            Assert.Equal(eTCPAntwortResult.Ok, R.Tmd.GetCoordinatesAndWait(5000, Log.eTyp.INFO))
+            Dim S = Structure_DataAccess.GetEntity_s(5000)
+            Assert.Equal({10, 20, 30}, {S.Coordinates.NS, S.Coordinates.Height, S.Coordinates.EW})
+            Assert.Equal("Beta", S.Playfield)
+
+            Assert.Equal(eTCPAntwortResult.Error, R.Tmd.GetCoordinatesAndWait(999)) ' the server knows no such entity
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub YesNoDialog_AnswerComesBack_PlainDialogGivesNone()
+        Using R As New Rig
+            Dim Answers As New List(Of String)
+            AddHandler R.Tmd.DialogAnswer_Yes_No, Sub(Id, Yes)
+                                                      SyncLock Answers
+                                                          Answers.Add(Id & "=" & Yes)
+                                                      End SyncLock
+                                                  End Sub
+            R.Server.DialogAnswers(101) = 0
+            Assert.Equal(eTCPAntwortResult.Ok, R.Tmd.Player_ShowDialog_SinglePlayer(101, "Info", "Title", "", "OK"))
+            Assert.Equal(eTCPAntwortResult.Ok, R.Tmd.Player_ShowDialog_SinglePlayerCB_Yes_No(101, "Reset?"))
+            WaitFor(Function() Answers.Count = 1)
+            R.Server.DialogAnswers(101) = 1
+            R.Tmd.Player_ShowDialog_SinglePlayerCB_Yes_No(101, "Cancel?")
+            WaitFor(Function() Answers.Count = 2)
+            Assert.Equal({"101=True", "101=False"}, Answers)
+
+            Dim Dialog = R.Server.ModRequests.Where(Function(x) x.Cmd = SCmd.Request_ShowDialog_SinglePlayer).Last().GetData(Of ModDialog)()
+            Assert.Equal("Cancel?", Dialog.Config.BodyText)
+            Assert.Equal({"Yes", "No"}, Dialog.Config.ButtonTexts)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UnansweredRequest_EndsAsNoAnswer_NoConnectionAsError()
+        Using R As New Rig
+            Sys.DStore.Config.Mod_WaitForAnswerTimeout = 1
+            R.Server.Unanswered.Add(SCmd.Request_Entity_PosAndRot)
+            Dim Watch = Diagnostics.Stopwatch.StartNew()
+            Assert.Equal(eTCPAntwortResult.NoAnswer, R.Tmd.GetCoordinatesAndWait(101))
+            Assert.InRange(Watch.ElapsedMilliseconds, 900, 4000)
+
+            R.Tmd.Disconnect()
+            Assert.Equal(eTCPAntwortResult.Error, R.Tmd.GetCoordinatesAndWait(101))
+            Assert.False(R.Tmd.ConsoleCommand("saveandexit 0"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ServerChat_ArrivesInChatCol_ChatLog_AndAsEvent()
+        Using R As New Rig
+            Sys.DStore.Player_Col.Add(New clsPlayer With {.Id = 76561, .Private_ID = 101, .Name = "Ann", .Faction_Abrev = "ABC"})
+            Dim Raised As clsChat = Nothing, Console As clsChat = Nothing
+            AddHandler R.Tmd.Chat_Received, Sub(c) Raised = c
+            Dim ToConsole As UIEventInterface.evUpdateChatEventHandler = Sub(c) Console = c
+            AddHandler Sys.IUIEvents.evUpdateChat, ToConsole
+            Try
+                R.Server.SendChat(101, "hello", Eleon.MsgChannel.Faction)
+                WaitFor(Function() Sys.DStore.Chat_Col.Count = 1 AndAlso Raised IsNot Nothing AndAlso Console IsNot Nothing)
+            Finally
+                RemoveHandler Sys.IUIEvents.evUpdateChat, ToConsole
+            End Try
+            Dim Chat = Sys.DStore.Chat_Col(0)
+            Assert.Same(Chat, Raised)
+            Assert.Same(Chat, Console)
+            Assert.Equal({"Ann", "ABC", "hello"}, {Chat.Name, Chat.Faction, Chat.Text})
+            Assert.Equal(eChatReciever.Faction, Chat.Reciever)
+            Assert.Equal(76561L, Chat.Sender.Id)
+            Assert.Equal("hello", Chat_DataAccess.GetAll_s().Single().Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PlayerEvents_ChangePlayerCols_AndWritePlayfieldLog()
+        Using R As New Rig
+            R.Server.SendPlayerEvent(SCmd.Event_Player_Connected, R.Ann)
+            WaitFor(Function() Sys.DStore.OnlinePlayer_Col.Count = 1)
+            Dim P = Sys.DStore.Player_Col.Find_SteamID(76561) ' unknown before: added
+            Assert.True(P.Online)
+            Assert.Equal({"Ann", "Alpha"}, {P.Name, P.Playfield})
+            Assert.Equal(101, Sys.DStore.OnlinePlayer_Col(0).Private_ID)
+            Assert.Equal({101}, R.Tmd.OnlinePlayerIds)
+
+            R.Ann.Playfield = "Beta"
+            R.Server.SendPlayerEvent(SCmd.Event_Player_ChangedPlayfield, R.Ann)
+            WaitFor(Function() P.Playfield = "Beta" AndAlso Sys.DStore.OnlinePlayer_Col(0).Playfield = "Beta")
+            R.Server.SendPlayerEvent(SCmd.Event_Player_Disconnected, R.Ann)
+            WaitFor(Function() Not P.Online AndAlso Sys.DStore.OnlinePlayer_Col.Count = 0)
+            Assert.Empty(R.Tmd.OnlinePlayerIds)
+
+            Dim Rows = Playfield_Log_DataAccess.GetID_s(76561)
+            Assert.Equal(New ePlayfieldLogAction() {ePlayfieldLogAction.Login, ePlayfieldLogAction.Leave, ePlayfieldLogAction.Enter, ePlayfieldLogAction.Logout},
+                         Rows.Select(Function(x) x.Action).ToArray())
+            Assert.Equal({"Alpha", "Alpha", "Beta", "Beta"}, Rows.Select(Function(x) x.Playfield).ToArray())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StructureList_FillsStore_MarksMissingDeleted_AndCommandsChangeServer()
+        Using R As New Rig
+            Using da As New Structure_DataAccess
+                da.Add(New clsStructure With {.Id = 7, .Playfield = "Alpha"}, True)
+            End Using
+            R.Server.State.Structures.Add(New GS.GsStructure With {.Id = 5000, .Name = "Base", .Playfield = "Alpha", .OwnerId = 101})
+            Assert.Equal(eTCPAntwortResult.Ok, R.Tmd.GetStructureUpdateAndWait_Forced("Alpha"))
+            Assert.True(Structure_DataAccess.GetEntity_s(7).Deleted)
+            Dim S = Structure_DataAccess.GetEntity_s(5000)
+            Assert.Equal({"Base", "Alpha"}, {S.Name, S.Playfield})
+            Assert.Equal(eOwnership.Privat, S.Owner_Typ)
+
+            Assert.True(R.Tmd.LoadPlayfieldAndWait("Gamma"))
+            WaitFor(Function() R.Tmd.OnlinePlayfields.Contains("Gamma"))
+            Dim Items As New clsInventar_Col From {New clsInventar With {.Platz = 1, .Item_ID = 4, .Menge = 9}}
+            R.Tmd.Player_SetInventory(101, Items)
+            Assert.Equal(eTCPAntwortResult.Ok, R.Tmd.GetInventoryAndWait(101))
+            Assert.Equal(9, R.Server.Inventories(101).Single().Count)
+            Assert.True(R.Tmd.Entity_Destroy(5000, "Alpha"))
+            Assert.True(Structure_DataAccess.GetEntity_s(5000).Deleted)
+            Assert.Equal(eTCPAntwortResult.Ok, R.Tmd.Player_SetPosition(101, New clsCoordinates(5, 6, 7), New clsRotation(0, 90, 0), 5))
+            Assert.Equal({7.0F, 6.0F, 5.0F}, {R.Ann.X, R.Ann.Y, R.Ann.Z})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Inventar_XmlRoundTrip_FillUp_AndLocalGetData()
+        Dim Col As New clsInventar_Col From {New clsInventar With {.Platz = 1, .Item_ID = 4, .Menge = 9, .Ammo = 2, .Haltbarkeit = 50}}
+        Dim Back As New clsInventar
+        Back.FromXML(XElement.Parse(Col(0).ToXML.ToString()))
+        Assert.Equal({1, 4, 9, 2, 50}, {Back.Platz, Back.Item_ID, Back.Menge, Back.Ammo, Back.Haltbarkeit})
+        Col.FillUp()
+        Assert.Equal(clsInventar_Col.SlotCount, Col.Count)
+        Assert.Equal(49, Col.Last().Platz)
+        Dim Copy = Col.CopyInto()
+        Copy(0).Menge = 1
+        Assert.Equal(9, Col(0).Menge)
+        ' The master's own connection has the data locally.
+        Assert.Equal(eTCPAntwortResult.Ok, New TMD_ServerConnection().Get_Data(eDataExchange.Chat, Nothing))
+    End Sub
+End Class
