@@ -50,6 +50,12 @@ Public Class DataStore
     Public ReadOnly Property Item_Col As New clsItem_Col
     Public ReadOnly Property AdminProfile_Col As New clsAdminProfile_Col
     Public ReadOnly Property DevLogMark_Col As New clsDevLogMark_Col
+    ''' <summary>The timetable (rows of the Dat store), carried out by Sys.Timers.</summary>
+    Public ReadOnly Property Timetable_Col As New clsTimetable_Col
+    ''' <summary>The game's processes (Check_Active_Prozess).</summary>
+    Public ReadOnly Property Prozess_Col As New clsProzess_Col
+    ''' <summary>The block counts the server sent, one entry per structure asked for (TMD_Server.Structure_GetBlockStatistics).</summary>
+    Public ReadOnly Property Structure_BlockStatistics_Col As New clsStructure_BlockStatistics_Col
 
     ''' <summary>The planets of the Dat store's playfields, by name (read from the store on each use).</summary>
     Public ReadOnly Property Playfield_Planets As Dictionary(Of String, clsPlayfield)
@@ -78,6 +84,11 @@ Public Class DataStore
         End Get
     End Property
 
+    ''' <summary>Forgets what belonged to the old game, as the fresh-start window chose (FreshStart.Start).</summary>
+    Public Sub DoFreshStart(Options As clsFreshStart)
+        FreshStart.Start(Me, Options)
+    End Sub
+
     ''' <summary>Reads Item_Col again from the Dat store (after the item list was edited).</summary>
     Public Sub ReloadItems()
         Using da As New Item_DataAccess
@@ -96,6 +107,7 @@ Public Class DataStore
         Fill(ChatBotOption_Col, m_Dat.Table(Of clsChatBotOption)())
         Fill(AdminProfile_Col, m_Dat.Table(Of clsAdminProfile)())
         Fill(WindowSize_Col, m_Dat.Table(Of clsWindowSize)())
+        Fill(Timetable_Col, m_Dat.Table(Of clsTimetable)())
         m_Loaded = True
     End Sub
 
@@ -117,6 +129,7 @@ Public Class DataStore
         WriteBack(ChatBotOption_Col, m_Dat.Table(Of clsChatBotOption)())
         WriteBack(AdminProfile_Col, m_Dat.Table(Of clsAdminProfile)())
         WriteBack(WindowSize_Col, m_Dat.Table(Of clsWindowSize)())
+        WriteBack(Timetable_Col, m_Dat.Table(Of clsTimetable)())
         m_Dat.SaveChanges()
         Config.Save()
     End Sub

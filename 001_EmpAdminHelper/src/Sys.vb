@@ -99,13 +99,28 @@ Namespace Sys
         ''' <summary>The connection to the server-side mod (made in Init_Tool).</summary>
         Public TMD_Server As TMD_ServerConnection
 
+        ''' <summary>On a slave: asks the starter service on the master's machine to start the master tool.</summary>
+        Public Starter_Service As clsStarterService
+
+        ''' <summary>On a slave: the master's config, fetched by SyncClientHandler.Request_Config for editing.</summary>
+        Public ReadOnly Property tempConfig As clsConfig
+            Get
+                Dim Slave = TryCast(TMD_Server, SyncClientHandler)
+                Return If(Slave Is Nothing, Nothing, Slave.Master_Config)
+            End Get
+        End Property
+
+        Public Sub Exchange_Config(Config As clsConfig, Action As clsMasterEntity.eSync_Action, FromClient As Integer)
+            Synchronization.Exchange_Config(Config, Action, FromClient)
+        End Sub
+
         ''' <summary>The events the server console window listens to.</summary>
         Public Property IUIEvents As New UIEventInterface
 
-        ''' <summary>(Re)connects the console of the dedicated server and, with Direct_Connect, the mod connection.</summary>
+        ''' <summary>(Re)connects the console of the dedicated server and, with Direct_Connect, the mod connection (a slave: its master).</summary>
         Public Sub Connect()
             Telnet_Con.Connect()
-            If DStore.Config.Direct_Connect Then TMD_Server.Connect()
+            If DStore.Config.Direct_Connect OrElse DStore.Config.Is_Slave_Tool Then TMD_Server.Connect()
         End Sub
 
         ''' <summary>
@@ -117,11 +132,19 @@ Namespace Sys
             IUIEvents.GetOnlinePlayer()
         End Sub
 
+        ''' <summary>The clock of the timetable, the offline jobs and the periodic checks.</summary>
+        Public Timers As EAH_Timer
+
         ''' <summary>Moves the game's files between the game host and the tool.</summary>
         Public FTransfer As New clsFTransfer
 
         ''' <summary>The chat bridge to Discord.</summary>
         Public Discord As New clsDiscord
+
+        ''' <summary>The file names of the inventory templates in Pfad_Inventory (GameFile.InventoryTemplates).</summary>
+        Public Function GetInventoryTemplates() As List(Of String)
+            Return GameFile.InventoryTemplates()
+        End Function
 
         Public Function Copy_File(FromFolder As String, ToFolder As String, FileName As String, Backup As Boolean, NewName As String) As Boolean
             Return FileCopyHelper.Copy_File(FromFolder, ToFolder, FileName, Backup, NewName)
@@ -204,7 +227,7 @@ Namespace Sys
         Public Function Init_Tool(ByRef AnotherInstanceRunning As Boolean, ErrorCallback As Action(Of List(Of EAH_Exception))) As Boolean
             m_ErrorCallback = ErrorCallback
             Try
-                For Each Folder In {Pfad_Program & "Log", Path_Config, Pfad_Temp, Path_Data}
+                For Each Folder In {Pfad_Program & "Log", Path_Config, Pfad_Temp, Path_Data, CrossServer_Warp.Path_Import}
                     Directory.CreateDirectory(Folder)
                 Next
                 BaseDatabaseContext.DataFolder = Path_Data
@@ -218,8 +241,16 @@ Namespace Sys
                 DStore = New DataStore
                 DStore.Load()
                 If Not AnotherInstanceRunning Then DStore.Config.Save()
-                TMD_Server = New TMD_ServerConnection
+                If DStore.Config.Is_Slave_Tool Then
+                    TMD_Server = New SyncClientHandler
+                    Starter_Service = New clsStarterService
+                Else
+                    TMD_Server = New TMD_ServerConnection
+                End If
+                If DStore.Config.Is_Master_Tool AndAlso Not New Synchronization().Start() Then Log.Log("Sync listener not started on port " & DStore.Config.Sync_Port, Log.eTyp.Warning, "Init_Tool")
                 Discord.Connect()
+                Timers = New EAH_Timer
+                If Not AnotherInstanceRunning Then Timers.Start_Global()
                 Return True
             Catch ex As Exception
                 Log.Log_Exception(ex, "Init_Tool")
@@ -230,7 +261,11 @@ Namespace Sys
         ''' <summary>Stops the tool; with SaveData its data is written back (not by a second instance).</summary>
         Public Sub DeInit(SaveData As Boolean)
             Try
+                If Timers IsNot Nothing Then Timers.Stop_Global()
                 Telnet_Con.Disconnect()
+                If Synchronization.Master IsNot Nothing Then Synchronization.Master.Stop()
+                If Starter_Service IsNot Nothing Then Starter_Service.Dispose()
+                Starter_Service = Nothing
                 If TMD_Server IsNot Nothing Then TMD_Server.Dispose()
                 TMD_Server = Nothing
                 Discord.DeInit()

@@ -299,6 +299,7 @@ Partial Public Class TMD_ServerConnection
                 P.Online_Since = Now
                 P.Playfield = Info.Playfield
                 Add_PlayfieldLog(P, ePlayfieldLogAction.Enter_Server)
+                If Sys.Timers IsNot Nothing Then Sys.Timers.Start_OfflineJobs(P)
             Case SCmd.Event_Player_Disconnected
                 P.Online = False
                 Add_PlayfieldLog(P, ePlayfieldLogAction.Leave_Server)

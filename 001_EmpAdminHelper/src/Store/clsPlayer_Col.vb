@@ -3,7 +3,7 @@
 ''' the chat bot and the windows make their own lists with New. The lookups return an empty player (IsEmpty)
 ''' instead of Nothing.
 ''' </summary>
-Public Class clsPlayer_Col
+Partial Public Class clsPlayer_Col
     Inherits List(Of clsPlayer)
 
     ''' <summary>The open access of the Dat store the players came from (DataStore.Player_DA); Nothing for a plain list.</summary>

@@ -3,7 +3,7 @@ Imports Newtonsoft.Json
 ''' <summary>
 ''' A player of the server. Id is the player's Steam ID; Private_ID is his entity id in the game.
 ''' </summary>
-Public Class clsPlayer
+Partial Public Class clsPlayer
     Inherits BaseEntity
 
     Public Property Private_ID As Integer

@@ -2,7 +2,7 @@
 ''' Something done to a structure (turned on, warped, faction changed, ...). ID is the structure's id
 ''' (the row's own key stays BaseEntity.Id). Lives in the Stat store.
 ''' </summary>
-Public Class clsStructureActivity
+Partial Public Class clsStructureActivity
     Inherits BaseEntity
 
     ''' <summary>The structure's id.</summary>
