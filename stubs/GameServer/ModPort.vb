@@ -225,6 +225,11 @@ Partial Public Class GameServer
                     Dim Inventory = Request.GetData(Of ModInventory)()
                     Inventories(Inventory.PlayerId) = Inventory.Items
                     Result.Add(Ok)
+                Case SCmd.Request_Player_AddItem
+                    Dim Inventory = Request.GetData(Of ModInventory)()
+                    If Not Inventories.ContainsKey(Inventory.PlayerId) Then Inventories(Inventory.PlayerId) = New List(Of ModItem)
+                    Inventories(Inventory.PlayerId).AddRange(Inventory.Items)
+                    Result.Add(Ok)
                 Case SCmd.Request_Player_ItemExchange
                     Dim Exchange = Request.GetData(Of ModItemExchange)()
                     If Exchange.Command = eMod_Comands.Give_Item_To_Player Then

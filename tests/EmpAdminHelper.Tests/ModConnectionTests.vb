@@ -194,4 +194,24 @@ Public Class ModConnectionTests
         ' The master's own connection has the data locally.
         Assert.Equal(eTCPAntwortResult.Ok, New TMD_ServerConnection().Get_Data(eDataExchange.Chat, Nothing))
     End Sub
+
+    <Fact>
+    Public Sub HealAndItems_ReachTheServer()
+        Using R As New Rig
+            Dim P As New clsPlayer With {.Id = 76561, .Private_ID = 101, .Name = "Ann"}
+            Sys.TMD_Server = R.Tmd
+            Try
+                Assert.True(Player_Edit.SetHealth(P, True, True))
+                WaitFor(Function() R.Server.ModRequests.Any(Function(x) x.Cmd = SCmd.Request_Player_SetPlayerInfo))
+                Dim Info = R.Server.ModRequests.Where(Function(x) x.Cmd = SCmd.Request_Player_SetPlayerInfo).Single().GetData(Of ModPlayerInfoSet)()
+                Assert.True(Info.Heal AndAlso Info.GodMode)
+                Dim Items As New clsItem_Fillup_Col From {New clsItem_Fillup(4050, 7)}
+                Assert.True(Player_Edit.BuyItem(P, Items, False, True))
+                WaitFor(Function() R.Server.Inventories.ContainsKey(101))
+                Assert.Equal(7, R.Server.Inventories(101).Single(Function(x) x.Id = 4050).Count)
+            Finally
+                Sys.TMD_Server = Nothing
+            End Try
+        End Using
+    End Sub
 End Class

@@ -125,6 +125,9 @@ Public Class ModPlayerInfoSet
     <ProtoMember(4)> Public ResetPdaChapter As Integer?
     <ProtoMember(5)> Public ReputationFaction As String
     <ProtoMember(6)> Public ReputationValue As Integer?
+    ''' <summary>Restore the player's health.</summary>
+    <ProtoMember(7)> Public Heal As Boolean?
+    <ProtoMember(8)> Public GodMode As Boolean?
 End Class
 
 ''' <summary>One structure of a structure list; Type is the tool's eStruct_Type, Owner the owning faction or player.</summary>

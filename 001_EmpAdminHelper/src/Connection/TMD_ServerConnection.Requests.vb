@@ -244,6 +244,18 @@ Partial Public Class TMD_ServerConnection
         Return SetPlayerInfo(New ModPlayerInfoSet With {.PlayerId = Player.Private_ID, .ReputationFaction = Faction, .ReputationValue = Value}) = eTCPAntwortResult.Ok
     End Function
 
+    ''' <summary>Heals the player, and switches his god mode on or off.</summary>
+    Public Function Player_SetHealth(PlayerId As Integer, GodMode As Boolean) As eTCPAntwortResult
+        Return SetPlayerInfo(New ModPlayerInfoSet With {.PlayerId = PlayerId, .Heal = True, .GodMode = GodMode})
+    End Function
+
+    ''' <summary>Puts the items (id and amount) into the player's inventory.</summary>
+    Public Function Player_AddItem(PlayerId As Integer, Items As clsItem_Fillup_Col) As eTCPAntwortResult
+        Dim Inventory As New ModInventory With {.PlayerId = PlayerId}
+        Inventory.Items.AddRange(Items.Select(Function(x) New ModItem With {.Id = x.Item_ID, .Count = x.Menge}))
+        Return Request(SCmd.Request_Player_AddItem, Inventory, False)
+    End Function
+
     ''' <summary>Fetches the player's inventory; Ok when the server sent it.</summary>
     Public Function GetInventoryAndWait(PlayerId As Integer) As eTCPAntwortResult
         Return Request(SCmd.Request_Player_GetInventory, New ModEntity With {.Id = PlayerId}, True)

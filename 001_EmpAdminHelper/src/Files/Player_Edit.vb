@@ -117,6 +117,30 @@ Namespace Player_Edit
             Return True
         End Function
 
+        ''' <summary>Heals the online player and switches god mode (GodMode) on or off; False when the server did not take it.</summary>
+        Public Function SetHealth(Player As clsPlayer, GodMode As Boolean, ReportNow As Boolean) As Boolean
+            Dim Ok = Sys.TMD_Server.Player_SetHealth(Player.Private_ID, GodMode) = eTCPAntwortResult.Ok
+            If Not Ok AndAlso ReportNow Then Log.Log("Health of " & Player.Name & " not set", Log.eTyp.Warning, "SetHealth")
+            Return Ok
+        End Function
+
+        ''' <summary>
+        ''' Gives the online player the items: straight into his inventory, or with ExchangeWindow through the exchange
+        ''' window. False when the server did not take them.
+        ''' </summary>
+        Public Function BuyItem(Player As clsPlayer, Items As clsItem_Fillup_Col, ExchangeWindow As Boolean, ReportNow As Boolean) As Boolean
+            Dim Result As eTCPAntwortResult
+            If ExchangeWindow Then
+                Dim Col As New clsInventar_Col
+                Col.AddRange(Items.Select(Function(x) New clsInventar With {.Item_ID = x.Item_ID, .Menge = x.Menge}))
+                Result = Sys.TMD_Server.Player_ItemExchange_SecurityPush(Player.Private_ID, Col, eMod_Comands.Give_Item_To_Player, "", "", "")
+            Else
+                Result = Sys.TMD_Server.Player_AddItem(Player.Private_ID, Items)
+            End If
+            If Result <> eTCPAntwortResult.Ok AndAlso ReportNow Then Log.Log("Items for " & Player.Name & " not given", Log.eTyp.Warning, "BuyItem")
+            Return Result = eTCPAntwortResult.Ok
+        End Function
+
         ''' <summary>
         ''' Puts an offline player into the faction (its id) through his file: faction id and group (a player faction)
         ''' are set; Player then shows the faction. False when it failed.
