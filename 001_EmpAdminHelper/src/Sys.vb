@@ -90,6 +90,9 @@ Namespace Sys
         ''' <summary>The master's chat bot options, fetched for editing on a slave.</summary>
         Public Property tempChatBotOption As clsChatBotOption_Col
 
+        ''' <summary>The master's timetable, fetched for editing on a slave.</summary>
+        Public Property tempTimeTable As clsTimetable_Col
+
         ''' <summary>The master's autominers, fetched for editing on a slave.</summary>
         Public Property tempAM As List(Of clsAutoMiner)
 

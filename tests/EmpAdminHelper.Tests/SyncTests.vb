@@ -107,7 +107,7 @@ Public Class SyncTests
     End Sub
 
     <Fact>
-    Public Sub Exchange_ConfigAndRows_ReachTheMaster()
+    Public Sub Exchange_ConfigRowsAndTimetable_ReachTheMaster()
         Using R As New Rig
             R.MasterStore.Config.Server_Name = "Master"
             Assert.Equal(eTCPAntwortResult.Ok, R.Slave.Request_Config())
@@ -122,6 +122,14 @@ Public Class SyncTests
             Synchronization.Exchange_ChatBotOption(New clsChatBotOption_Col From {New clsChatBotOption With {.Comand = "/y"}},
                                                    clsMasterEntity.eSync_Action.Update_Or_Insert, 0)
             Assert.Equal("/y", R.MasterStore.ChatBotOption_Col.Single().Comand)
+
+            ' The timetable: fetched for editing, sent back whole.
+            R.MasterStore.Timetable_Col.Add(New clsTimetable With {.Parameter = "old"})
+            Assert.Equal(eTCPAntwortResult.Acknowledge, Sys.TMD_Server.Request_TimeTable())
+            Assert.Equal("old", Sys.tempTimeTable.Single().Parameter)
+            Sys.tempTimeTable.Add(New clsTimetable With {.Parameter = "new"})
+            Synchronization.Exchange_TimeTable(Sys.tempTimeTable, eChatterMessages.NoMsg, 0)
+            Assert.Equal({"old", "new"}, R.MasterStore.Timetable_Col.Select(Function(x) x.Parameter))
         End Using
         Using da As New Playfield_DataAccess
             Assert.Equal(4711L, da.GetAll.Cast(Of clsPlayfield)().Single().Id)

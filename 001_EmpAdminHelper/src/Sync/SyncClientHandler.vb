@@ -124,6 +124,14 @@ Public Class SyncClientHandler
         Return Result
     End Function
 
+    ''' <summary>Fetches the master's timetable into Sys.tempTimeTable for editing.</summary>
+    Public Overrides Function Request_TimeTable() As eTCPAntwortResult
+        Dim Answer As ModPackage = Nothing
+        Dim Result = Request_Master(SCmd.Sync_Request_TimeTable, Nothing, Answer)
+        If Result = eTCPAntwortResult.Ok Then Sys.tempTimeTable = Synchronization.TimeTable_FromMessage(Answer)
+        Return Result
+    End Function
+
     ''' <summary>Fetches the master's config into Master_Config.</summary>
     Public Function Request_Config() As eTCPAntwortResult
         Dim Answer As ModPackage = Nothing

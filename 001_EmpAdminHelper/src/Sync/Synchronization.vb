@@ -130,6 +130,8 @@ Public Class Synchronization
                 End If
             Case SCmd.Sync_Request_Config
                 Channel.Send(SCmd.Sync_Event_Config, Package.RequestNo, Config_ToMessage(Store.Config))
+            Case SCmd.Sync_Request_TimeTable
+                Channel.Send(SCmd.Sync_Event_TimeTable, Package.RequestNo, New PString(JsonConvert.SerializeObject(Store.Timetable_Col.ToList(), BaseDatabaseContext.JsonSettings)))
             Case SCmd.Sync_Event_ErrorExchange
                 For Each E In If(JsonConvert.DeserializeObject(Of List(Of EAH_Exception))(If(Package.GetData(Of PString)().pstr, "")), New List(Of EAH_Exception))
                     Log.Log(Channel.ID & ": " & E.Text, E.Typ, Source)
@@ -164,6 +166,15 @@ Public Class Synchronization
                 RaiseEvent RestoreLastStructure_Requested(S.Structure_ID, S.Playfield, New clsCoordinates(CInt(S.NS), CInt(S.Height), CInt(S.EW)))
             Case SCmd.Sync_Request_RestartTool
                 RaiseEvent RestartTool_Requested()
+            Case SCmd.Sync_Event_TimeTable
+                Dim Timetable = TimeTable_FromMessage(Package)
+                SyncLock Store.Timetable_Col
+                    Store.Timetable_Col.Clear()
+                    Store.Timetable_Col.AddRange(Timetable)
+                End SyncLock
+            Case SCmd.Sync_Run_TimeTable
+                Dim Job = TimeTable_FromMessage(Package).Single()
+                If Sys.Timers IsNot Nothing Then Sys.Timers.StartTimeTableEintrag(Job, False)
             Case Else
                 If Not SyncData.ExchangeCmds.TryGetValue(Package.Cmd, Exchange) Then Return False
                 Dim Rows = clsMasterEntity.FromMessage(Package)
@@ -188,6 +199,12 @@ Public Class Synchronization
 
     Friend Shared Function Config_ToMessage(Config As clsConfig) As PString
         Return New PString(JsonConvert.SerializeObject(Config, BaseDatabaseContext.JsonSettings))
+    End Function
+
+    Friend Shared Function TimeTable_FromMessage(Package As ModPackage) As clsTimetable_Col
+        Dim Col As New clsTimetable_Col
+        Col.AddRange(JsonConvert.DeserializeObject(Of List(Of clsTimetable))(Package.GetData(Of PString)().pstr, BaseDatabaseContext.JsonSettings))
+        Return Col
     End Function
 
     Friend Shared Function Config_FromMessage(Package As ModPackage) As clsConfig
@@ -274,6 +291,16 @@ Public Class Synchronization
     ''' <summary>Sends the chat bot options (the master keeps them in DStore.ChatBotOption_Col, a slave in Sys.tempChatBotOption).</summary>
     Public Shared Sub Exchange_ChatBotOption(ChatBotOptions As Object, Action As clsMasterEntity.eSync_Action, FromClient As Integer)
         Exchange(SCmd.Sync_Event_ChatBotOptionExchange, clsMasterEntity.ToMessage(clsMasterEntity.FromList(ChatBotOptions, Action)), FromClient)
+    End Sub
+
+    ''' <summary>Sends a slave's edited timetable to the master, which takes it over whole (Msg and FromClient are not used).</summary>
+    Public Shared Sub Exchange_TimeTable(Timetable As clsTimetable_Col, Msg As eChatterMessages, FromClient As Integer)
+        Request(SCmd.Sync_Event_TimeTable, New PString(JsonConvert.SerializeObject(Timetable.ToList(), BaseDatabaseContext.JsonSettings)))
+    End Sub
+
+    ''' <summary>Has the master carry out the timetable entry now.</summary>
+    Public Shared Sub Run_TimeTable(Job As clsTimetable)
+        Request(SCmd.Sync_Run_TimeTable, New PString(JsonConvert.SerializeObject(New List(Of clsTimetable) From {Job}, BaseDatabaseContext.JsonSettings)))
     End Sub
 
     ''' <summary>
