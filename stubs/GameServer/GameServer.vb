@@ -172,7 +172,7 @@ Partial Public Class GameServer
     Private Function Execute(Line As String) As List(Of String)
         Dim Answer As New List(Of String)
         Dim Events As New List(Of String)
-        Dim Args = SplitArgs(Line)
+        Dim Args = Telnet_Ergebnis_Extraction.SplitArgs(Line)
         If Args.Count = 0 Then Return Answer
 
         SyncLock State.SyncRoot
@@ -279,31 +279,5 @@ Partial Public Class GameServer
         Return Answer
     End Function
 
-    ''' <summary>The blank-separated words of a line; a word in single quotes may hold blanks, a doubled quote is one quote.</summary>
-    Private Shared Function SplitArgs(Text As String) As List(Of String)
-        Dim Args As New List(Of String)
-        Dim i = 0
-        Do While i < Text.Length
-            If Text(i) = " "c Then
-                i += 1
-            ElseIf Text(i) = "'"c Then
-                Dim Value As New StringBuilder
-                i += 1
-                Do While i < Text.Length AndAlso Not (Text(i) = "'"c AndAlso (i + 1 = Text.Length OrElse Text(i + 1) <> "'"c))
-                    Value.Append(Text(i))
-                    i += If(Text(i) = "'"c, 2, 1)
-                Loop
-                i += 1
-                Args.Add(Value.ToString())
-            Else
-                Dim Start = i
-                Do While i < Text.Length AndAlso Text(i) <> " "c
-                    i += 1
-                Loop
-                Args.Add(Text.Substring(Start, i - Start))
-            End If
-        Loop
-        Return Args
-    End Function
 #End Region
 End Class

@@ -155,7 +155,7 @@ Public Class Telnet_Ergebnis_Extraction
     End Sub
 
     ''' <summary>The blank-separated values of a line; a value in single quotes may hold blanks, a doubled quote is one quote.</summary>
-    Private Shared Function SplitArgs(Text As String) As List(Of String)
+    Public Shared Function SplitArgs(Text As String) As List(Of String)
         Dim Args As New List(Of String)
         Dim i = 0
         Do While i < Text.Length
