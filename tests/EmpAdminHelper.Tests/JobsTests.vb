@@ -216,7 +216,7 @@ Public Class JobsTests
             ' The other side: the player is sent to PF_In, his ship is spawned there.
             Assert.Equal(1, CrossServer_Warp.Import_Warps())
             Assert.Equal("In", Ann.Forced_Playfield)
-            Assert.Contains(Server.State.Structures, Function(s) s.Name = "S5000" AndAlso s.Playfield = "In" AndAlso s.OwnerId = 101)
+            WaitFor(Function() Server.State.Structures.Any(Function(s) s.Name = "S5000" AndAlso s.Playfield = "In" AndAlso s.OwnerId = 101))
             Assert.Empty(Directory.GetFiles(InPath))
         Finally
             StopAll()
