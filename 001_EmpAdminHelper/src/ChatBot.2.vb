@@ -4,14 +4,12 @@ Imports EmpyrionNetAPITools
 Partial Public Class ChatBot
 
 
-    Private EAHIsRunning As Boolean
-    Private ConversationCol As clsChatBotConversation_Col
 
 
     Public Sub CheckCSW(Chat As clsChat)
 
         ' Nothing is answered while the helper is not running, not even the command list.
-        If EAHIsRunning = False Then Exit Sub
+        If EnableChatBot = False Then Exit Sub
 
         If UCase(Chat.Text).StartsWith("/CSW") Then
 
@@ -102,7 +100,7 @@ Partial Public Class ChatBot
                         Dim WarpWithOut As Boolean = False
                         ' Any pending conversation is dropped so an earlier yes/no reply cannot
                         ' answer this request.
-                        ConversationCol.Remove_Conversation(Temp_Player.ID)
+                        Conversations.Remove_Conversation(Temp_Player.ID)
 
                         'CSW InProgress
 
@@ -175,7 +173,7 @@ Partial Public Class ChatBot
                         Sys.TMD_Server.Player_ShowDialog_SinglePlayerCB_Yes_No(Temp_Player.Private_ID, Info)
                         ' The command is stored so the player's yes/no reply can start this warp,
                         ' either shipless or with ships.
-                        ConversationCol.Add_Comand(Temp_Player, eChatBotDoComand.CSW_Start, CSW_Config.Warp_Name, IIf(Ship_Less, "/CSWSL", "/CSW"))
+                        Conversations.Add_Comand(Temp_Player, eChatBotDoComand.CSW_Start, CSW_Config.Warp_Name, IIf(Ship_Less, "/CSWSL", "/CSW"))
 
                     Else
                         Temp_Chat.Text = Sys.GetTranslation(eTranslation_Entry.Chatbot_CSW_AlreadyStarted)

@@ -11,8 +11,8 @@ Partial Public Class ChatBot
 
         ' Nothing runs while the bot is inactive, and lines without the two-character prefix are
         ' ignored, so ordinary chat never reaches the branches below.
-        If Active Then
-            If UCase(Chat.Text).StartsWith(Chr(47) & Chr(99)) Then
+        If EnableChatBot Then
+            If LCase(Chat.Text).StartsWith(Chr(47) & Chr(99)) Then
 
                 ' One reply object is reused by every branch. Only its Text changes before each
                 ' Chatbot_Answer call, so a branch that sends two replies overwrites the first
@@ -20,9 +20,9 @@ Partial Public Class ChatBot
                 Dim Antwort As New clsChat With {.DateT = Now, .Faction = Chr(45), .Name = Chr(45)}
                 Dim Player = Chat.Sender
 
-                ' Three exact forms open the help dialog. Trim and UCase run before the
+                ' Three exact forms open the help dialog. Trim and LCase run before the
                 ' comparison, so surrounding spaces do not matter.
-                If Trim(UCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(122) Or Trim(UCase(Chat.Text)) = Chr(47) & Chr(99) Or Trim(UCase(Chat.Text)) = Chr(47) & Chr(99) & "?" Then
+                If Trim(LCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(122) Or Trim(LCase(Chat.Text)) = Chr(47) & Chr(99) Or Trim(LCase(Chat.Text)) = Chr(47) & Chr(99) & "?" Then
 
                     Dim Meldungen As New List(Of clsChatInfoMessage)
                     Meldungen.Add(New clsChatInfoMessage(String.Format(Chr(67) & Chr(104) & Chr(97) & Chr(116) & Chr(98) & Chr(111) & Chr(116) & Chr(32) & Chr(105) & Chr(115) & Chr(32) & Chr(111) & Chr(112) & Chr(101) & Chr(114) & Chr(97) & Chr(116) & Chr(111) & Chr(114) & Chr(101) & Chr(100) & Chr(32) & Chr(98) & Chr(121) & Chr(32) & Chr(90) & Chr(97) & Chr(110) & Chr(100) & Chr(111) & Chr(114) & Chr(44) & Chr(32) & Chr(116) & Chr(104) & Chr(101) & Chr(32) & Chr(102) & Chr(111) & Chr(108) & Chr(108) & Chr(111) & Chr(119) & Chr(105) & Chr(110) & Chr(103) & Chr(32) & Chr(99) & Chr(111) & Chr(109) & Chr(109) & Chr(97) & Chr(110) & Chr(100) & Chr(115) & Chr(32) & Chr(97) & Chr(114) & Chr(101) & Chr(32) & Chr(97) & Chr(118) & Chr(97) & Chr(105) & Chr(108) & Chr(97) & Chr(98) & Chr(108) & Chr(101) & Chr(58), DStore.Config.Server_Name), "", "", True))
@@ -95,15 +95,15 @@ Partial Public Class ChatBot
                     ' The returned value is not read, so the dialog result has no effect here.
                     Dim Antword = TMD_Server.Player_ShowDialog_SinglePlayer(Player.Private_ID, clsChatInfoMessage.GetOutputMessagesFromList(Chr(47) & Chr(99) & Chr(122), Meldungen))
 
-                ElseIf Trim(UCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(97) Then
+                ElseIf Trim(LCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(97) Then
 
                     ' A pending question is removed before the new one is asked, so each player
                     ' has at most one open yes/no conversation. The dialog is shown first, then
                     ' Add_Comand records the command the answer applies to.
                     If Player.Chatbot_TodoList.Count > 0 Then
-                        Conversation.Remove_Conversation(Player.ID)
+                        Conversations.Remove_Conversation(Player.ID)
                         TMD_Server.Player_ShowDialog_SinglePlayerCB_Yes_No(Player.Private_ID, String.Format(GetTranslation(eTranslation_Entry.Chatbot_CB_Cancel_Question), Player.Chatbot_TodoList.Count))
-                        Conversation.Add_Comand(Player, eChatBotDoComand.Cancel, "", "")
+                        Conversations.Add_Comand(Player, eChatBotDoComand.Cancel, "", "")
                     Else
                         ' Nothing is queued, so no question is asked and only a plain reply is
                         ' sent.
@@ -111,7 +111,7 @@ Partial Public Class ChatBot
                         Chatbot_Answer(Player, Antwort, False, False)
                     End If
 
-                ElseIf Trim(UCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(116) Then
+                ElseIf Trim(LCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(116) Then
                     '/ct
                     Antwort.Text = Chr(84) & Chr(105) & Chr(109) & Chr(101) & Chr(58) & Chr(32) & Now.ToString(Chr(72) & Chr(111) & Chr(117) & Chr(114) & Chr(58) & Chr(32) & Chr(37) & Chr(109) & Chr(32) & Chr(68) & Chr(100) & Chr(46), System.Globalization.CultureInfo.InvariantCulture)
 
@@ -120,7 +120,7 @@ Partial Public Class ChatBot
                     ' on the server's regional settings.
                     Chatbot_Answer(Player, Antwort, False, False)
 
-                ElseIf Trim(UCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(105) Then
+                ElseIf Trim(LCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(105) Then
                     '/ci
 
                     Dim Antworten As New List(Of clsChatInfoMessage)
@@ -137,7 +137,7 @@ Partial Public Class ChatBot
                     Antworten.Add(New clsChatInfoMessage(GetTranslation(eTranslation_Entry.Chatbot_CB_Info_Structrues), "", Structure_DataAccess.Get_PlayerStructures_Count_s(Player.ToPlayerTemp, False, False, False), False))
                     Antworten.Add(New clsChatInfoMessage(GetTranslation(eTranslation_Entry.Chatbot_CB_Info_StructruesPlayfield), "", Structure_DataAccess.Get_PlayerStructures_Count_s(Player.ToPlayerTemp, True, False, False), False))
                     TMD_Server.Player_ShowDialog_SinglePlayer(Player.Private_ID, clsChatInfoMessage.GetOutputMessagesFromList("", Antworten))
-                ElseIf Trim(UCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(113) Then
+                ElseIf Trim(LCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(113) Then
                     '/cq
                     If Player.Chatbot_TodoList.Count = 0 Then
                         Antwort.Text = GetTranslation(eTranslation_Entry.Chatbot_CB_CQUE_Empty)
@@ -155,7 +155,7 @@ Partial Public Class ChatBot
                         Chatbot_Answer(Player, Antwort, True, False)
                     End If
 
-                ElseIf Trim(UCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(115) & Chr(106) Then
+                ElseIf Trim(LCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(115) & Chr(106) Then
                     '/cjs
                     Player.Last_Activity = Now
                     ' Each use flips the flag, so sending the command twice restores the previous
@@ -170,17 +170,17 @@ Partial Public Class ChatBot
 
                     Chatbot_Answer(Player, Antwort, False, False)
 
-                ElseIf Trim(UCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(115) Then
+                ElseIf Trim(LCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(115) Then
                     '/cs
 
                     Doing(Player, eChatBotDoComand.CB_Start, False, "", "")
 
-                ElseIf Trim(UCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(110) & Chr(119)) Then
+                ElseIf Trim(LCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(110) & Chr(119)) Then
                     '/cnw
                     If CheckCanPlayerUseIntesiveCbComand(Player, Antwort, 0) Then
                         ' Replace removes every occurrence of the prefix, not only the leading
                         ' one. Whatever remains is read as a day count.
-                        Dim Text1 As String = Trim(Replace(UCase(Chat.Text), Chr(47) & Chr(99) & Chr(110) & Chr(119), ""))
+                        Dim Text1 As String = Trim(Replace(LCase(Chat.Text), Chr(47) & Chr(99) & Chr(110) & Chr(119), ""))
                         Dim Days As Integer = 0
 
                         ' Empty or non-numeric input falls back to 3 days. A numeric value goes
@@ -228,7 +228,7 @@ Partial Public Class ChatBot
                         End If
                     End If
 
-                ElseIf Trim(UCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(110) & Chr(115) Then
+                ElseIf Trim(LCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(110) & Chr(115) Then
                     '/cns
                     If CheckCanPlayerUseIntesiveCbComand(Player, Antwort, 0) Then
                         Dim Playfields = Playfield_DataAccess.GetAutoStructWipe_Playfields_s
@@ -350,13 +350,13 @@ Partial Public Class ChatBot
                         End If
                     End If
 
-                ElseIf Trim(UCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(110) & Chr(114)) Then
+                ElseIf Trim(LCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(110) & Chr(114)) Then
                     '/cnr
                     If CheckCanPlayerUseIntesiveCbComand(Player, Antwort, 0) Then
                         ' This follows the same parsing rules as the wipe listing: empty or
                         ' non-numeric input means 3, and above 20 means 0, which shows everything.
                         ' The results come from GetNextRestarts.
-                        Dim Text1 As String = Trim(Replace(UCase(Chat.Text), Chr(47) & Chr(99) & Chr(110) & Chr(114), ""))
+                        Dim Text1 As String = Trim(Replace(LCase(Chat.Text), Chr(47) & Chr(99) & Chr(110) & Chr(114), ""))
                         Dim Days As Integer = 0
 
                         If Text1 <> "" Then
@@ -389,7 +389,7 @@ Partial Public Class ChatBot
                         End If
                     End If
 
-                ElseIf Trim(UCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(119) & Chr(32)) Then
+                ElseIf Trim(LCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(119) & Chr(32)) Then
                     '/cw <name> <mesage>
                     Dim Info = Split(Replace(Chat.Text, Chr(47) & Chr(99) & Chr(119) & Chr(32), "", , , CompareMethod.Text), Chr(32))
 
@@ -424,7 +424,7 @@ Partial Public Class ChatBot
                     End If
 
 
-                ElseIf Trim(UCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(102) & Chr(109) & Chr(32)) Then
+                ElseIf Trim(LCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(102) & Chr(109) & Chr(32)) Then
                     '/cfm
                     Dim Info = Replace(Chat.Text, Chr(47) & Chr(99) & Chr(102) & Chr(109) & Chr(32), "", , , CompareMethod.Text)
 
@@ -440,7 +440,7 @@ Partial Public Class ChatBot
                         End If
                     End If
 
-                ElseIf Trim(UCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(102) & Chr(119) & Chr(32)) Then
+                ElseIf Trim(LCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(102) & Chr(119) & Chr(32)) Then
                     '/cfw <faction> <message>
                     Dim Info = Split(Replace(Chat.Text, Chr(47) & Chr(99) & Chr(102) & Chr(119) & Chr(32), "", , , CompareMethod.Text), Chr(32))
                     ' The faction abbreviation and at least one more token are required. As with
@@ -463,10 +463,10 @@ Partial Public Class ChatBot
                         Doing(Player, eChatBotDoComand.Faction_Whisper, False, Info(0), Info(1))
                     End If
 
-                ElseIf Trim(UCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(114)) Or Trim(UCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(114) & Chr(115)) Then
+                ElseIf Trim(LCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(114)) Or Trim(LCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(114) & Chr(115)) Then
                     '/cr /crs
 
-                    Conversation.Remove_Conversation(Player.ID)
+                    Conversations.Remove_Conversation(Player.ID)
 
                     ' A reset is only offered outside a faction and once CanRestart allows it.
                     ' Otherwise the reply gives the hours left.
@@ -480,7 +480,7 @@ Partial Public Class ChatBot
                                 ' The yes/no dialog is shown before Add_Comand, so the recorded
                                 ' Reset command is what the player's answer confirms.
                                 Dim Antwort2 = TMD_Server.Player_ShowDialog_SinglePlayerCB_Yes_No(Player.Private_ID, GetTranslation(eTranslation_Entry.Chatbot_CB_Reset_OkQuestion))
-                                Conversation.Add_Comand(Player, eChatBotDoComand.Reset, "", "")
+                                Conversations.Add_Comand(Player, eChatBotDoComand.Reset, "", "")
                             Else
                                 Antwort.Text = String.Format(GetTranslation(eTranslation_Entry.Chatbot_CB_Reset_YouNeedtoWait), Player.HoursTillNextRestart)
                                 Chatbot_Answer(Player, Antwort, False, False)
@@ -489,13 +489,13 @@ Partial Public Class ChatBot
 
                     End If
 
-                ElseIf Trim(UCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(103) & Chr(115) & Chr(100)) Then
+                ElseIf Trim(LCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(103) & Chr(115) & Chr(100)) Then
                     '/cgsd
                     If DStore.Config.Activate_GetShipDown Then
                         If CheckCanPlayerUseIntesiveCbComand(Player, Antwort, 0) Then
                             ' The remainder must be numeric. Anything else ends the branch without
                             ' a reply.
-                            Dim Num = Trim(Replace(UCase(Chat.Text), Chr(47) & Chr(99) & Chr(103) & Chr(115) & Chr(100), "", , , CompareMethod.Binary))
+                            Dim Num = Trim(Replace(LCase(Chat.Text), Chr(47) & Chr(99) & Chr(103) & Chr(115) & Chr(100), "", , , CompareMethod.Binary))
 
                             If IsNumeric(Num) Then
                                 ' Coordinates are refreshed before the structure is read, so the
@@ -524,12 +524,12 @@ Partial Public Class ChatBot
 
                     End If
 
-                ElseIf Trim(UCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(115) & Chr(104)) Then
+                ElseIf Trim(LCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(115) & Chr(104)) Then
                     '/csh
 
                     If CheckCanPlayerUseIntesiveCbComand(Player, Antwort, 0) Then
                         If DStore.Config.Activate_CBGoHome Then
-                            Dim Num = Trim(Replace(UCase(Chat.Text), Chr(47) & Chr(99) & Chr(115) & Chr(104), "", , , CompareMethod.Binary))
+                            Dim Num = Trim(Replace(LCase(Chat.Text), Chr(47) & Chr(99) & Chr(115) & Chr(104), "", , , CompareMethod.Binary))
 
                             If IsNumeric(Num) Then
                                 ' Event playfields are excluded without a reply.
@@ -572,7 +572,7 @@ Partial Public Class ChatBot
                         End If
                     End If
 
-                ElseIf Trim(UCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(103) & Chr(104) Then
+                ElseIf Trim(LCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(103) & Chr(104) Then
                     '/cgh
                     If DStore.Config.Activate_CBGoHome Then
                         If CheckCanPlayerUseIntesiveCbComand(Player, Antwort, 0) Then
@@ -622,11 +622,11 @@ Partial Public Class ChatBot
 
                     End If
 
-                ElseIf Trim(UCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(103) & Chr(115) & Chr(104)) Then
+                ElseIf Trim(LCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(103) & Chr(115) & Chr(104)) Then
                     '/cgsh
                     If DStore.Config.Activate_GetShipHere Then
                         If CheckCanPlayerUseIntesiveCbComand(Player, Antwort, 0) Then
-                            Dim Num = Trim(Replace(UCase(Chat.Text), Chr(47) & Chr(99) & Chr(103) & Chr(115) & Chr(104), "", , , CompareMethod.Binary))
+                            Dim Num = Trim(Replace(LCase(Chat.Text), Chr(47) & Chr(99) & Chr(103) & Chr(115) & Chr(104), "", , , CompareMethod.Binary))
 
                             If IsNumeric(Num) Then
                                 ' Coordinates are refreshed before reading the structure, so an
@@ -690,7 +690,7 @@ Partial Public Class ChatBot
                         End If
                     End If
 
-                ElseIf Trim(UCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(115) & Chr(116) & Chr(115)) Then
+                ElseIf Trim(LCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(115) & Chr(116) & Chr(115)) Then
 
                     '/cgts
 
@@ -733,7 +733,7 @@ Partial Public Class ChatBot
                         Else
 
                             'Do it
-                            Dim Num = Trim(Replace(UCase(Chat.Text), Chr(47) & Chr(99) & Chr(115) & Chr(116) & Chr(115), "", , , CompareMethod.Binary))
+                            Dim Num = Trim(Replace(LCase(Chat.Text), Chr(47) & Chr(99) & Chr(115) & Chr(116) & Chr(115), "", , , CompareMethod.Binary))
 
                             If IsNumeric(Num) Then
                                 Dim Struct = Structure_DataAccess.GetEntity_s(Long.Parse(Num))
@@ -761,11 +761,11 @@ Partial Public Class ChatBot
 
                     End If
 
-                ElseIf Trim(UCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(119) & Chr(114)) Then
+                ElseIf Trim(LCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(119) & Chr(114)) Then
                     '/cwr
                     If DStore.Config.Activate_WarpRescue Then
 
-                        Dim Num = Trim(Replace(UCase(Chat.Text), Chr(47) & Chr(99) & Chr(119) & Chr(114), "", , , CompareMethod.Binary))
+                        Dim Num = Trim(Replace(LCase(Chat.Text), Chr(47) & Chr(99) & Chr(119) & Chr(114), "", , , CompareMethod.Binary))
 
                         If IsNumeric(Num) Then
 
@@ -902,11 +902,11 @@ Partial Public Class ChatBot
 
                     End If
 
-                ElseIf Trim(UCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(100) & Chr(101) & Chr(115) & Chr(116) & Chr(114)) Then
+                ElseIf Trim(LCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(100) & Chr(101) & Chr(115) & Chr(116) & Chr(114)) Then
                     '/cdestr
-                    Conversation.Remove_Conversation(Player.ID)
+                    Conversations.Remove_Conversation(Player.ID)
 
-                    Dim StructID = Trim(Replace(UCase(Chat.Text), Chr(47) & Chr(99) & Chr(100) & Chr(101) & Chr(115) & Chr(116) & Chr(114), "", , , CompareMethod.Binary))
+                    Dim StructID = Trim(Replace(LCase(Chat.Text), Chr(47) & Chr(99) & Chr(100) & Chr(101) & Chr(115) & Chr(116) & Chr(114), "", , , CompareMethod.Binary))
 
                     If IsNumeric(StructID) Then
 
@@ -948,11 +948,11 @@ Partial Public Class ChatBot
                             Chatbot_Answer(Player, Antwort, False, False)
                         Else
                             Player.LastCbDestroy = Now
-                            Conversation.Add_Comand(Player, eChatBotDoComand.Destroy_Structure, StructID, "")
+                            Conversations.Add_Comand(Player, eChatBotDoComand.Destroy_Structure, StructID, "")
                         End If
                     End If
 
-                ElseIf Trim(UCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(115) & Chr(117) Then
+                ElseIf Trim(LCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(115) & Chr(117) Then
                     '/csu
 
                     If DStore.Config.Survival_Money = 0 Then

@@ -135,6 +135,9 @@ Namespace Sys
             IUIEvents.GetOnlinePlayer()
         End Sub
 
+        ''' <summary>The in-game chat bot; it answers only while Config.ChatBotOn is set.</summary>
+        Public ChatBot As ChatBot
+
         ''' <summary>The clock of the timetable, the offline jobs and the periodic checks.</summary>
         Public Timers As EAH_Timer
 
@@ -250,6 +253,10 @@ Namespace Sys
                 Else
                     TMD_Server = New TMD_ServerConnection
                 End If
+                Dim Msg As String = ""
+                DStore.Reload_DedicatedYaml(Msg)
+                DStore.Reload_GameOptions(Msg)
+                ChatBot = New ChatBot
                 If DStore.Config.Is_Master_Tool AndAlso Not New Synchronization().Start() Then Log.Log("Sync listener not started on port " & DStore.Config.Sync_Port, Log.eTyp.Warning, "Init_Tool")
                 Discord.Connect()
                 Timers = New EAH_Timer
@@ -269,6 +276,8 @@ Namespace Sys
                 If Synchronization.Master IsNot Nothing Then Synchronization.Master.Stop()
                 If Starter_Service IsNot Nothing Then Starter_Service.Dispose()
                 Starter_Service = Nothing
+                If ChatBot IsNot Nothing Then ChatBot.Dispose()
+                ChatBot = Nothing
                 If TMD_Server IsNot Nothing Then TMD_Server.Dispose()
                 TMD_Server = Nothing
                 Discord.DeInit()

@@ -83,7 +83,7 @@ Public Class ModConnectionTests
             WaitFor(Function() Answers.Count = 2)
             Assert.Equal({"101=True", "101=False"}, Answers)
 
-            Dim Dialog = R.Server.ModRequests.Where(Function(x) x.Cmd = SCmd.Request_ShowDialog_SinglePlayer).Last().GetData(Of ModDialog)()
+            Dim Dialog = R.Server.ModRequests.ToArray().Where(Function(x) x.Cmd = SCmd.Request_ShowDialog_SinglePlayer).Last().GetData(Of ModDialog)()
             Assert.Equal("Cancel?", Dialog.Config.BodyText)
             Assert.Equal({"Yes", "No"}, Dialog.Config.ButtonTexts)
         End Using
@@ -202,8 +202,8 @@ Public Class ModConnectionTests
             Sys.TMD_Server = R.Tmd
             Try
                 Assert.True(Player_Edit.SetHealth(P, True, True))
-                WaitFor(Function() R.Server.ModRequests.Any(Function(x) x.Cmd = SCmd.Request_Player_SetPlayerInfo))
-                Dim Info = R.Server.ModRequests.Where(Function(x) x.Cmd = SCmd.Request_Player_SetPlayerInfo).Single().GetData(Of ModPlayerInfoSet)()
+                WaitFor(Function() R.Server.ModRequests.ToArray().Any(Function(x) x.Cmd = SCmd.Request_Player_SetPlayerInfo))
+                Dim Info = R.Server.ModRequests.ToArray().Where(Function(x) x.Cmd = SCmd.Request_Player_SetPlayerInfo).Single().GetData(Of ModPlayerInfoSet)()
                 Assert.True(Info.Heal AndAlso Info.GodMode)
                 Dim Items As New clsItem_Fillup_Col From {New clsItem_Fillup(4050, 7)}
                 Assert.True(Player_Edit.BuyItem(P, Items, False, True))

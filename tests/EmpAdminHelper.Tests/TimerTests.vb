@@ -3,6 +3,7 @@ Imports System.Threading
 Imports Xunit
 Imports TA = EmpAdminHelper.eTimetableAction
 Imports W = EmpAdminHelper.eTimetable_Wiederholung
+Imports OJ = EmpAdminHelper.eOffline_Job_Action
 
 ''' <summary>The timetable, the timer's actions, offline jobs and the server's start and stop, against the stand-in.</summary>
 <Collection("Store")>
@@ -35,12 +36,6 @@ Public Class TimerTests
             Return True
         End Function
 
-        Public Function Chat() As String()
-            SyncLock Server.State.SyncRoot
-                Return Server.State.Chat.Select(Function(c) String.Join(" ", c.Target, c.Recipient, c.Prio, c.Text)).ToArray()
-            End SyncLock
-        End Function
-
         Public Sub Run(Action As TA, Optional Parameter As String = "")
             Timer.StartTimeTableEintrag(New clsTimetable(W.Einmalig, Action, Parameter, Now, "", "", Nothing), True)
         End Sub
@@ -48,6 +43,8 @@ Public Class TimerTests
         Public Sub Dispose() Implements IDisposable.Dispose
             Timer.Stop_Global()
             Sys.Telnet_Con.Disconnect()
+            If Sys.TMD_Server IsNot Nothing Then Sys.TMD_Server.Dispose()
+            Sys.TMD_Server = Nothing
             Server.Dispose()
             Game_Server.Start_Process = m_Start
             clsProzess_Col.Read_Processes = m_Read
@@ -65,6 +62,13 @@ Public Class TimerTests
         End While
         Assert.True(Condition())
     End Sub
+
+    ''' <summary>The actions of the offline jobs in the store.</summary>
+    Private Shared Function Jobs() As String()
+        Using da As New Offline_Job_DataAccess
+            Return da.GetAll.Cast(Of clsOffline_Job)().Select(Function(j) j.Action.ToString()).ToArray()
+        End Using
+    End Function
 
     Private Shared Function J(Repeat As W, Action As TA, Zeit As String, Optional Parameter As String = "") As clsTimetable
         Return New clsTimetable With {.Active = True, .Wiederholung = Repeat, .Action = Action, .DurchführungsZeit = Zeit, .Parameter = Parameter}
@@ -122,9 +126,9 @@ Public Class TimerTests
             Sys.DStore.Timetable_Col.Add(Chat)
             Sys.DStore.Timetable_Col.Add(New clsTimetable(W.One_Minute, TA.AutoChat, "off", Now, "", "", Nothing) With {.Active = False})
             R.Timer.Start_Global()
-            WaitFor(Function() R.Chat().Length = 1)
+            WaitFor(Function() R.Server.State.Commands.Count = 1)
             Thread.Sleep(2500)
-            Assert.Equal({"all  medium hello"}, R.Chat())
+            Assert.Equal({"say all medium '' 'hello'"}, R.Server.State.Commands)
             Assert.DoesNotContain(Chat, Sys.DStore.Timetable_Col)
             Assert.Equal({"start", "end"}, Changes)
         End Using
@@ -180,14 +184,27 @@ Public Class TimerTests
     End Sub
 
     <Fact>
-    Public Sub OfflineJob_RunsWhenItsPlayerComesOnline()
+    Public Sub OfflineJobs_RunWhenTheirPlayerComesOnline_StructureJobsWhenTheOwnerDoes()
         Using R As New Rig(Folder)
-            Dim Ann As New clsPlayer With {.Id = 76561198000000001, .Private_ID = 101, .Name = "Ann"}
+            R.Server.State.Players.Add(New GameServer.GsPlayer With {.EntityId = 101, .Playfield = "A", .Online = True})
+            With Sys.DStore.Config     ' Direct_Connect
+                .API_IP = "127.0.0.1" : .API_Port = R.Server.ModListenPort : .Mod_WaitForAnswerTimeout = 5
+            End With
+            Sys.TMD_Server = New TMD_ServerConnection
+            Assert.True(Sys.TMD_Server.Connect())
+            Dim Ann As New clsPlayer With {.Id = 3000000000, .Private_ID = 101, .Playfield = "A"}
             Sys.DStore.Player_Col.Add(Ann)
+            Using da As New Structure_DataAccess
+                For Each Owner In {101, 102}
+                    da.Add(New clsStructure With {.Id = 600 + Owner, .Playfield = "B", .Owner_Typ = eOwnership.Privat, .Owner_ID = Owner}, True)
+                Next
+            End Using
             Dim Id As Integer
             clsOfflineJob_Parameter_Col.AddNew(eIngameMessagePrio.high, Id)
-            Offline_Job_DataAccess.Add_s(New clsOffline_Job(101, "", eOffline_Job_Action.Chat, "welcome back", 0, "", Id))
-            Offline_Job_DataAccess.Add_s(New clsOffline_Job(Ann.Id, "", eOffline_Job_Action.Warp_Player, "", 0, "", 0))
+            For Each Job In {New clsOffline_Job(101, "", OJ.Chat, "hi", 0, "", Id), New clsOffline_Job(Ann.Id, "", CType(11, OJ), "", 0, "", 0), New clsOffline_Job(Ann.Id, "", OJ.Warp_Player, "B;1;2;3", 0, "", 0),
+                             New clsOffline_Job(701, "", OJ.Set_Faction_Structure, "ADM", 0, "", 0), New clsOffline_Job(702, "", OJ.Destroy_Structure, "", 0, "", 0)}
+                Offline_Job_DataAccess.Add_s(Job)
+            Next
             Dim T = R.Timer
             T.Start_Global()
             T.Start_OfflineJobs(Ann)
@@ -195,16 +212,72 @@ Public Class TimerTests
             T.CanStartOfflineJobs = False     ' the jobs are being edited
             T.Start_OfflineJobs(Ann)
             Thread.Sleep(1500)
-            Assert.Empty(R.Chat())
+            Assert.Empty(R.Server.State.Commands)
 
+            ' The owner of 702 stays offline; 11 is no action.
             T.CanStartOfflineJobs = True
-            WaitFor(Function() R.Chat().Length = 1)
-            Assert.Equal({"player 101 high welcome back"}, R.Chat())
-            Thread.Sleep(1200)
-            Using da As New Offline_Job_DataAccess, C As New EAH_AddOn_DatabaseContext
-                Assert.Equal({"Warp_Player"}, da.GetAll.Cast(Of clsOffline_Job)().Select(Function(j) j.Action.ToString()))
+            WaitFor(Function() Jobs().Length = 2)
+            Assert.Equal({"11", "Destroy_Structure"}, Jobs())
+            Assert.Equal({"say p:101 high '' 'hi'", "sfaction 'ADM' 701 'B'"}, R.Server.State.Commands)
+            Dim P = R.Server.State.FindPlayer("101")
+            Assert.Equal({"B", "1", "2", "3"}, {P.Playfield, CStr(P.Z), CStr(P.Y), CStr(P.X)})
+            Using C As New EAH_AddOn_DatabaseContext
                 Assert.Empty(C.Table(Of clsOfflineJob_Parameter)().List)
             End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PlayerCleanup_RemovesOldCopies_BackupTool_CopiesTheStores()
+        Using R As New Rig(Folder)
+            Dim C = Sys.DStore.Config
+            C.Game_Path &= "/" : C.Dedicated = "d" : C.KeepBackupForDays = 2 : C.Backup_Path = Folder & "/B"
+            WELLEVAN.DedicatedYamlData.Serialize(C.Game_Path & "d", New WELLEVAN.DedicatedYamlData)
+            Dim Files = {"1.ply", "1.x.bak", "2.ply.part", "3.bak"}.Select(Function(x) Sys.Pfad_Player & x).Concat({Folder & "/Saved_Player/1.ply"}).ToArray()
+            For Each F In Files
+                Directory.CreateDirectory(Path.GetDirectoryName(F))
+                File.WriteAllText(F, "x")
+                File.SetLastWriteTime(F, Now.AddDays(If(F.EndsWith("3.bak"), -1, -3)))
+            Next
+            R.Run(TA.Player_Cleanup)
+            Assert.Equal({True, False, False, True, False}, Files.Select(AddressOf File.Exists))
+
+            ' The backup folder inside the data folder is not copied into itself.
+            R.Run(TA.Backup_Tool)
+            Dim Names = Function(D As String) Directory.GetFileSystemEntries(D).Select(AddressOf Path.GetFileName).OrderBy(Function(x) x)
+            Assert.Equal(Names(Folder).Where(Function(x) x <> "B"), Names(Directory.GetDirectories(C.Backup_Path & "/" & Backup.ToolFolder).Single()))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PlayfieldActions_Toggle_WarnOverLimit_WipeOnlyEmpty_RestartThePlayersOnIt()
+        Using R As New Rig(Folder)
+            Sys.DStore.Config.MaxPlayerCvPVE = 1
+            Dim Pf = {"A", "B"}
+            Using da As New Playfield_DataAccess
+                For Each N In Pf
+                    da.Add(New clsPlayfield With {.Name = N, .IsPVE = True}, True)
+                Next
+            End Using
+            R.Run(TA.Toggle_PVPVE, "A;X")
+            Assert.Equal({False, True}, Pf.Select(Function(N) Playfield_DataAccess.Find_Name_s(N).IsPVE))
+
+            ' Ann is on A with two CVs on B, one over her limit; Bob is on B with one.
+            Dim Ann As New clsPlayer With {.Id = 11, .Private_ID = 101, .Playfield = "A", .Online = True}, Bob As New clsPlayer With {.Id = 12, .Private_ID = 102, .Playfield = "B"}
+            Sys.DStore.Player_Col.AddRange({Ann, Bob})
+            Using da As New Structure_DataAccess
+                For Each Owner In {101, 101, 102}
+                    da.Add(New clsStructure With {.Playfield = "B", .Typ = eStruct_Type.CV, .Owner_Typ = eOwnership.Privat, .Owner_ID = Owner})
+                Next
+                da.SaveChanges()
+            End Using
+            R.Run(TA.Auto_Playfield_StructureLimitCheck)
+            Assert.Equal({"11 Control_Private_PVE_Cv: CV PvE 2/1"}, PlayerWarning_Log_DataAccess.GetAll_s().Select(Function(w) w.Player_ID & " " & w.Text))
+            R.Run(TA.WipeEmptyPlayfield, "A,B,C")
+            R.Run(TA.Delete_Player_On_Playfield, "A")
+            WaitFor(Function() R.Server.State.Commands.Count = 3)
+            Assert.Equal({"say p:101 high '' 'Structure_Limit_Warning_Structure CV PvE 2/1'", "wipe 'C' all", "kick 11 'Restart'"}, R.Server.State.Commands)
+            Assert.True(Ann.Letzte_Reset > Now.AddMinutes(-1) AndAlso Bob.Letzte_Reset = Date.MinValue)
         End Using
     End Sub
 

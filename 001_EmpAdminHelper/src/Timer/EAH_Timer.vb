@@ -14,6 +14,8 @@ Imports System.Threading
 '''   saves and stops the server through its console, waits until it is down, runs the SubActions and, for a restart,
 '''   starts it again (Game_Server), on a worker thread.
 ''' - Every other entry runs its active SubActions right after its own action.
+''' - The actions on listed playfields (Parameter), players and structure limits are Timetable_Jobs'; Player_Cleanup is
+'''   PlayerFile_Cleanup's, Backup_Tool is Backup's.
 ''' </summary>
 Public Class EAH_Timer
 
@@ -224,10 +226,28 @@ Public Class EAH_Timer
             Case eTimetableAction.Close_Tool
                 OnUI(Sub() RaiseEvent CloseTool())
 
+            Case eTimetableAction.WipeEmptyPlayfield
+                Timetable_Jobs.WipeEmptyPlayfield(Parameter)
+
+            Case eTimetableAction.Delete_Player_On_Playfield
+                Timetable_Jobs.Delete_Player_On_Playfield(Parameter)
+
+            Case eTimetableAction.Toggle_PVPVE
+                Timetable_Jobs.Toggle_PVPVE(Parameter)
+
+            Case eTimetableAction.Auto_Playfield_StructureLimitCheck
+                Timetable_Jobs.StructureLimit_Check()
+
+            Case eTimetableAction.Player_Cleanup
+                PlayerFile_Cleanup.Player_Cleanup()
+
+            Case eTimetableAction.Backup_Tool
+                Backup.Backup_Tool()
+
             Case Else
-                ' Player_Cleanup, Auto_Playfield_StructureLimitCheck, Toggle_PVPVE, Toggle_AllowDeny,
-                ' Toggle_AllowCV, Backup_Tool, Delete_Old_Instances, Delete_Player_On_Playfield, WipeEmptyPlayfield,
-                ' SetGameShutdownMode, ClearTemplates: the parts that do them are not in the tool yet.
+                ' Toggle_AllowDeny, Toggle_AllowCV: the tool keeps no allow/deny or CV flag of a playfield and has no
+                ' file or command to change one. Delete_Old_Instances, ClearTemplates, SetGameShutdownMode: nothing in
+                ' the tool names the instances, templates or shutdown mode these would change.
                 Log.Log("Timetable: " & Action.ToString() & " is not carried out by the tool", Log.eTyp.Information, "Timer")
         End Select
     End Sub
@@ -243,7 +263,7 @@ Public Class EAH_Timer
 
     ''' <summary>Wipes each playfield of the list (separated by commas, semicolons or line breaks).</summary>
     Private Shared Sub Wipe(Playfields As String, WipeOption As eWipeOption)
-        For Each Playfield In If(Playfields, "").Split({","c, ";"c, ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(x) x.Trim()).Where(Function(x) x <> "")
+        For Each Playfield In Timetable_Jobs.Playfield_Names(Playfields)
             Try
                 WipePlayfield.Playfields_Wipe(Playfield, WipeOption)
             Catch ex As Exception
@@ -297,8 +317,7 @@ Public Class EAH_Timer
 
     ''' <summary>The message's text (its translation, {0}: the minutes; without {0} the minutes follow it).</summary>
     Private Shared Function Chatter_Text(Message As eChatterMessages, Minutes As Integer) As String
-        Dim Text = LookupText(Message.ToString())
-        Return If(Text.Contains("{0}"), String.Format(Text, Minutes), Text & " " & Minutes)
+        Return Timetable_Jobs.WithValue(LookupText(Message.ToString()), Minutes)
     End Function
 
     Private Sub Add_Entries(Entries As IEnumerable(Of clsTimetable))
