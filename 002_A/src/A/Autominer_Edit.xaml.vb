@@ -7,14 +7,14 @@ Public Class Autominer_Edit
 	Private acc As Autominer_DataAccess
 	Private Const LockTableName As String = "wdAutoMiner"
 
-	Private WithEvents dtgEdit As DataGridEditor
+	Private WithEvents dtgEdit As WK
 	Public ShowOnlyPlayer As Long = 0
 
 	Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
 		Sys.DStore.WindowSize_Col.Load(Me, "")
 
 		acc = New Autominer_DataAccess
-		dtgEdit = New DataGridEditor(Me, acc, LockTableName, dtgAutoMiner, txtOverlay)
+		dtgEdit = New WK(Me, acc, LockTableName, dtgAutoMiner, txtOverlay)
 
 		' Without the table lock, or in remote slave mode, both the grid and the editor are made
 		' read-only so neither can write.

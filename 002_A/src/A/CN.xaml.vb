@@ -88,7 +88,7 @@ Public Class CN
 	Private Sub Progress_EndCall()
 		' Entities was filled on the worker thread and is bound here on the UI thread.
 		cntCoordinateLog.DataContext = Entities
-		cntCoordinateLog.MaxDistance = SearchAround_MaxDistance
+		cntCoordinateLog.Distance = SearchAround_MaxDistance
 		Mouse.OverrideCursor = Nothing
 		txtOverlay.Visibility = Visibility.Hidden
 		Panel.SetZIndex(txtOverlay, 0)

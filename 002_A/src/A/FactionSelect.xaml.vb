@@ -10,7 +10,7 @@ Public Class FactionSelect
     Public [Single] As Boolean = False
     Private DataAccess As Faction_DataAccess
     Private Const LockTableName As String = "wdFactions"
-    Private WithEvents dtgEdit As DataGridEditor
+    Private WithEvents dtgEdit As WK
     Private Statistic_Player_Col As clsStatistic_Player_Col
 
     ''' <summary>
@@ -33,14 +33,14 @@ Public Class FactionSelect
     Private Sub Window_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         DStore.WindowSize_Col.Load(Me, "")
         DataAccess = New Faction_DataAccess
-        dtgEdit = New DataGridEditor(Me, DataAccess, LockTableName, dtgFaction, txtOverlay)
+        dtgEdit = New WK(Me, DataAccess, LockTableName, dtgFaction, txtOverlay)
         ' A lock held elsewhere makes the grid read-only, unless this is the remote slave tool.
         If LockHelper.LockHelper.CheckLock(LockTableName) = True AndAlso Not DStore.Config.Is_Remote_Slave_Tool Then
             dtgFaction.IsReadOnly = True
             dtgEdit.CanEdit = False
         End If
         Dim r = dtgEdit.Load
-        cntPlayer.View = Me
+        cntPlayer.Fenster = Me
         cntPlayer.FullColumnVisible = Visibility.Hidden
     End Sub
 

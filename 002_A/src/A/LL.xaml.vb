@@ -18,7 +18,7 @@ Public Class StructureSelectWindow
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         Sys.DStore.WindowSize_Col.Load(Me, "")
-        cntStructures.Parent = Parent
+        cntStructures.ParentWindow = Parent
         Dim loadTask As Task = Load_Structures()
     End Sub
 

@@ -31,7 +31,7 @@ Public Class SL
         ' empty.
         If Player IsNot Nothing Then
             cntStructures.StartItem = StartItem
-            Title = Title & tdz(29256) & Player.Name
+            Title = Title & GB.I(29256) & Player.Name
             ' The task is not awaited. Its errors are logged inside it, so none reach this
             ' handler.
             Dim _task = Load_Data()
@@ -51,7 +51,7 @@ Public Class SL
                                          Try
                                              Run()
                                          Catch ex As Exception
-                                             Log_Exception(ex, tdz(29425), "")
+                                             Log_Exception(ex, GB.I(29425), "")
                                          Finally
                                              Refresh_UI()
                                          End Try
@@ -112,7 +112,7 @@ Public Class SL
             Backpack_Backup_Col = Backpack_Backup_DataAccess.GetID_s(Player.ID)
 
         Catch ex As Exception
-            Log_Exception(ex, tdz(29267), "")
+            Log_Exception(ex, GB.I(29267), "")
         End Try
 
     End Sub
@@ -152,7 +152,7 @@ Public Class SL
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
         ' The player suffix added in Window_Loaded is stripped, so the saved size does not depend
         ' on which player was shown.
-        Sys.DStore.WindowSize_Col.Save(Me, Replace(Title, tdz(29256) & Player.Name, ""))
+        Sys.DStore.WindowSize_Col.Save(Me, Replace(Title, GB.I(29256) & Player.Name, ""))
         Close()
     End Sub
 End Class

@@ -34,7 +34,7 @@ Public Class WL
                         '-- get / create Master
                         If masterVersion.ID = 0 Then
                             ' An ID of 0 here means the owner is not a known player, so a
-                            ' placeholder named by tdz(29608) stands in. Its ID is the owner's
+                            ' placeholder named by GB.I(29608) stands in. Its ID is the owner's
                             ' SteamID, and its faction and origin keep their defaults.
                             Dim newMasterAccount As clsPlayer =
                                 Sys.DStore.Player_Col.Find_SteamID(_pl.Owner_SteamID)
@@ -44,7 +44,7 @@ Public Class WL
                                 '-- create placeholder for Master
                                 newMasterAccount = New clsPlayer
                                 newMasterAccount.ID = _pl.Owner_SteamID
-                                newMasterAccount.Name = tdz(29608)
+                                newMasterAccount.Name = GB.I(29608)
                             End If
 
                             masterVersion = New clsPlayer_FamilyShare_Statistic

@@ -27,9 +27,9 @@ Partial Public Class OE
     txtLog.Text = Integrity.Integrity.Integrity_Check()
 
     ' Appended only after the check has returned.
-    txtLog.Text &= gbt(12713)  '"8. finished"
+    txtLog.Text &= GB.I(12713)  '"8. finished"
 
-    Dim result As MsgBoxResult = MsgBox(gbt(12744), MsgBoxStyle.Information, gbt(12797)) '"Integritätsprüfung abgeschlossen", "Ergebnis'"
+    Dim result As MsgBoxResult = MsgBox(GB.I(12744), MsgBoxStyle.Information, GB.I(12797)) '"Integritätsprüfung abgeschlossen", "Ergebnis'"
   End Sub
 
 #End Region

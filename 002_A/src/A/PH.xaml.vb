@@ -10,7 +10,7 @@ Public Class PH
     Private Offline_Job_DataAccess As EmpAdminHelper.Offline_Job_DataAccess
     Const LockTableName = "wdOffline_Job"
 
-    Private WithEvents dtgEdit As DataGridEditor
+    Private WithEvents dtgEdit As WK
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         Sys.DStore.WindowSize_Col.Load(Me)
@@ -21,7 +21,7 @@ Public Class PH
 
         Me.Offline_Job_DataAccess = New Offline_Job_DataAccess()
 
-        dtgEdit = New DataGridEditor(Me, Me.Offline_Job_DataAccess, LockTableName, dtgDaten, txtOverlay)
+        dtgEdit = New WK(Me, Me.Offline_Job_DataAccess, LockTableName, dtgDaten, txtOverlay)
 
         If LockHelper.CheckLock(LockTableName) = False OrElse Sys.DStore.Config.Is_Remote_Slave_Tool = True Then
             dtgDaten.IsReadOnly = True

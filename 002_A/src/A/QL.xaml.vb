@@ -13,7 +13,7 @@ Public Class QL
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         Sys.DStore.WindowSize_Col.Load(Me, "")
 
-        cntStructures.P = P
+        cntStructures.ParentWindow = P
 
         ' Not awaited, so the window shows at once while the analysis runs in the background.
         Dim _task = R_Proc()

@@ -53,7 +53,7 @@ Partial Public Class RE
                                    Try
                                      Fetch_Data()
                                    Catch ex As Exception
-                                     Log.Log_Exception(ex, gbt(13136), "")
+                                     Log.Log_Exception(ex, GB.I(13136), "")
 
                                    Finally
                                      ' In Finally so the cursor and overlay are reset even when
@@ -68,7 +68,7 @@ Partial Public Class RE
       ' On failure mList keeps its previous value, Nothing on first load, and the grid shows that.
       mList = AllianceDifference_DataAccess.GetAll_s()
     Catch ex As Exception
-      Log.Log_Exception(ex, gbt(12949), "") ' Fehler bei der Abfrage der Daten
+      Log.Log_Exception(ex, GB.I(12949), "") ' Fehler bei der Abfrage der Daten
     End Try
   End Sub
 

@@ -21,7 +21,7 @@ Partial Public Class StructureOverview
         Sys.DStore.WindowSize_Col.Load(Me, "")
 
         ' Show panel & get/load data in background thread
-        cntStructures.P = Source
+        cntStructures.ParentWindow = Source
         ' Not awaited; errors inside the task are logged, not rethrown here.
         Dim t As Task = New_Task_GetData()
     End Sub

@@ -25,7 +25,7 @@ Public Class XL
 
 	Private Sub btnSelectPlayfield_Click(sender As Object, e As RoutedEventArgs)
 		' Item must be set before this click.
-		Item.Forced_Playfield = UserOutputWindows.GetPlayfield_From_User(Me, mPlayfields, Item.Forced_Playfield)
+		Item.Forced_Playfield = KD.Q(Me, mPlayfields, Item.Forced_Playfield)
 	End Sub
 End Class
 End Namespace

@@ -78,7 +78,7 @@ Public Class XN
 #End Region
 
     Private Sub btnSelectPlayfield_Click(sender As Object, e As RoutedEventArgs)
-        Item.Playfield = Lockup.LockUp_SelectEntry(Me, aPlayfields, Item.Playfield)
+        Item.Playfield = KD.Q(Me, aPlayfields, Item.Playfield)
     End Sub
 End Class
 End Namespace

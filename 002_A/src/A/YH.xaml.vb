@@ -27,7 +27,7 @@ Public Class wdItem_Edit
         ' Add any initialization after the InitializeComponent() call.
 
     End Sub
-    Private WithEvents dtgEdit As clsDataGrid_Edit
+    Private WithEvents dtgEdit As WK
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         Dim D = DStore
@@ -44,7 +44,7 @@ Public Class wdItem_Edit
 
         Item_DA = New Item_DataAccess
 
-        dtgEdit = New clsDataGrid_Edit(Me, Item_DA, GB.I(42781), dtgItem, txtOverlay)
+        dtgEdit = New WK(Me, Item_DA, GB.I(42781), dtgItem, txtOverlay)
         dtgEdit.IsReadOnly = Show_All 'Sperre, wenn schreibgeschützt
         dtgEdit.IsEdit = False
         Dim lf = dtgEdit.Load_Data

@@ -151,10 +151,10 @@ Public Class LE
     Private Sub BtnAlerts_OnClick(sender As Object, e As RoutedEventArgs)
         ' The alert window is only offered while the server chat list is shown.
         If Sys.ListUpdatesEnabled Then
-            Dim wd As New wdChatallarme With {
+            Dim wd As New VH With {
                 .delegate_AddChat = AddressOf Passe_an
             }
-            wd.Init(dtgChat.ItemsSource)
+            wd.Update_ChatList(dtgChat.ItemsSource)
             wd.Show()
         End If
     End Sub
@@ -190,9 +190,9 @@ Public Class LE
 
     Private Sub btnHighlight_Chat_Click(sender As Object, e As RoutedEventArgs)
         If bIsHigh Then
-            imgHighlightChat.Source = New BitmapImage(New Uri(GB.I(10604)))
+            imgHighlightChat.Source = Picture(GB.I(10604))
         Else
-            imgHighlightChat.Source = New BitmapImage(New Uri(GB.I(10711)))
+            imgHighlightChat.Source = Picture(GB.I(10711))
         End If
 
         bIsHigh = Not bIsHigh
@@ -567,7 +567,9 @@ Public Class LE
             End Sub, Windows.Threading.DispatcherPriority.Render)
     End Sub
 
-    Private Sub OnSetOnlineCount(Optional Count As Integer = 0) Handles Ergebnis_Extraction.SetOnlinePlayers
+    ' Runs on the window's thread only: the extractor's SetOnlinePlayers (raised on the reading thread) reaches it
+    ' through OnTelnetSetOnlinePlayers.
+    Private Sub OnSetOnlineCount(Optional Count As Integer = 0)
         Try
 
             ' Read under a lock on the collection itself. Code that changes OnlinePlayerIds must
@@ -646,12 +648,22 @@ Public Class LE
     Private Sub Set_Connection_Picture()
 
         If Telnet_Con.IsConnected Then
-            imgConnection.Source = New BitmapImage(New Uri(GB.I(11222)))
+            imgConnection.Source = Picture(GB.I(11222))
         Else
-            imgConnection.Source = New BitmapImage(New Uri(GB.I(11321)))
+            imgConnection.Source = Picture(GB.I(11321))
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' The pictures' addresses are hidden texts (GB.I), which the program does not ship: an address that is not
+    ''' an absolute URI gives no picture, instead of an error on the thread that reported the change.
+    ''' </summary>
+    Private Shared Function Picture(Address As String) As ImageSource
+        Dim Location As Uri = Nothing
+        If Not Uri.TryCreate(Address, UriKind.Absolute, Location) Then Return Nothing
+        Return New BitmapImage(Location)
+    End Function
 
     Private Sub Set_ConnectButton_Color()
 

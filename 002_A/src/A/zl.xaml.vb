@@ -21,7 +21,7 @@ Partial Public Class ZL
             ' Editing the server's config needs a sync client connection; any other connection
             ' type shows a message and closes the window before anything is bound.
             If Not TypeOf TMD_Server Is SyncClientHandler Then
-                Dim iResult = MsgBox(I(24863))
+                Dim iResult = MsgBox(GB.I(24863))
 
                 Me.Close()
                 Exit Sub
@@ -38,7 +38,7 @@ Partial Public Class ZL
             End If
 
             Me.DataContext = tempConfig
-            Me.Title = Me.Title & I(11757)
+            Me.Title = Me.Title & GB.I(11757)
             ' An orange background and the extra title text mark that the server's config is being
             ' edited rather than the local one.
             Me.Background = New SolidColorBrush(Colors.Orange)
@@ -82,7 +82,7 @@ Partial Public Class ZL
 
         ' The server suffix is stripped from the title so the window size is saved under the same
         ' name in both modes.
-        DStore.WindowSize_Col.Save(Me, Replace(Me.Title, I(11757), ""))
+        DStore.WindowSize_Col.Save(Me, Replace(Me.Title, GB.I(11757), ""))
 
         ' In FTP or remote-slave mode the typed combo text is copied back into the config
         ' explicitly before saving.
@@ -91,15 +91,15 @@ Partial Public Class ZL
             Me.DataContext.Dedicated_Cmd_File = Me.cmbDedicatedCMD.Text
         End If
         If DStore.Config.EAH_GUI = False Then
-            Dim iResult = MsgBox(I(25022))
+            Dim iResult = MsgBox(GB.I(25022))
         End If
 
         If IsServerConfig Then
             Exchange_Config(tempConfig, 0, 0)
-            Dim iResult = MsgBox(I(25284))
+            Dim iResult = MsgBox(GB.I(25284))
         ElseIf DStore.Config.Is_Slave_Tool Then
             If Not TypeOf TMD_Server Is SyncClientHandler Then
-                Dim iResult = MsgBox(I(25516))
+                Dim iResult = MsgBox(GB.I(25516))
             End If
         End If
 
@@ -113,7 +113,7 @@ Partial Public Class ZL
     End Sub
 
     Private Sub chbModConnection_Click(sender As Object, e As RoutedEventArgs)
-        Dim iResult = MsgBox(I(25573))
+        Dim iResult = MsgBox(GB.I(25573))
 
     End Sub
 
@@ -133,7 +133,7 @@ Partial Public Class ZL
         ' Fresh start is refused for every slave tool, while the save-game wipe refuses only FTP
         ' or remote slaves.
         If IsServerConfig Or DStore.Config.Is_Slave_Tool Then
-            Dim iResult = MsgBox(I(25749), MsgBoxStyle.OkOnly, Me.Title)
+            Dim iResult = MsgBox(GB.I(25749), MsgBoxStyle.OkOnly, Me.Title)
             Exit Sub
         End If
         Dim wdFreshStart As New wdWipeType
@@ -143,26 +143,26 @@ Partial Public Class ZL
         ' ShowDialog returns a nullable Boolean; a Nothing result counts as False here, so nothing
         ' happens.
         If b Then
-            Dim Result = MsgBox(I(25846), MsgBoxStyle.YesNo, I(26138))
+            Dim Result = MsgBox(GB.I(25846), MsgBoxStyle.YesNo, GB.I(26138))
             If Result = MsgBoxResult.Yes Then
 
                 DStore.DoFreshStart(wdFreshStart.wFreshStart)
 
-                Dim iResult = MsgBox(I(26163), MsgBoxStyle.OkOnly, I(26276))
+                Dim iResult = MsgBox(GB.I(26163), MsgBoxStyle.OkOnly, GB.I(26276))
             End If
         End If
     End Sub
 
     Private Sub btnWipeSaveGame_Click(sender As Object, e As RoutedEventArgs)
         If IsServerConfig Or DStore.Config.Is_FTP_Or_Remote_Slave_Tool Then
-            Dim iResult = MsgBox(I(25749), MsgBoxStyle.OkOnly, Me.Title)
+            Dim iResult = MsgBox(GB.I(25749), MsgBoxStyle.OkOnly, Me.Title)
         Else
 
             ' The wipe is refused while the game runs, before any confirmation is asked.
             If GameIsRunning Then
-                Dim iResult = MsgBox(I(26299), MsgBoxStyle.OkOnly, Me.Title)
+                Dim iResult = MsgBox(GB.I(26299), MsgBoxStyle.OkOnly, Me.Title)
             Else
-                Dim Result = MsgBox(I(26354), MsgBoxStyle.YesNo, I(26512))
+                Dim Result = MsgBox(GB.I(26354), MsgBoxStyle.YesNo, GB.I(26512))
                 If Result = MsgBoxResult.Yes Then
 
                     EmpAdminHelper.GameFile.GameFile.WipeSaveGame()
@@ -176,7 +176,7 @@ Partial Public Class ZL
 
     Private Sub btnResetRedCounter_Click(sender As Object, e As RoutedEventArgs)
         If IsServerConfig = True Then
-            Dim iResult = MsgBox(I(25749), MsgBoxStyle.OkOnly, Me.Title)
+            Dim iResult = MsgBox(GB.I(25749), MsgBoxStyle.OkOnly, Me.Title)
             Exit Sub
         End If
 
@@ -206,11 +206,11 @@ Partial Public Class ZL
     Private Sub btnResetCheckedPFID_Click(sender As Object, e As RoutedEventArgs)
         DStore.Config.LastCheckedPfId = 0
 
-        Dim iResult = MsgBox(I(26541), MsgBoxStyle.OkOnly, Me.Title)
+        Dim iResult = MsgBox(GB.I(26541), MsgBoxStyle.OkOnly, Me.Title)
     End Sub
 
     Private Sub btnDropPfTable_Click(sender As Object, e As RoutedEventArgs)
-        Dim Result = MsgBox(I(26614) & Environment.NewLine & I(26719), MsgBoxStyle.YesNo, Me.Title)
+        Dim Result = MsgBox(GB.I(26614) & Environment.NewLine & GB.I(26719), MsgBoxStyle.YesNo, Me.Title)
         If Result = MsgBoxResult.No Then
             Exit Sub
         End If
@@ -226,11 +226,11 @@ Partial Public Class ZL
         DStore.Config.LastCheckedPfId = 0
 
 
-        Dim iResult = MsgBox(I(26877), MsgBoxStyle.OkOnly, Me.Title)
+        Dim iResult = MsgBox(GB.I(26877), MsgBoxStyle.OkOnly, Me.Title)
     End Sub
 
     Private Sub btnCheckCorruptPlayerFiles_Click(sender As Object, e As RoutedEventArgs)
-        Dim Result = MsgBox(I(26926), MsgBoxStyle.YesNo, Me.Title)
+        Dim Result = MsgBox(GB.I(26926), MsgBoxStyle.YesNo, Me.Title)
 
 
         If Result <> MsgBoxResult.No Then
@@ -238,7 +238,7 @@ Partial Public Class ZL
             ' The cutoff is exactly 24 hours before now: run at 10:00, it is 10:00 the day before.
             EmpAdminHelper.GameFile.GameFile.LoadPlayers_Binary(strPath_Server, False, True, Now.AddDays(-1))
 
-            Dim iResult = MsgBox(I(27017), MsgBoxStyle.OkOnly, Me.Title)
+            Dim iResult = MsgBox(GB.I(27017), MsgBoxStyle.OkOnly, Me.Title)
         End If
 
 
@@ -259,10 +259,10 @@ Partial Public Class ZL
     Private Sub btnCheckDatabase_Click(sender As Object, e As RoutedEventArgs)
         ' The database check is refused while the game runs, before the confirmation prompt.
         If GameIsRunning Then
-            Dim iResult = MsgBox(I(27096), MsgBoxStyle.OkOnly, Me.Title)
+            Dim iResult = MsgBox(GB.I(27096), MsgBoxStyle.OkOnly, Me.Title)
             Exit Sub
         End If
-        Dim Result = MsgBox(I(27217), MsgBoxStyle.YesNo, Me.Title)
+        Dim Result = MsgBox(GB.I(27217), MsgBoxStyle.YesNo, Me.Title)
         If Result = MsgBoxResult.No Then
             Exit Sub
         End If
@@ -271,14 +271,14 @@ Partial Public Class ZL
         DB_Functions.Vacuum_All()
 
 
-        Dim iResult2 = MsgBox(I(27302), MsgBoxStyle.OkOnly, Me.Title)
+        Dim iResult2 = MsgBox(GB.I(27302), MsgBoxStyle.OkOnly, Me.Title)
     End Sub
 
     Private Sub btnSetDiscord_Token_Click(sender As Object, e As RoutedEventArgs)
         ' Any failure is only logged, and the window stays open.
         Try
             Dim PWD As New wdPassword
-            PWD.Description = I(27351)
+            PWD.Description = GB.I(27351)
             Dim b = PWD.ShowDialog()
             If Me.IsServerConfig Then
                 tempConfig.Discord_Token = PWD.Password
@@ -287,7 +287,7 @@ Partial Public Class ZL
             End If
 
         Catch ex As Exception
-            Log.Log_Exception(ex, I(27378), "")
+            Log.Log_Exception(ex, GB.I(27378), "")
         End Try
 
 
@@ -301,7 +301,7 @@ Partial Public Class ZL
             Discord.DeInit()
             Discord.Connect()
         Catch ex As Exception
-            Log.Log_Exception(ex, I(27409), "")
+            Log.Log_Exception(ex, GB.I(27409), "")
         End Try
 
     End Sub

@@ -1,0 +1,37 @@
+Imports System.Windows.Controls
+Imports System.Windows.Data
+
+Namespace A
+''' <summary>
+''' The player-warnings list (LN, and the dossier SL): a read-only grid of the rows its window gives it as
+''' DataContext.
+''' </summary>
+Public Class WG
+    Inherits DataGrid
+
+    Public Sub New()
+        IsReadOnly = True
+        SetBinding(ItemsSourceProperty, New Binding())
+    End Sub
+End Class
+
+''' <summary>The faction-activity list (OD): a read-only grid of the rows its window gives it as DataContext.</summary>
+Public Class ZG
+    Inherits DataGrid
+
+    Public Sub New()
+        IsReadOnly = True
+        SetBinding(ItemsSourceProperty, New Binding())
+    End Sub
+End Class
+
+''' <summary>The structure-activity list (GL): a read-only grid of the rows its window gives it as DataContext.</summary>
+Public Class StructureActivityList
+    Inherits DataGrid
+
+    Public Sub New()
+        IsReadOnly = True
+        SetBinding(ItemsSourceProperty, New Binding())
+    End Sub
+End Class
+End Namespace
