@@ -34,7 +34,7 @@ Public Module Log
         If Typ = eTyp.Warning OrElse Typ = eTyp.Error Then Sys.Sys.ReportError(Typ, CStr(Text))
     End Sub
 
-    Public Sub Log_Exception(ex As Exception, Text As Object, Optional Source As String = "")
+    Public Sub Log_Exception(ex As Exception, Optional Text As Object = "", Optional Source As String = "")
         Log(CStr(Text) & " " & ex.ToString(), eTyp.Error, Source)
     End Sub
 

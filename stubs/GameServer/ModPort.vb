@@ -22,6 +22,8 @@ Partial Public Class GameServer
     Public ReadOnly Unanswered As New HashSet(Of SCmd)
     ''' <summary>The players' inventories by entity id.</summary>
     Public ReadOnly Inventories As New Dictionary(Of Integer, List(Of ModItem))
+    ''' <summary>The block counts (block id → count) of the structures by id; an unlisted structure has no blocks.</summary>
+    Public ReadOnly StructureBlocks As New Dictionary(Of Integer, Dictionary(Of Integer, Integer))
     ''' <summary>Where the structures are (by id): NS, Height, EW and rotation; unlisted ones are at 0 / 0 / 0.</summary>
     Public ReadOnly StructurePositions As New Dictionary(Of Integer, ModEntityPos)
     ''' <summary>Every message the mod port received, in order. Lock State.SyncRoot to read it.</summary>
@@ -218,6 +220,15 @@ Partial Public Class GameServer
                         Dim Inventory As New ModInventory With {.PlayerId = Id}
                         If Inventories.ContainsKey(Id) Then Inventory.Items.AddRange(Inventories(Id))
                         Result.Add(New ModPackage(SCmd.Event_Player_Inventory, No, Inventory))
+                    Else
+                        Result.Add(Err)
+                    End If
+                Case SCmd.Request_Structure_BlockStatistics
+                    Dim Id = Request.GetData(Of ModEntity)().Id
+                    If State.Structures.Any(Function(x) x.Id = Id) Then
+                        Dim Statistics As New ModBlockStatistics With {.Id = Id}
+                        If StructureBlocks.ContainsKey(Id) Then Statistics.Blocks = New Dictionary(Of Integer, Integer)(StructureBlocks(Id))
+                        Result.Add(New ModPackage(SCmd.Event_Structure_BlockStatistics, No, Statistics))
                     Else
                         Result.Add(Err)
                     End If

@@ -61,10 +61,11 @@ Namespace GameFile
 
         ''' <summary>
         ''' Reads the players' files changed since Since (Date.MinValue: all) into Player_Col; online players take only their
-        ''' inventory, their other values are live. A file that cannot be read marks its player Inventory_Defekt; the
-        ''' reasons come back in Meldung (one a line), and with Report each is also logged as a warning. With Save the
-        ''' players read are written to the Dat store at once. False when a file could not be read or there is no players
-        ''' folder.
+        ''' inventory, their other values are live. With Activate_BackpackBackup each inventory read is kept as a backpack
+        ''' backup (Backpack_Backup_DataAccess.Add_s: a state of a file kept before is not kept twice). A file that cannot
+        ''' be read marks its player Inventory_Defekt; the reasons come back in Meldung (one a line), and with Report each
+        ''' is also logged as a warning. With Save the players read are written to the Dat store at once. False when a file
+        ''' could not be read or there is no players folder.
         ''' </summary>
         Public Function LoadPlayers_Binary(ByRef Meldung As String, Save As Boolean, Report As Boolean, Since As Date) As Boolean
             Meldung = ""
@@ -74,6 +75,7 @@ Namespace GameFile
             End If
             Dim Fehler As New List(Of String)
             Dim Read As New List(Of clsPlayer)
+            Dim Backups As New List(Of clsBackpack_Backup)
             For Each Entry In PlayerFiles().Where(Function(x) x.Value.LastWriteTime >= Since)
                 Dim Msg As String = ""
                 Dim P = LoadPlayer(Entry.Value, Entry.Key, True, Msg)
@@ -81,8 +83,11 @@ Namespace GameFile
                 If P.Inventory_Defekt Then
                     Fehler.Add(Msg)
                     If Report Then Log.Log("Player file not readable: " & Msg, Log.eTyp.Warning, "GameFile")
+                ElseIf Config.Activate_BackpackBackup Then
+                    Backups.Add(clsBackpack_Backup.FromPlayer(P, Entry.Value))
                 End If
             Next
+            If Backups.Count > 0 Then Backpack_Backup_DataAccess.Add_s(Backups)
             If Save AndAlso Read.Count > 0 Then
                 Dim DA = Sys.DStore.Player_DA
                 Dim Stored = DA.GetAll.Cast(Of clsPlayer)().ToList()
@@ -96,8 +101,9 @@ Namespace GameFile
         End Function
 
         ''' <summary>
-        ''' Reads the player's file again into Player_Col, all its values (after an edit of the file, or a kick); False, and
-        ''' a warning, when he has none or it cannot be read (Inventory_Defekt is set then).
+        ''' Reads the player's file again into Player_Col, all its values (after an edit of the file, or a kick), and with
+        ''' Activate_BackpackBackup keeps the inventory as a backpack backup; False, and a warning, when he has none or it
+        ''' cannot be read (Inventory_Defekt is set then).
         ''' </summary>
         Public Function LoadPlayer_Binary(SteamID As Long) As Boolean
             Dim F = PlayerFile(SteamID)
@@ -106,7 +112,11 @@ Namespace GameFile
                 Return False
             End If
             Dim Msg As String = ""
-            If Not LoadPlayer(F, SteamID, False, Msg).Inventory_Defekt Then Return True
+            Dim P = LoadPlayer(F, SteamID, False, Msg)
+            If Not P.Inventory_Defekt Then
+                If Config.Activate_BackpackBackup Then Backpack_Backup_DataAccess.Add_s({clsBackpack_Backup.FromPlayer(P, F)})
+                Return True
+            End If
             Log.Log("Player file not readable: " & Msg, Log.eTyp.Warning, "GameFile")
             Return False
         End Function

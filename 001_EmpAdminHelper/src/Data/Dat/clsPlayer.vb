@@ -76,6 +76,7 @@ Partial Public Class clsPlayer
     Public Function ToPlayerTemp() As clsPlayer
         Dim Copy = CType(MemberwiseClone(), clsPlayer)
         Copy.Coordinates = New clsCoordinates(Coordinates.NS, Coordinates.Height, Coordinates.EW)
+        Copy.PropertyChangedEvent = Nothing
         Return Copy
     End Function
 
