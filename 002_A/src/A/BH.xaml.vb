@@ -28,7 +28,7 @@ Public Class wdPlayer_List
             ' combo box after it closes.
             If MsgBox(GB.I(4037), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                 'Ban
-                Dim wd As New wdBan_Duration
+                Dim wd As New Window_Ban_Duration_Select
                 wd.Owner = Me
                 Dim erg = wd.ShowDialog
 

@@ -22,6 +22,8 @@ Partial Public Class CH
         If Me.Width < 500 Then Me.Width = 1500
 
         Me.DataContext = Player
+        ' The structure list's dialogs are owned by this window.
+        cntStructures.ParentWindow = Me
 
         ' Without saved coordinates the button is disabled, and its click handler checks for
         ' Nothing again.

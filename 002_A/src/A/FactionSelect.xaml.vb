@@ -34,8 +34,9 @@ Public Class FactionSelect
         DStore.WindowSize_Col.Load(Me, "")
         DataAccess = New Faction_DataAccess
         dtgEdit = New WK(Me, DataAccess, LockTableName, dtgFaction, txtOverlay)
-        ' A lock held elsewhere makes the grid read-only, unless this is the remote slave tool.
-        If LockHelper.LockHelper.CheckLock(LockTableName) = True AndAlso Not DStore.Config.Is_Remote_Slave_Tool Then
+        ' A lock held elsewhere, or a remote slave tool, makes the grid read-only (the test read the other way
+        ' round: CheckLock is True when this window took the lock).
+        If LockHelper.LockHelper.CheckLock(LockTableName) = False OrElse DStore.Config.Is_Remote_Slave_Tool Then
             dtgFaction.IsReadOnly = True
             dtgEdit.CanEdit = False
         End If

@@ -91,7 +91,7 @@ Public Class GN
             monsterKeyList.Sort()
 
             For Each sKey As String In monsterKeyList
-                Dim cExp As New EK()
+                Dim cExp As New ChartPerformance()
                 cExp.DataContext = _statPfDic(sKey)
                 cExp.ctExpander.Header = sKey
                 ctstPanel.Children.Add(cExp)

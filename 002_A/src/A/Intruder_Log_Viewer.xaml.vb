@@ -8,9 +8,10 @@ Namespace A
 Public Class Intruder_Log_Viewer
 
 	''' <summary>
-	''' The caller must set this; both context menu actions do nothing while it is Nothing.
+	''' The window that opened this one (the main window). The caller must set this; both context
+	''' menu actions do nothing while it is Nothing. It also owns the impersonation window.
 	''' </summary>
-	Public Col As PlayerWindow
+	Public Col As Window
 
 	Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
 		Sys.DStore.WindowSize_Col.Load(Me, "")
@@ -104,8 +105,10 @@ Public Class Intruder_Log_Viewer
 		Try
 			If dtgIntruderLog.SelectedItem IsNot Nothing Then
 				Dim AllianceMember As clsPlayer = Sys.DStore.Player_Col.Find_SteamID(CType(dtgIntruderLog.SelectedItem, clsIntruder_Log).Player_ID)
-				' Impersonates the logged intruder, found by the entry's Player_ID.
-				Col.ImpersonatePlayer(AllianceMember, False)
+				' Impersonates the logged intruder, found by the entry's Player_ID, in the
+				' impersonation window the main window opens for it (keep mode, not Single).
+				Dim newForm As New NewName With {.player = AllianceMember, .[Single] = False, .Owner = Col}
+				newForm.Show()
 			End If
 		Catch ex As Exception
 

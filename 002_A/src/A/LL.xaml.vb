@@ -10,7 +10,7 @@ Public Class StructureSelectWindow
     ''' <summary>
     ''' Must be assigned by the caller before the window loads. It is handed on to the list there.
     ''' </summary>
-    Public Parent As MainWindow
+    Public Parent As Window
 
 
     Private _StructureStapel As IEnumerable(Of BaseEntity)

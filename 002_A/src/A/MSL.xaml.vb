@@ -30,6 +30,8 @@ Public Class SL
         ' With no Player, the overlay never appears and Show_Data never runs, so every panel stays
         ' empty.
         If Player IsNot Nothing Then
+            ' The structure list's dialogs are owned by this window.
+            cntStructures.ParentWindow = Me
             cntStructures.StartItem = StartItem
             Title = Title & GB.I(29256) & Player.Name
             ' The task is not awaited. Its errors are logged inside it, so none reach this

@@ -8,9 +8,15 @@ Imports EmpAdminHelper
 Namespace A
 Partial Public Class ucStructures
   ''' <summary>
-  ''' This must be set before the handlers run. They use it for dialog Owner and Title.
+  ''' This must be set before the handlers run. They use it for dialog Owner and Title. The hosts set
+  ''' the main window they were given, or themselves.
   ''' </summary>
-  Public ParentWindow As MainWindow
+  Public ParentWindow As Window
+
+  ''' <summary>
+  ''' What the hosting player window opens with selected (SL hands on its own StartItem).
+  ''' </summary>
+  Public StartItem As clsStart_Item
 
   ''' <summary>
   ''' The argument may be Nothing when the selection becomes empty.
@@ -44,7 +50,7 @@ Partial Public Class ucStructures
       If MsgBox("" & dtgBuilding.SelectedItems.Count & " selected Structures to be changed to another Faction?", MsgBoxStyle.YesNo) <> vbYes Then Return
 
       ' Zero or a negative ID means no faction was chosen, and nothing is changed.
-      Dim lFactionID As Long = A.Config.WähleFaction()
+      Dim lFactionID As Long = FactionSelect.SelectFaction()
       If lFactionID <= 0 Then Return
 
       ' The abbreviation, not the ID, is what Change_Faction_Structure receives, and it is the
@@ -176,7 +182,7 @@ Partial Public Class ucStructures
       xSt.Rotation.y = oSt.Rotation.y
       xSt.Rotation.z = oSt.Rotation.z
       ' A True result from ShowDialog continues with the edited copy.
-      Dim wert As Boolean? = New WarpWindow With {.Entity = xSt, .Owner = Me.ParentWindow}.ShowDialog()
+      Dim wert As Boolean? = New XN With {.Item = xSt, .Owner = Me.ParentWindow}.ShowDialog()
       If wert = False Then Return
       If Not Sys.Sys.TMD_Server.LoadPlayfieldAndWait(oSt.Playfield) OrElse
          Not Sys.Sys.TMD_Server.LoadPlayfieldAndWait(xSt.Playfield) Then
@@ -229,10 +235,11 @@ Partial Public Class ucStructures
     Try
       If dtgBuilding.SelectedItem Is Nothing Then Return
 
-      Dim win As New StructuresAround
+      ' The coordinates log around the structure (CN): Area_SearchAround is the playfield searched.
+      Dim win As New CN
       win.Owner = Me.ParentWindow
       win.Coordinates = CType(dtgBuilding.SelectedItem, clsStructure).Coordinates
-      win.Playfield = CType(dtgBuilding.SelectedItem, clsStructure).Playfield
+      win.Area_SearchAround = CType(dtgBuilding.SelectedItem, clsStructure).Playfield
 
       win.Show()
 
@@ -376,7 +383,7 @@ Partial Public Class ucStructures
     Dim struct As New clsStructure
     struct.Typ = eStruct_Type.Hand_Add
 
-    Dim wd As New BeliebigerStruktur With {.Entity = struct, .Owner = Me.ParentWindow}
+    Dim wd As New BL With {.P = struct, .Owner = Me.ParentWindow}
 
     If wd.ShowDialog() = True Then
       ' A load failure aborts only on a slave tool. Otherwise the spawn request is sent anyway.
@@ -415,7 +422,7 @@ Partial Public Class ucStructures
 
           ' Here the grid item itself is passed as Entity. Whatever the dialog changes on it lands
           ' on the listed structure and is then used by EntitySpawn.
-          Dim wert As Boolean? = New WarpWindow With {.Entity = oSt, .Owner = Me.ParentWindow}.ShowDialog()
+          Dim wert As Boolean? = New XN With {.Item = oSt, .Owner = Me.ParentWindow}.ShowDialog()
           If wert = False Then Return
 
           If Sys.Sys.TMD_Server.EntitySpawn(oSt, src) Then
@@ -462,7 +469,7 @@ Partial Public Class ucStructures
 
           If MsgBox("Restore the last saved information of this structure? Existing structures will stay just where they are. No changes will be done on them.", MsgBoxStyle.YesNo, "Restore previous Version") = MsgBoxResult.No Then Return
 
-          Dim wert As Boolean? = New WarpWindow With {.Entity = oSt, .Owner = Me.ParentWindow}.ShowDialog()
+          Dim wert As Boolean? = New XN With {.Item = oSt, .Owner = Me.ParentWindow}.ShowDialog()
           If wert = False Then Return
 
           Synchronization.Request_RestoreLastStructure(oSt.ID, oSt.Playfield, oSt.Coordinates)
@@ -492,7 +499,7 @@ Partial Public Class ucStructures
                      MsgBoxStyle.OkOnly, "Select XML file with structure configuration")
     Dim struct As New clsStructure
     struct.Typ = eStruct_Type.Hand_Add
-    Dim wd As New InputWindow_StructureFile() With {.Entity = struct, .Owner = Me.ParentWindow}
+    Dim wd As New UL() With {.P = struct, .Owner = Me.ParentWindow}
 
     If wd.ShowDialog() = True Then
       If wd.Blueprint <> "" Then
@@ -779,7 +786,7 @@ Partial Public Class ucStructures
     Try
       If dtgBuilding.SelectedItem Is Nothing Then Return
 
-      Dim Plr = ChoosePrivateWindow.ChoosePlayer()
+      Dim Plr = AL.F()
       ' A player with a default ID ends here, with nothing changed.
       If Plr.ID = Nothing Then Return
 

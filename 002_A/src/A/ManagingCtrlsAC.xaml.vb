@@ -48,7 +48,8 @@ Public Class ManagingCtrlsAC
             ' Only the single SelectedItem is used, even when several rows are selected, and any
             ' failure is swallowed.
             If dtgBuildingLog.SelectedItem IsNot Nothing Then
-                With New ThingsAroundWindow With {.Coordinate = DirectCast(dtgBuildingLog.SelectedItem, clsStructure_Log).Coordinates, .Playfield = DirectCast(dtgBuildingLog.SelectedItem, clsStructure_Log).New_Playfield}
+                ' The coordinates log around the place (CN): Area_SearchAround is the playfield searched.
+                With New CN With {.Coordinates = DirectCast(dtgBuildingLog.SelectedItem, clsStructure_Log).Coordinates, .Area_SearchAround = DirectCast(dtgBuildingLog.SelectedItem, clsStructure_Log).New_Playfield}
                     .Show()
                 End With
             End If
@@ -160,6 +161,20 @@ Public Class DateTimeCombineConverter
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
         Return DateKombine(Date1, value)
+    End Function
+
+    ''' <summary>
+    ''' The day of DatePart with the time of day of TimePart (a Date, or text that reads as one). A TimePart that is
+    ''' no time gives DatePart unchanged.
+    ''' </summary>
+    Private Function DateKombine(DatePart As Date, TimePart As Object) As Date
+        Dim Time As Date
+        If TypeOf TimePart Is Date Then
+            Time = CDate(TimePart)
+        ElseIf TimePart Is Nothing OrElse Not Date.TryParse(TimePart.ToString(), System.Globalization.CultureInfo.CurrentCulture, System.Globalization.DateTimeStyles.None, Time) Then
+            Return DatePart
+        End If
+        Return DatePart.Date.Add(Time.TimeOfDay)
     End Function
 
 End Class

@@ -11,6 +11,8 @@ Public Class FreshStartWindow
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         Sys.DStore.WindowSize_Col.Load(Me, "")
+        ' The wipe types to choose from (each value once: some have a second name).
+        cmbWipeType.ItemsSource = [Enum].GetValues(GetType(eWipeOption)).Cast(Of eWipeOption)().Distinct().ToList()
         Me.DataContext = FreshStart
     End Sub
 

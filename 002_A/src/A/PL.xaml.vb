@@ -75,9 +75,8 @@ Public Class PL
 				Return
 			End If
 
-			' The row ID is looked up as a Steam ID. The owner must be a CB or Nothing, otherwise
-			' the cast throws and no window opens.
-			Dim tmpWindow As New SL With {.Parent = CType(Me.Owner, CB), .Owner = Me, .Item = Sys.DStore.Player_Col.Find_SteamID(CType(dtgDaten.SelectedItem, clsPlayerExploitInfo).ID)}
+			' The row ID is looked up as a Steam ID; the dossier shows that player.
+			Dim tmpWindow As New SL With {.Owner = Me, .Player = Sys.DStore.Player_Col.Find_SteamID(CType(dtgDaten.SelectedItem, clsPlayerExploitInfo).ID)}
 			tmpWindow.Show()
 		Catch ex As Exception
 

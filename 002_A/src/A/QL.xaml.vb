@@ -6,7 +6,7 @@ Imports EmpAdminHelper
 
 Namespace A
 Public Class QL
-    Public P As CB
+    Public P As Window
     Private Delegate Sub UpTDelegate()
     Private StructureList As List(Of clsStructure)
 

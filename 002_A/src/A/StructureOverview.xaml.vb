@@ -10,7 +10,7 @@ Partial Public Class StructureOverview
 
 #Region "Properties"
 
-    Public Source As CB
+    Public Source As Window
 
     Private cS As IEnumerable(Of BaseEntity)
 

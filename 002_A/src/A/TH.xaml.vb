@@ -12,6 +12,8 @@ Partial Public Class TH
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         DStore.WindowSize_Col.Load(Me, "")
+        ' The grid's dialogs (player edit, ban duration) are owned by this window.
+        cntPlayer.Fenster = Me
         Fill_StatisticsCollection()
 
         cntPlayer.DataContext = Statistic_Players

@@ -4,7 +4,7 @@ Imports EmpAdminHelper
 
 Namespace A
 Public Class TL
-    Public P As CB
+    Public P As Window
     Public OrgPlayfield As String = ""
     Public NewPlayfield As String = ""
 

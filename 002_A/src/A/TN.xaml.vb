@@ -51,8 +51,8 @@ Public Class TN
             ' This fixed text entry always comes first, so backup folders start at index 1.
             cmbBackup.Items.Add(GB.I(30663))
 
-            For Each Backup In pDirectories
-                Dim nr As Integer = cmbBackup.Items.Add(IO.Path.GetFileName(Backup))
+            For Each sBackup As String In pDirectories
+                Dim nr As Integer = cmbBackup.Items.Add(IO.Path.GetFileName(sBackup))
 
             Next
 
@@ -162,7 +162,7 @@ Public Class TN
         End If
 
         ' FileName_DevLogs was set by the worker before this call was queued.
-        Dim Dlg As New ZD With {.FileName = Me.FileName_DevLogs}
+        Dim Dlg As New ZD With {.P = Me.FileName_DevLogs, .Owner = Me}
         Dim A = Dlg.ShowDialog
     End Sub
 

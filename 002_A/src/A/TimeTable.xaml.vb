@@ -69,9 +69,9 @@ Public Class TimeTableWindow
                 End With
             End If
 
-            Dim newStartManualJob As New LH_StartManualJob
-            newStartManualJob.ShowTemp = Me.blnTempShow
-            newStartManualJob.Job = TempJob
+            Dim newStartManualJob As New RL
+            newStartManualJob.Use_Synchronization = Me.blnTempShow
+            newStartManualJob.Timetable = TempJob
             newStartManualJob.Owner = Me
             newStartManualJob.ShowDialog()
         Catch ex As Exception

@@ -14,6 +14,10 @@ Public Class WN
     Private Delegate Sub Update_Map()
     Public PFName As String = ""
 
+    ' The parts around a structure's owner in its tooltip: "name (owner)".
+    Private Const C_sVerbeAonA As String = " ("
+    Private Const C_sVerbeAonB As String = ")"
+
     ''' <summary>
     ''' FZoom and FX stay 0 until Update_Zoom_max first runs.
     ''' </summary>
@@ -54,7 +58,8 @@ Public Class WN
         LoadThePlayField()
     End Sub
     Private Sub Window_Closing(sender As Object, e As CancelEventArgs)
-        Sys.DStore.WindowSize_Col.Load(Me, "")
+        ' Saves the size on closing (it called Load here, which undid any resizing).
+        Sys.DStore.WindowSize_Col.Save(Me, "")
     End Sub
     Private Sub WdPlayfield_Map_OnClosed(sender As Object, e As EventArgs)
         ' The timer is stopped and disposed so that no further Elapsed tick posts work to the
@@ -140,9 +145,9 @@ Public Class WN
             slider_y.Minimum = clsCoordinates.GetMaxPlanetSize_EW(myPlayfield.PlanetSize) * -1
 
 
-            imgBackground.Source = New BitmapImage(New Uri(NameOf(R.Maps_singleComma_Planet_dot__namegjpgDoublequote)))
+            imgBackground.Source = R.Maps_singleComma_Planet_dot__namegjpgDoublequote
         Else '**** Planets
-            imgBackground.Source = New BitmapImage(New Uri(NameOf(R.Maps_singleComma_Playfield_dot_jpgDoublequote)))
+            imgBackground.Source = R.Maps_singleComma_Playfield_dot_jpgDoublequote
         End If
 
 
@@ -240,7 +245,7 @@ Public Class WN
     Private Sub Map_Draw_Planet(ByVal P As clsPlayfield)
         Try
             Dim newImage As New Image
-            newImage.Source = New BitmapImage(New Uri(NameOf(R.Maps_singleComma_Icon_dot_Planet_jpgDoublequote)))
+            newImage.Source = R.Maps_singleComma_Icon_dot_Planet_jpgDoublequote
             newImage.Width = 20
             newImage.Height = 20
             newImage.ToolTip = P.Name
@@ -273,26 +278,26 @@ Public Class WN
 
             Select Case Get_BuildingTyp(P.Typ)
                 Case eBuilding_General.Industry
-                    newImage.Source = New BitmapImage(New Uri(NameOf(R.Maps_singleComma_Icon_dot_Industry_jpgDoublequote)))
+                    newImage.Source = R.Maps_singleComma_Icon_dot_Industry_jpgDoublequote
 
                 Case eBuilding_General.Res
-                    newImage.Source = New BitmapImage(New Uri(NameOf(R.Maps_singleComma_Icon_dot_Resource_jpgDoublequote)))
+                    newImage.Source = R.Maps_singleComma_Icon_dot_Resource_jpgDoublequote
 
                 Case eBuilding_General.Research
-                    newImage.Source = New BitmapImage(New Uri(NameOf(R.Maps_singleComma_Icon_dot_Research_jpgDoublequote)))
+                    newImage.Source = R.Maps_singleComma_Icon_dot_Research_jpgDoublequote
 
                 Case eBuilding_General.Energy
-                    newImage.Source = New BitmapImage(New Uri(NameOf(R.Maps_singleComma_Icon_dot_Energy_jpgDoublequote)))
+                    newImage.Source = R.Maps_singleComma_Icon_dot_Energy_jpgDoublequote
 
                 Case eBuilding_General.Drop
-                    newImage.Source = New BitmapImage(New Uri(NameOf(R.Maps_singleComma_Icon_dot_Drop_jpgDoublequote)))
+                    newImage.Source = R.Maps_singleComma_Icon_dot_Drop_jpgDoublequote
 
 
                 Case eBuilding_General.Weapon
-                    newImage.Source = New BitmapImage(New Uri(NameOf(R.Maps_singleComma_Icon_dot_Weapon_jpgDoublequote)))
+                    newImage.Source = R.Maps_singleComma_Icon_dot_Weapon_jpgDoublequote
 
                 Case eBuilding_General.Special
-                    newImage.Source = New BitmapImage(New Uri(NameOf(R.Maps_singleComma_Icon_dot_Container_jpgDoublequote)))
+                    newImage.Source = R.Maps_singleComma_Icon_dot_Container_jpgDoublequote
 
                 ' Types that map to None are never added to the map.
                 Case eBuilding_General.None
@@ -357,12 +362,12 @@ Public Class WN
 
             If P.Online Then
 
-                newImage.Source = New BitmapImage(New Uri(NameOf(R.Maps_singleComma_Icon_dot_PlayerOnline_jpgDoublequote)))
+                newImage.Source = R.Maps_singleComma_Icon_dot_PlayerOnline_jpgDoublequote
 
 
             Else
 
-                newImage.Source = New BitmapImage(New Uri(NameOf(R.Maps_singleComma_Icon_dot_Player_jpgDoublequote)))
+                newImage.Source = R.Maps_singleComma_Icon_dot_Player_jpgDoublequote
 
             End If
             newImage.Width = 20
@@ -388,6 +393,7 @@ Public Class WN
             ' Only children with a coordinate Tag move; the axis lines and edge labels from the
             ' XAML have no Tag and stay fixed. Members are late-bound through Object.
             For Each myElement As Object In grdMap.Children
+                ' A Tag's EW gives the place across and its NS (negated when the tag was made) the place down.
 
                 If TypeOf myElement Is Image Then
 
@@ -395,7 +401,7 @@ Public Class WN
                         ' With centre alignment, a left or top margin of m moves the element only
                         ' m/2 from the centre, which matches the explicit "/ 2" used for lines
                         ' below.
-                        myElement.Margin = New Thickness(((myElement.Tag.X + Y_Value) / FZoom), ((myElement.Tag.Y + X_Value) / FX), 0, 0)
+                        myElement.Margin = New Thickness(((myElement.Tag.EW + Y_Value) / FZoom), ((myElement.Tag.NS + X_Value) / FX), 0, 0)
                     End If
 
                 ElseIf TypeOf myElement Is Line Then
@@ -405,17 +411,17 @@ Public Class WN
 
                         ' Line ends are absolute grid coordinates, so the half-scaled offset is
                         ' added to the grid centre.
-                        myElement.Y1 = ((myElement.Tag(0).Y + X_Value) / FX / 2) + (grdMap.ActualHeight / 2)
-                        myElement.Y2 = ((myElement.Tag(1).Y + X_Value) / FX / 2) + (grdMap.ActualHeight / 2)
+                        myElement.Y1 = ((myElement.Tag(0).NS + X_Value) / FX / 2) + (grdMap.ActualHeight / 2)
+                        myElement.Y2 = ((myElement.Tag(1).NS + X_Value) / FX / 2) + (grdMap.ActualHeight / 2)
 
-                        myElement.X1 = ((myElement.Tag(0).X + Y_Value) / FZoom / 2) + (grdMap.ActualWidth / 2)
-                        myElement.X2 = ((myElement.Tag(1).X + Y_Value) / FZoom / 2) + (grdMap.ActualWidth / 2)
+                        myElement.X1 = ((myElement.Tag(0).EW + Y_Value) / FZoom / 2) + (grdMap.ActualWidth / 2)
+                        myElement.X2 = ((myElement.Tag(1).EW + Y_Value) / FZoom / 2) + (grdMap.ActualWidth / 2)
 
                     End If
                 ElseIf TypeOf myElement Is TextBlock Then
                     If TypeOf myElement.Tag Is clsCoordinates Then
-                        myElement.Margin = New Thickness(((myElement.Tag.X + Y_Value) / FZoom),
-                                                         ((myElement.Tag.Y + X_Value) / FX) - 40, 0, 0)
+                        myElement.Margin = New Thickness(((myElement.Tag.EW + Y_Value) / FZoom),
+                                                         ((myElement.Tag.NS + X_Value) / FX) - 40, 0, 0)
                     End If
 
                 End If

@@ -69,7 +69,7 @@ Partial Public Class WinPlaytimePlayerOnline
     Private Sub mnuChangePlayerInGame_Click(sender As Object, e As RoutedEventArgs)
         Try
             If dtgStatistic.SelectedItem Is Nothing Then Exit Sub
-            HL.F(DirectCast(dtgStatistic.SelectedItem, clsStatistic_Player).Player, Fenster)
+            PlayerEditWindow.ShowDialog(DirectCast(dtgStatistic.SelectedItem, clsStatistic_Player).Player, Fenster)
         Catch ex As Exception
         End Try
     End Sub
@@ -115,7 +115,7 @@ Partial Public Class WinPlaytimePlayerOnline
     Private Sub mnuBan_Click(sender As Object, e As RoutedEventArgs)
         If dtgStatistic.SelectedItem Is Nothing Then Exit Sub
         If MsgBox("Are you sure you to ban the selected players?", vbYesNo) = vbYes Then
-            Dim Win As New JH With {.Owner = Me.Fenster}
+            Dim Win As New Window_Ban_Duration_Select With {.Owner = Me.Fenster}
             ' Modal: the ban duration is read from the dialog's combo box after it closes, and
             ' only the first selected player is banned.
             Win.ShowDialog()

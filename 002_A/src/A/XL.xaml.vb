@@ -3,7 +3,7 @@ Imports EmpAdminHelper
 
 Namespace A
 Public Class XL
-	Public Parent As CB
+	Public Parent As Window
 	Public Item As clsPlayer
 
 	''' <summary>

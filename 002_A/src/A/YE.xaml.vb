@@ -31,13 +31,25 @@ Public Class YE
     End Sub
 
 
-    Public Sub Refresh_dtgEdit(ByRef ret As Boolean) Handles dtgEdit.dtgData_Get_Data_Finished
+    ''' <summary>
+    ''' The grid's data request (K, raised on the loading task before the rows are read): a remote slave first
+    ''' fetches the players' achievements from its master; with a player given, the grid gets only that player's rows.
+    ''' </summary>
+    Public Sub Refresh_dtgEdit(ByRef ret As Boolean) Handles dtgEdit.K
         If DStore.Config.Is_Remote_Slave_Tool = True Then
             TMD_Server.Get_Data(Sync.eDataExchange.PlayerAchievement, DateTime.MinValue)
         End If
+        If Player.IsEmpty = False Then
+            dtgEdit.Data = PA_DA.GetAll.Cast(Of clsPlayerAchievement)().Where(Function(i) i.SteamID = Player.ID).ToList()
+            ret = True
+        End If
     End Sub
 
-    Public Sub WorldGroup_Changed(ByRef ret As Boolean) Handles dtgEdit.dtgData_RowChange_Finished
+    ''' <summary>
+    ''' Adds a row for each achievement the player has none for: once the rows were loaded (E, before the grid is
+    ''' bound) and after a row was edited.
+    ''' </summary>
+    Public Sub WorldGroup_Changed(ByRef ret As Boolean) Handles dtgEdit.dtgData_RowChange_Finished, dtgEdit.E
         If Player.IsEmpty = False Then
             Dim existAchi As List(Of clsPlayerAchievement) = dtgEdit.Data
 

@@ -28,7 +28,11 @@ Public Class ZE
         End With
     End Sub
 
-    Public Sub Refresh_dtgEdit(ByRef ret As Boolean) Handles dtgEdit.dtgData_Get_Data_Finished
+    ''' <summary>
+    ''' The grid's data request (K, raised on the loading task before the rows are read): a remote slave first
+    ''' fetches the achievements from its master.
+    ''' </summary>
+    Public Sub Refresh_dtgEdit(ByRef ret As Boolean) Handles dtgEdit.K
         If DStore.Config.Is_Remote_Slave_Tool = True Then
             TMD_Server.Get_Data(Sync.eDataExchange.Achievement, DateTime.MinValue)
         End If

@@ -45,7 +45,7 @@ Public Class wdDiscordHelper_TMD
 
       If Sys.Sys.DStore.Config.Sync_Type = eSyncType.Slave_to_local_Database_Master_File Then
          ' Edited answers are sent back to the master before the window closes.
-         Exchange_ChatBotOption(Sys.Sys.tempChatBotOption, clsMasterEntity.eSync_Action.Update_Or_Insert, 0)
+         Synchronization.Exchange_ChatBotOption(Sys.Sys.tempChatBotOption, clsMasterEntity.eSync_Action.Update_Or_Insert, 0)
       End If
 
       Me.Close()

@@ -429,8 +429,10 @@ Namespace A
         ''' The dialog is modal. H runs again afterwards whatever the dialog returned.
         ''' </summary>
         Private Sub btnImport_Click(sender As Object, e As RoutedEventArgs)
+            ' The import goes into this window's playfield access, so the grid shows it when H loads again.
             Dim Fnstr As New MD() With {
-                .Owner = Me
+                .Owner = Me,
+                .DataAccess = PlayfieldDataAccess
             }
             Fnstr.ShowDialog()
 

@@ -136,8 +136,8 @@ Partial Public Class ZL
             Dim iResult = MsgBox(GB.I(25749), MsgBoxStyle.OkOnly, Me.Title)
             Exit Sub
         End If
-        Dim wdFreshStart As New wdWipeType
-        wdFreshStart.wFreshStart = New clsFreshStart
+        Dim wdFreshStart As New FreshStartWindow With {.Owner = Me}
+        wdFreshStart.FreshStart = New clsFreshStart
 
         Dim b = wdFreshStart.ShowDialog()
         ' ShowDialog returns a nullable Boolean; a Nothing result counts as False here, so nothing
@@ -146,7 +146,7 @@ Partial Public Class ZL
             Dim Result = MsgBox(GB.I(25846), MsgBoxStyle.YesNo, GB.I(26138))
             If Result = MsgBoxResult.Yes Then
 
-                DStore.DoFreshStart(wdFreshStart.wFreshStart)
+                DStore.DoFreshStart(wdFreshStart.FreshStart)
 
                 Dim iResult = MsgBox(GB.I(26163), MsgBoxStyle.OkOnly, GB.I(26276))
             End If
@@ -244,16 +244,38 @@ Partial Public Class ZL
 
     End Sub
 
+    ''' <summary>
+    ''' Reads the lists of dedicated yaml files and start scripts in the game folder again (after the files were
+    ''' brought over by FTP); the names typed or chosen stay. The server's config has only its own entries.
+    ''' </summary>
     Private Sub BtnFTP_Refresh_OnClick(sender As Object, e As RoutedEventArgs)
-
+        If IsServerConfig Then Exit Sub
+        Dim sYaml As String = cmbDedicatedYaml.Text
+        Dim sCmd As String = cmbDedicatedCMD.Text
+        cmbDedicatedYaml.ItemsSource = clsConfig.FillDediYaml(False)
+        cmbDedicatedCMD.ItemsSource = clsConfig.FillDediCmd(False)
+        cmbDedicatedYaml.Text = sYaml
+        cmbDedicatedCMD.Text = sCmd
     End Sub
 
+    ''' <summary>
+    ''' The FTP switch (bound to FTP_Active) was turned on: as on loading in FTP mode, the combo boxes show the
+    ''' file names of the config, which btnÜbernehmen_Click copies back.
+    ''' </summary>
     Private Sub ToggleButton_OnChecked(sender As Object, e As RoutedEventArgs)
-
+        If Not bLoading OrElse Me.DataContext Is Nothing Then Exit Sub
+        Me.cmbDedicatedYaml.Text = Me.DataContext.Dedicated_Yaml_File
+        Me.cmbDedicatedCMD.Text = Me.DataContext.Dedicated_Cmd_File
     End Sub
 
     Private Sub BtnPW_FTP_OnClick_Click(sender As Object, e As RoutedEventArgs)
-
+        Dim PWD As New wdPassword
+        Dim b = PWD.ShowDialog()
+        If Me.IsServerConfig Then
+            tempConfig.FTP_PW = PWD.Password
+        Else
+            DStore.Config.FTP_PW = PWD.Password
+        End If
     End Sub
 
     Private Sub btnCheckDatabase_Click(sender As Object, e As RoutedEventArgs)

@@ -197,8 +197,15 @@ Namespace EmpAdminHelper
         Private Sub mnuShow_Click(sender As Object, e As RoutedEventArgs)
             Try
                 If dtgDaten.SelectedItem IsNot Nothing Then
-                    Dim tmpItemColW As New wInventar_Show With {
-                        .Inventar_Col = CType(dtgDaten.SelectedItem, clsBackpack_Backup).Inventar_Col.CopyInto()
+                    ' The inventory view (ctrlInventar_Show) is a control; a plain window shows it.
+                    Dim tmpItemColW As New Window With {
+                        .Title = "Inventar",
+                        .Width = 700, .Height = 500,
+                        .Owner = Window.GetWindow(Me),
+                        .WindowStartupLocation = WindowStartupLocation.CenterOwner,
+                        .Content = New ctrlInventar_Show With {
+                            .Inventar_Col = CType(dtgDaten.SelectedItem, clsBackpack_Backup).Inventar_Col.CopyInto()
+                        }
                     }
                     tmpItemColW.ShowDialog()
 
