@@ -1,7 +1,6 @@
 Imports System.Windows
 Imports System.Windows.Controls
 Imports EmpAdminHelper
-Imports EmpAdminHelper.Log
 
 Namespace A
 Partial Public Class CB
@@ -159,10 +158,10 @@ Partial Public Class CB
         If MsgBox(GB.I(49721) & Environment.NewLine & GB.I(49814), MsgBoxStyle.YesNo) = MsgBoxResult.No Then
             Exit Sub
         End If
-        Dim newForm As New NN
+        Dim newForm As New NewName
         With newForm
-            .P = P
-            .I = I
+            .player = P
+            .[Single] = I
             ' Owner keeps the new window above this one and closes it together with this one.
             .Owner = Me
             .Show()
@@ -182,7 +181,7 @@ Partial Public Class CB
         Try
             If dtgPlayer.SelectedItem IsNot Nothing Then
                 Dim newForm As New TH
-                newForm.I = DirectCast(dtgPlayer.SelectedItem, clsPlayer).ID
+                newForm.Initial_Player_ID = DirectCast(dtgPlayer.SelectedItem, clsPlayer).ID
                 newForm.Owner = Me
                 newForm.Show()
             End If
@@ -195,9 +194,8 @@ Partial Public Class CB
         Try
             If dtgPlayer.SelectedItem Is Nothing Then Exit Sub
             Dim newForm As New SL()
-            newForm.P = Me
             newForm.Owner = Me
-            newForm.I = DirectCast(dtgPlayer.SelectedItem, clsPlayer)
+            newForm.Player = DirectCast(dtgPlayer.SelectedItem, clsPlayer)
             newForm.Show()
         Catch ex As Exception
 
@@ -239,7 +237,7 @@ Partial Public Class CB
 
                 End If
                 NewFrom = New CH
-                NewFrom.P = Center
+                NewFrom.Player = Center
                 NewFrom.Owner = Me
                 Dim b = NewFrom.ShowDialog
                 ' From here the list is walked again in full. Center is filled from the row only
@@ -494,7 +492,7 @@ Partial Public Class CB
             End If
 
             Dim newForm As New WN()
-            newForm.P = DirectCast(dtgPlayfield.SelectedItem, clsOnlinePlayer).Playfield
+            newForm.PFName = DirectCast(dtgPlayfield.SelectedItem, clsOnlinePlayer).Playfield
             newForm.Owner = Me
             newForm.Show()
 

@@ -14,17 +14,6 @@ Partial Public Class CB
     Private _Faction_Member_is_Online As Boolean
     Private _Faction_Selected As Long
 
-    Friend WithEvents MainWindowDataContext As clsMainWindowDataContext
-    Friend WithEvents labOverlayNoListUpdates As Label
-    Friend WithEvents mnuEditInventP As MenuItem
-    Friend WithEvents mnuChangePlayerInGame As MenuItem
-    Friend WithEvents btnBuildings As Button
-    Friend WithEvents btnPlayfields As Button
-    Friend WithEvents dtgPlayer As DataGrid
-    Friend WithEvents dtgPlayfield As DataGrid
-    Friend WithEvents chbTurnOffUpdate As CheckBox
-    Friend WithEvents cmbAdminProfile As ComboBox
-    Friend WithEvents ctTelnet As TelnetControl
 
 #End Region
 
@@ -60,7 +49,7 @@ Partial Public Class CB
                                 Dim faction As eFactionChange = GUI_EditValue(Me, eEditValue.Factionchange, "Changefaction", "Pleasetranfertherightfaction", Nr_out)
                                 If Nr_out = True Then Exit Sub
 
-                                Dim FacID As Long = wdFactionsEditor.Select_Faction()
+                                Dim FacID As Long = FactionSelect.SelectFaction()
                                 If FacID <= 0 Then Exit Sub
                                 'Change Faction
                                 Dim FactionAbrev = Faction_DataAccess.GetEntity_s(FacID).Abreviation
@@ -173,10 +162,10 @@ Partial Public Class CB
                 If Sys.DStore.Config.Direct_Connect Then
                     If thisplayer.Online Then
 
-                        Dim WD_Rep As New wdSetPlayerFactionRep
+                        Dim WD_Rep As New PD
                         ' The player must be assigned before ShowDialog, because the dialog blocks
                         ' until it closes.
-                        WD_Rep.thisplayer = thisplayer
+                        WD_Rep.P = thisplayer
                         WD_Rep.ShowDialog()
 
                     Else
@@ -267,7 +256,7 @@ Partial Public Class CB
         Sys.ListUpdatesEnabled = False
         dtgPlayer.ItemsSource = Nothing
         dtgPlayfield.ItemsSource = Nothing
-        ctTelnet.Stop_LogTimer()
+        ctTelnet.ZeigeChat_Private()
 
         labOverlayNoListUpdates.Visibility = Visibility.Visible
         ' The label comes before the player grid's ContentControl in the XAML, so without a raised
@@ -285,7 +274,7 @@ Partial Public Class CB
 
         PlayerListUpdate_Async()
         PlayfieldsListUpdate_Async()
-        ctTelnet.Start_LogTimer()
+        ctTelnet.ZeigeChat_Server()
 
 
         labOverlayNoListUpdates.Visibility = Visibility.Hidden
@@ -301,7 +290,7 @@ Partial Public Class CB
         Try
 
             ' Owned windows are minimized and closed together with this window.
-            Dim wd As New wdLogAnzeigen With {.Owner = Me}
+            Dim wd As New PlayfieldLogWindow With {.Owner = Me}
             wd.Show()
 
         Catch ex As Exception
@@ -322,7 +311,7 @@ Partial Public Class CB
     Private Sub btnShowStructLogs_Click(sender As Object, e As RoutedEventArgs)
         Try
 
-            Dim wd As New wdStructLogAnzeigen With {.Owner = Me}
+            Dim wd As New EN With {.Owner = Me}
             wd.Show()
 
         Catch ex As Exception
@@ -333,7 +322,7 @@ Partial Public Class CB
     Private Sub btnEntity_Coordinates_Log_Click(sender As Object, e As RoutedEventArgs)
         Try
 
-            Dim wd As New wdEntityCordLogAnzeigen With {.Owner = Me}
+            Dim wd As New CN With {.Owner = Me}
             wd.Show()
 
         Catch ex As Exception
@@ -345,7 +334,7 @@ Partial Public Class CB
     Private Sub btnAchievements_Click(sender As Object, e As RoutedEventArgs)
         Try
 
-            Dim wd As New wdAchievements_Auswahl With {.Owner = Me}
+            Dim wd As New ZE With {.Owner = Me}
             wd.Show()
 
         Catch ex As Exception
@@ -357,7 +346,7 @@ Partial Public Class CB
     Private Sub btnPlayerAchievements_Click(sender As Object, e As RoutedEventArgs)
         Try
 
-            Dim wd As New wdPlayerAchievements_Auswahl With {.Owner = Me}
+            Dim wd As New YE With {.Owner = Me}
             wd.Show()
 
         Catch ex As Exception
@@ -368,14 +357,14 @@ Partial Public Class CB
 
 
     Private Sub BtnFactions_OnClick(sender As Object, e As RoutedEventArgs)
-        Dim wd As New wdFactionsEditor With {.IsDesigner = True}
+        Dim wd As New FactionSelect With {.[Single] = True}
         wd.Owner = Me
         wd.Show()
     End Sub
 
     Private Sub btnItemConverter_Click(sender As Object, e As RoutedEventArgs)
         Try
-            Dim wd As New wdItemConverter
+            Dim wd As New DataMigrationWindow
             wd.Owner = Me
             wd.Show()
 
@@ -386,14 +375,14 @@ Partial Public Class CB
     End Sub
 
     Private Sub btnOrigin_Click(sender As Object, e As RoutedEventArgs)
-        Dim wd As New wdOrigin_Mode
+        Dim wd As New JE
         wd.Owner = Me
         wd.Show()
     End Sub
 
     Private Sub btnIntegrityCheck_Click(sender As Object, e As RoutedEventArgs)
         ' No Owner is set, so this window stays independent of the main window.
-        Dim ui = New Win_IntegrityCheck
+        Dim ui = New OE
         ui.Show()
     End Sub
 
@@ -412,7 +401,7 @@ Partial Public Class CB
     Private Sub btnPlayerFamShareStats_Click(sender As Object, e As RoutedEventArgs)
         Try
 
-            Dim wd As New wdFamShare_Stats With {.Owner = Me}
+            Dim wd As New WL With {.Owner = Me}
             wd.Show()
 
         Catch ex As Exception
@@ -424,7 +413,7 @@ Partial Public Class CB
         Try
 
 
-            Dim wd As New wdSuspicious_Accounts With {.Owner = Me}
+            Dim wd As New VL With {.Owner = Me}
             wd.Show()
         Catch ex As Exception
 
@@ -435,7 +424,7 @@ Partial Public Class CB
     Private Sub btnPlayerExploitCheck_Click(sender As Object, e As RoutedEventArgs)
         Try
 
-            Dim wd As New wdExploit_Detection With {.Owner = Me}
+            Dim wd As New PL With {.Owner = Me}
             wd.Show()
         Catch ex As Exception
 
@@ -443,13 +432,13 @@ Partial Public Class CB
     End Sub
 
     Private Sub BtnStructureLimit_Warning_OnClick(sender As Object, e As RoutedEventArgs)
-        Dim wd As New wdStructureLimitWarnings With {.Owner = Me}
+        Dim wd As New HistoryNeutral With {.Owner = Me}
         wd.Show()
     End Sub
 
     Private Sub BtnOfflineJobs_OnClick(sender As Object, e As RoutedEventArgs)
         Try
-            Dim wd As New wdOffline_Jobs
+            Dim wd As New PH
             wd.Owner = Me
             wd.Show()
 
@@ -636,7 +625,7 @@ Partial Public Class CB
     Private Sub btnItemEingabe_Click(sender As Object, e As RoutedEventArgs)
 
 
-        Dim wd As New wdItemlisteEingabe(True)
+        Dim wd As New wdItem_Edit(True)
         wd.Owner = Me
         wd.Show()
     End Sub
@@ -677,7 +666,7 @@ Partial Public Class CB
     Private Sub btnEvents_Click(sender As Object, e As RoutedEventArgs)
         Try
 
-            Dim wd As New wdEventeditor With {.Owner = Me}
+            Dim wd As New WE With {.Owner = Me}
             wd.Show()
 
         Catch ex As Exception
@@ -691,7 +680,7 @@ Partial Public Class CB
 
     Private Sub btnEinstellungen_Click(sender As Object, e As RoutedEventArgs)
         Try
-            Dim wd As New Win_Eah_Settings With {.Owner = Me}
+            Dim wd As New ZL With {.Owner = Me}
             With wd
                 .ShowDialog()
             End With
@@ -712,7 +701,7 @@ Partial Public Class CB
             Exit Sub
         End If
 
-        With New Win_Eah_Settings With {.Owner = Me, .IsDirectEdit = True}
+        With New ZL With {.Owner = Me, .IsServerConfig = True}
             .ShowDialog()
         End With
 
@@ -733,12 +722,12 @@ Partial Public Class CB
 
     Private Sub btnDedicatedConfig_Click(sender As Object, e As RoutedEventArgs)
 
-        Dim Work As Boolean = Config_DedicatedServerPath_File()
+        Dim Work As Boolean = ReloadSetDedicated()
 
     End Sub
     Private Sub btnGameOptionsConfig_Click(sender As Object, e As RoutedEventArgs)
 
-        Config_GameOptions()
+        ReloadGameOptions()
 
     End Sub
 
@@ -750,7 +739,7 @@ Partial Public Class CB
             End If
         End If
 
-        With New wdCrossServerEAH With {.Owner = Me}
+        With New YD With {.Owner = Me}
             .ShowDialog()
         End With
 
@@ -758,7 +747,7 @@ Partial Public Class CB
 
     Private Sub btnAdminProfile_Click(sender As Object, e As RoutedEventArgs)
         Try
-            Dim ui = New NewAdminProfile() With {.Owner = Me}
+            Dim ui = New NE() With {.Owner = Me}
             ui.ShowDialog()
             ' This replaces the XAML binding to AdminProfile_Col with the collection from DStore.
             cmbAdminProfile.ItemsSource = Sys.DStore.AdminProfile_Col
@@ -779,7 +768,7 @@ Partial Public Class CB
             End If
         End If
 
-        Dim wd As New wdChatBot With {.Owner = Me}
+        Dim wd As New wdDiscordHelper_TMD With {.Owner = Me}
         wd.ShowDialog()
 
     End Sub
@@ -793,7 +782,7 @@ Partial Public Class CB
                 Exit Sub
             End If
 
-            With New Win_Sector_Manipulation With {.Owner = Me}
+            With New YN With {.Owner = Me}
                 .Show()
             End With
 
@@ -807,7 +796,7 @@ Partial Public Class CB
 
 
     Private Sub BtnChatBotLog_OnClick(sender As Object, e As RoutedEventArgs)
-        Dim ns = New wdChatBotLog With {.Owner = Me}
+        Dim ns = New AH With {.Owner = Me}
         ns.Show()
     End Sub
 

@@ -40,14 +40,14 @@ Partial Public Class CB
     End Sub
 
     Private Sub btnStructureActivity_Click(sender As Object, e As RoutedEventArgs)
-        Dim _win As New GL With {
+        Dim _win As New StructureActivityWindow With {
             .Owner = Me
         }
         _win.Show()
     End Sub
 
     Private Sub btnPlayerLog_Click(sender As Object, e As RoutedEventArgs)
-        Dim _win As New EL With {
+        Dim _win As New PlayerLogWindow With {
             .Owner = Me
         }
         _win.Show()
@@ -72,7 +72,7 @@ Partial Public Class CB
         ' so the restart below always runs.
         Global_Timer.Stop_Global()
         Try
-            Dim _win As New LH With {
+            Dim _win As New TimeTableWindow With {
                 .Owner = Me
             }
             Dim _erg = _win.ShowDialog()
@@ -84,9 +84,9 @@ Partial Public Class CB
 
     Private Sub btnTimetableMaster_Click(sender As Object, e As RoutedEventArgs)
         Try
-            Dim _win As New LH With {
+            Dim _win As New TimeTableWindow With {
                 .Owner = Me,
-                .IsMaster = True
+                .blnTempShow = True
             }
             Dim _erg = _win.ShowDialog()
         Catch ex As Exception
@@ -126,7 +126,7 @@ Partial Public Class CB
     End Sub
 
     Private Sub BtnShowStatistics_OnClick(sender As Object, e As RoutedEventArgs)
-        Dim _win As New EH With {
+        Dim _win As New wdEchtzeitHistory_TMD With {
             .Owner = Me
         }
         _win.Show()
@@ -147,8 +147,8 @@ Partial Public Class CB
     End Sub
 
     Private Sub BtnBuildings_OnClick(sender As Object, e As RoutedEventArgs)
-        Dim _win As New GH With {
-            .MainWindow = Me,
+        Dim _win As New StructureOverview With {
+            .Source = Me,
             .Owner = Me
         }
         _win.Show()
@@ -171,8 +171,8 @@ Partial Public Class CB
     End Sub
 
     Private Sub BtnIntruderLog_OnClick(sender As Object, e As RoutedEventArgs)
-        Dim _win As New SN With {
-            .MainWindow = Me,
+        Dim _win As New Intruder_Log_Viewer With {
+            .Col = Me,
             .Owner = Me
         }
         _win.Show()
@@ -186,7 +186,7 @@ Partial Public Class CB
     End Sub
 
     Private Sub BtnAutoMiner_OnClick(sender As Object, e As RoutedEventArgs)
-        Dim _win As New JN With {
+        Dim _win As New Autominer_Edit With {
             .Owner = Me
         }
         _win.Show()
@@ -218,7 +218,7 @@ Partial Public Class CB
     End Sub
 
     Private Sub BtnCleanupShips_OnClick(sender As Object, e As RoutedEventArgs)
-        Dim _win As New ZN With {
+        Dim _win As New CleanUp With {
             .Owner = Me
         }
         _win.Show()
@@ -268,7 +268,7 @@ Partial Public Class CB
         ' Invoke is synchronous, so the player import finishes before the online players load, and
         ' both run on the UI thread even when called from a worker.
         Application.Current.Dispatcher.Invoke(AddressOf ImportPlayerContent)
-        Application.Current.Dispatcher.Invoke(AddressOf LoadOnlinePlayer_Dispatcher)
+        Application.Current.Dispatcher.Invoke(AddressOf LoadOnlinePlayer)
     End Sub
 
 #Region "Event Handler"
@@ -322,8 +322,8 @@ Partial Public Class CB
     Public Sub UpdatePlayfieldList() Handles Global_Timer.UpdatePlayfieldList
         ' Both updates run synchronously on the application dispatcher, playfield list first, then
         ' the in-game player control.
-        Sys.AppDispatcher.Invoke(AddressOf Update_Playfieldlist_Dispatcher, DispatcherPriority.Render)
-        Sys.AppDispatcher.Invoke(AddressOf Update_Player_in_Game_Control_Dispatcher, DispatcherPriority.Render)
+        Sys.AppDispatcher.Invoke(AddressOf Update_Playfieldlist, DispatcherPriority.Render)
+        Sys.AppDispatcher.Invoke(AddressOf ctTelnet.Control_Player_in_Game, DispatcherPriority.Render)
     End Sub
 
     Public Sub Update_Playfieldlist()
@@ -409,7 +409,7 @@ Partial Public Class CB
                 Exit Function
             End If
 
-            Dim _win As New wdEditDedicated
+            Dim _win As New YL
             Dim _Msg As String = ""
 
             ' If the reload fails, the function returns False and skips the Init below.
@@ -418,18 +418,18 @@ Partial Public Class CB
                 Exit Function
             End If
 
-            _win.DedicatedYaml = Sys.DStore.Dedicated_Config
+            _win.P = Sys.DStore.Dedicated_Config
             _win.Owner = Me
             If _win.ShowDialog() Then
                 Try
-                    Sys.DStore.Dedicated_Config = _win.DedicatedYaml
+                    Sys.DStore.Dedicated_Config = _win.P
 
                     'Backup AutoSave-Dedi
                     Dim _i = Sys.Copy_File(Sys.Pfad_GameDat, Sys.Pfad_GameDat, Sys.DStore.Config.Dedicated, True, "")
 
                     ' The copy above runs before this overwrites the file, so the previous version
                     ' is kept.
-                    Dim _bl = DedicatedYamlData.Serialize(Sys.Pfad_GameDat & Sys.DStore.Config.Dedicated, _win.DedicatedYaml.ToDedicatedConfig)
+                    Dim _bl = DedicatedYamlData.Serialize(Sys.Pfad_GameDat & Sys.DStore.Config.Dedicated, _win.P.ToDedicatedConfig)
                     Sys.FTransfer.Upload_DedicatedYaml(True)
 
                     ' A running game is not restarted; the new values apply at its next start.
@@ -458,7 +458,7 @@ Partial Public Class CB
         Try
 
 
-            Dim _win As New wdEditGameOptions
+            Dim _win As New HE
             Dim _Msg As String = ""
 
             If Not Sys.DStore.Reload_GameOptions(_Msg) Then
@@ -617,7 +617,7 @@ Partial Public Class CB
         End If
     End Sub
 
-    Public Function Automation_Task() As Threading.Tasks.Task
+    Public Function Automation_Task() As System.Threading.Tasks.Task
         Log.Log("reload all beginn")
 
         ' Both the wait cursor and the disabled grid are undone at the end of Automation_Execute.

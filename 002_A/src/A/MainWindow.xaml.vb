@@ -26,7 +26,7 @@ Partial Public Class CB
 
         Dim Another_Tool_Instance_Is_Running_Flag As Boolean = False
 
-        Log(GB.I(43938))
+        Log.Log(GB.I(43938))
 
         ' On failure the window closes with F still False, so OnClosing skips the cleanup.
         If Sys.Init_Tool(Another_Tool_Instance_Is_Running_Flag, AddressOf TF) = False Then
@@ -35,17 +35,17 @@ Partial Public Class CB
 
         Me.Title = GB.I(44017)
 
-        ctTelnet.EI()
+        ctTelnet.Init()
 
         If Not Another_Tool_Instance_Is_Running_Flag Then
             'Bereinigung für alte Backupdateien
             If Directory.Exists(Sys.Pfad_Player) Then
                 'Spielverz. vorhanden
                 If Directory.Exists(Sys.DStore.Config.Save_Game_Path & GB.I(44056)) Then
-                    Log(GB.I(44073))
+                    Log.Log(GB.I(44073))
                     Player_Cleanup()
                     If Sys.DStore.Config.Is_Master_Tool Then
-                        Log(GB.I(44124))
+                        Log.Log(GB.I(44124))
                         ' Passes a time one day before now.
                         LoadPlayers_Binary("", True, True, Now.AddDays(-1))
 
@@ -95,15 +95,15 @@ Partial Public Class CB
         Me.Title &= GB.I(9741) & Sys.DStore.Config.Server_Name & GB.I(10979)
 
 
-        Log(GB.I(44260))
+        Log.Log(GB.I(44260))
         ' Fehlerfeld initialisieren
         FF()
 
-        Log(GB.I(44299))
+        Log.Log(GB.I(44299))
         ' Not awaited either, so Telnet startup overlaps the rest of the load.
-        Dim TTelnet As Task = ctTelnet.LI()
+        Dim TTelnet As Task = ctTelnet.Connect_Wait()
 
-        Log(GB.I(44322))
+        Log.Log(GB.I(44322))
 
         'Fensterposition vom letzten mal wieder herstellen
         Sys.DStore.WindowSize_Col.Load(Me, GB.I(44355))
@@ -117,7 +117,7 @@ Partial Public Class CB
         End If
 
 
-        Log(GB.I(44394))
+        Log.Log(GB.I(44394))
         ' Set last, so closing only cleans up after the whole load has finished.
         F = True
 
@@ -130,13 +130,13 @@ Partial Public Class CB
 
     Private Sub MainWindow_OnClosing(sender As Object, e As System.ComponentModel.CancelEventArgs)
         Sys.DStore.WindowSize_Col.Save(Me, GB.I(44355))
-        Log(GB.I(44465))
+        Log.Log(GB.I(44465))
 
         ' F is False if loading stopped early (Init_Tool failed) or cleanup already ran, so Telnet
         ' and Sys.DeInit run at most once. The window position above is saved in either case.
         If F = False Then
             'Bereits augeräumt
-            Log(GB.I(44484))
+            Log.Log(GB.I(44484))
             Exit Sub
         End If
 
@@ -151,7 +151,7 @@ Partial Public Class CB
             Me.labOverlay.Content = GB.I(44513)
             ' WC goes through the dispatcher at Render priority, so the overlay text set above can
             ' be drawn before the blocking shutdown steps below start.
-            Sys.AppDispatcher.Invoke(New Action(AddressOf WC), System.Windows.Threading.DispatcherPriority.Render)
+            Sys.AppDispatcher.Invoke(New Action(AddressOf Overlay_Refresh), System.Windows.Threading.DispatcherPriority.Render)
 
             Mouse.OverrideCursor = Cursors.Wait
         Catch ex As Exception
@@ -162,7 +162,7 @@ Partial Public Class CB
 
         Try
             If Not ctTelnet Is Nothing Then
-                ctTelnet.DI()
+                ctTelnet.Deinit()
             End If
 
         Catch ex As Exception
@@ -175,12 +175,14 @@ Partial Public Class CB
 
         ' Reset only after DeInit has returned.
         Mouse.OverrideCursor = Nothing
-        Log(GB.I(44688))
+        Log.Log(GB.I(44688))
 
     End Sub
 
     Private Sub Window_Closed(sender As Object, e As System.EventArgs)
-
+        ' The program ends with its main window, also when a window opened without owner (the integrity check)
+        ' is still open.
+        Application.Current.Shutdown()
     End Sub
 
 
@@ -495,7 +497,7 @@ Partial Public Class CB
         If MsgBox(GB.I(4037), MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.Yes Then
 
 
-            Dim DurationDlg As JH = New JH
+            Dim DurationDlg As New Window_Ban_Duration_Select
             DurationDlg.Owner = Me
             Dim x = DurationDlg.ShowDialog
             Dim Erfolg As Boolean
@@ -536,7 +538,7 @@ Partial Public Class CB
 
             If MsgBox(GB.I(44976) & Angabe, MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.Yes Then
 
-                Dim DurationDlg As JH = New JH
+                Dim DurationDlg As New Window_Ban_Duration_Select
                 DurationDlg.Owner = Me
                 Dim x = DurationDlg.ShowDialog
 
@@ -616,7 +618,7 @@ Partial Public Class CB
         If dtgPlayer.SelectedItem Is Nothing Then Exit Sub
 
         If MsgBox(GB.I(45296), MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.Yes Then
-            Dim DurationDlg As JH = New JH
+            Dim DurationDlg As New Window_Ban_Duration_Select
             DurationDlg.Owner = Me
             DurationDlg.ShowDialog()
 
@@ -676,7 +678,7 @@ Partial Public Class CB
             If dtgPlayer.SelectedItem Is Nothing Then Exit Sub
             Dim Win As New YE
             Win.Owner = Me
-            Win.V = CType(dtgPlayer.SelectedItem, clsPlayer)
+            Win.Player = CType(dtgPlayer.SelectedItem, clsPlayer)
             ' Opened without blocking, so the main window stays usable.
             Win.Show()
 
@@ -699,11 +701,11 @@ Partial Public Class CB
     End Sub
     Private Sub MnuEditOAM_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
         Try
-            Dim M As New JN
+            Dim M As New Autominer_Edit
             M.Owner = Me
             ' There is no selection check here. With nothing selected the cast throws, the
             ' exception is swallowed and the window is never shown.
-            M.V = CType(dtgPlayer.SelectedItem, clsPlayer).ID
+            M.ShowOnlyPlayer = CType(dtgPlayer.SelectedItem, clsPlayer).ID
             M.Show()
         Catch : End Try
 

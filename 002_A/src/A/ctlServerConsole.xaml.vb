@@ -308,6 +308,20 @@ Public Class LE
         btnGetOnlinePlayers.IsEnabled = True
     End Sub
 
+    ''' <summary>
+    ''' Shows the players and playfields in the game again in the status line (online count; the playfield count
+    ''' from the server's list with Direct_Connect, else from the processes). The main window calls it after a
+    ''' reload of all data and with each playfield-list update of the timer, on the window's thread.
+    ''' </summary>
+    Public Sub Control_Player_in_Game()
+        OnSetOnlineCount()
+        If Sys.DStore.Config.Direct_Connect Then
+            OnSetOnlinePlayfieldCount()
+        Else
+            UpdatePlayfieldLabel()
+        End If
+    End Sub
+
     Private Sub OnTelnetRecieve_Data(Data As String) Handles Telnet_Con.Recieve_Data
         If Ergebnis_Extraction IsNot Nothing Then Ergebnis_Extraction.SetErgebnis(Data)
     End Sub

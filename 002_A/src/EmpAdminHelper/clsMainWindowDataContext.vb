@@ -4,7 +4,8 @@ Namespace EmpAdminHelper
 ''' <summary>
 ''' What the main window and the server console show about the chat: to whom the console's chat line goes. With
 ''' ChatToPlayer_EntityID 0 it goes to all; a ChatToFaction other than "" sends it to that faction;
-''' ChatToPlayer_Name is the name shown for the target.
+''' ChatToPlayer_Name is the name shown for the target. For the main window also the lists its grids and its profile box
+''' show, and whether the files go over FTP.
 ''' </summary>
 Public Class clsMainWindowDataContext
     Implements INotifyPropertyChanged
@@ -45,6 +46,41 @@ Public Class clsMainWindowDataContext
             m_ChatToFaction = value
             OnPropertyChanged(NameOf(ChatToFaction))
         End Set
+    End Property
+
+    ''' <summary>The players the main window's player grid shows (until the tool has started: none).</summary>
+    Public ReadOnly Property Player_Col As clsPlayer_Col
+        Get
+            If Sys.Sys.DStore Is Nothing Then Return Nothing
+            Return Sys.Sys.DStore.Player_Col
+        End Get
+    End Property
+
+    ''' <summary>The online players the playfield grid shows, sorted by playfield.</summary>
+    Public ReadOnly Property Playfield_Col As List(Of clsOnlinePlayer)
+        Get
+            If Sys.Sys.DStore Is Nothing Then Return Nothing
+            Return Sys.Sys.DStore.OnlinePlayer_Col.GetSortFilter_Playfield()
+        End Get
+    End Property
+
+    ''' <summary>The admin profiles of the profile box.</summary>
+    Public ReadOnly Property AdminProfile_Col As clsAdminProfile_Col
+        Get
+            If Sys.Sys.DStore Is Nothing Then Return Nothing
+            Return Sys.Sys.DStore.AdminProfile_Col
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' True while the files go over FTP (Config.FTP_Active): the buttons that then refuse to act (restart the
+    ''' server) are shown red.
+    ''' </summary>
+    Public ReadOnly Property FTP_Listener_Running As Boolean
+        Get
+            If Sys.Sys.DStore Is Nothing Then Return False
+            Return Sys.Sys.DStore.Config.FTP_Active
+        End Get
     End Property
 
     ''' <summary>Tells every binding to read its value again (after the settings or the data changed).</summary>
