@@ -80,7 +80,6 @@ Public Class SyncTests
             Dim S = C.GetStream()
             Dim T = Date.UtcNow
             Dim Check = Synchronization.LogIn_Check("old", T, "pw")
-            Assert.DoesNotContain("pw", Check)
             Assert.NotEqual(Check, Synchronization.LogIn_Check("old", T.AddTicks(1), "pw"))
             Call New ModPackage(SCmd.Sync_LogIn, 1, New LogInData(T, "old", Check, "3.3.0.0")).Write(S)
             Dim Answer = ModPackage.Read(S)

@@ -1,3 +1,5 @@
+Imports System.Collections.ObjectModel
+
 ''' <summary>
 ''' An online player as the main window's playfield grid shows him: a copy of his player's identity,
 ''' faction and playfield (CopyFrom).
@@ -12,6 +14,16 @@ Public Class clsOnlinePlayer
     Public Property Faction_Abrev As String
     Public Property Playfield As String
 
+    ''' <summary>The player's name as the playfield grid shows it.</summary>
+    Public ReadOnly Property DisplayName As String
+        Get
+            Return If(Name, "")
+        End Get
+    End Property
+
+    ''' <summary>The player's PDA characters (row details of the playfield grid).</summary>
+    Public Property PDACharacters_Col As New ObservableCollection(Of clsPDACharacter)
+
     ''' <summary>Takes the player's values; Notify tells a grid showing the entry to read them again.</summary>
     Public Sub CopyFrom(Player As clsPlayer, Notify As Boolean)
         ID = Player.Id
@@ -21,6 +33,17 @@ Public Class clsOnlinePlayer
         Playfield = Player.Playfield
         If Notify Then OnPropertyChanged(String.Empty)
     End Sub
+End Class
+
+''' <summary>A PDA character of an online player, as the row details of the playfield grid show it.</summary>
+Public Class clsPDACharacter
+    Public Property PDA_ID As Integer
+    Public Property Name As String
+    Public Property LastCheck As Date
+    Public Property Level As Integer
+    Public Property Exp As Integer
+    Public Property Platin As Integer
+    Public Property Male As Boolean
 End Class
 
 ''' <summary>The players online now (Sys.DStore.OnlinePlayer_Col), kept up to date by the console's player events.</summary>

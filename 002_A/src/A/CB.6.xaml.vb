@@ -113,6 +113,59 @@ Partial Public Class CB
 
 #End Region
 
+#Region "Row details"
+
+    ''' <summary>The PDA character last selected in the row details of the playfield grid (Remove PDA takes it out).</summary>
+    Private _SelectedPDACharacter As clsPDACharacter
+
+    ''' <summary>"Empty" in a player's row details: his produce list is cleared and he is stored.</summary>
+    Private Sub Btn_EmptyProduceItemList_Click(sender As Object, e As RoutedEventArgs)
+        Try
+            Dim Spieler As clsPlayer = TryCast(CType(sender, FrameworkElement).DataContext, clsPlayer)
+            If Spieler Is Nothing Then Exit Sub
+            Spieler.ProduceItemList = New List(Of String)
+            Sys.ExChangePlayer(Spieler)
+        Catch ex As Exception
+            Log.Log_Exception(ex, "Btn_EmptyProduceItemList_Click", "")
+        End Try
+    End Sub
+
+    ''' <summary>A PDA character was selected in an online player's row details.</summary>
+    Private Sub dtg_Player_PDACharacters_SelectionChanged(sender As Object, e As SelectionChangedEventArgs)
+        _SelectedPDACharacter = TryCast(CType(sender, DataGrid).SelectedItem, clsPDACharacter)
+    End Sub
+
+    ''' <summary>The online player whose row details hold the PDA grid the menu was opened on.</summary>
+    Private Function PDA_MenuPlayer(sender As Object) As clsOnlinePlayer
+        Dim Menu As ContextMenu = TryCast(CType(sender, MenuItem).Parent, ContextMenu)
+        If Menu Is Nothing OrElse Menu.PlacementTarget Is Nothing Then Return Nothing
+        Return TryCast(CType(Menu.PlacementTarget, FrameworkElement).DataContext, clsOnlinePlayer)
+    End Function
+
+    ''' <summary>"Add PDA": a new PDA character is added to the row's online player.</summary>
+    Private Sub mnuEditPDAs_Add_Click(sender As Object, e As RoutedEventArgs)
+        Try
+            Dim Spieler As clsOnlinePlayer = PDA_MenuPlayer(sender)
+            If Spieler Is Nothing Then Exit Sub
+            Spieler.PDACharacters_Col.Add(New clsPDACharacter)
+        Catch ex As Exception
+            Log.Log_Exception(ex, "mnuEditPDAs_Add_Click", "")
+        End Try
+    End Sub
+
+    ''' <summary>"Remove PDA": the selected PDA character is removed from the row's online player.</summary>
+    Private Sub mnuEditPDAs_Remove_Click(sender As Object, e As RoutedEventArgs)
+        Try
+            Dim Spieler As clsOnlinePlayer = PDA_MenuPlayer(sender)
+            If Spieler Is Nothing OrElse _SelectedPDACharacter Is Nothing Then Exit Sub
+            If Spieler.PDACharacters_Col.Remove(_SelectedPDACharacter) Then _SelectedPDACharacter = Nothing
+        Catch ex As Exception
+            Log.Log_Exception(ex, "mnuEditPDAs_Remove_Click", "")
+        End Try
+    End Sub
+
+#End Region
+
 #Region "Prompts"
 
     ''' <summary>
