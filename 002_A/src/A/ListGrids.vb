@@ -17,21 +17,11 @@ End Class
 
 ''' <summary>The faction-activity list (OD): a read-only grid of the rows its window gives it as DataContext.</summary>
 Public Class ZG
-    Inherits DataGrid
-
-    Public Sub New()
-        IsReadOnly = True
-        SetBinding(ItemsSourceProperty, New Binding())
-    End Sub
+    Inherits WG
 End Class
 
 ''' <summary>The structure-activity list (GL): a read-only grid of the rows its window gives it as DataContext.</summary>
 Public Class StructureActivityList
-    Inherits DataGrid
-
-    Public Sub New()
-        IsReadOnly = True
-        SetBinding(ItemsSourceProperty, New Binding())
-    End Sub
+    Inherits WG
 End Class
 End Namespace
