@@ -20,7 +20,7 @@ Public Class Autominer_Edit
 		' read-only so neither can write.
 		If Not LockHelper.CheckLock(LockTableName) OrElse Sys.DStore.Config.Is_Remote_Slave_Tool Then
 			dtgAutoMiner.IsReadOnly = True
-			dtgEdit.IsWriteAble = False
+			dtgEdit.C = False
 		End If
 
 		' The title is changed only when filtering by a player; otherwise the XAML title stays.
@@ -28,7 +28,7 @@ Public Class Autominer_Edit
 			Set_Title()
 		End If
 
-		Dim res = dtgEdit.Build()
+		Dim res = dtgEdit.H()
 	End Sub
 
 	Private Sub Set_Title(Optional Extra As String = "")
@@ -39,20 +39,20 @@ Public Class Autominer_Edit
 	End Sub
 
 #Region "Load / Save  / Refresh Data"
-	Private Sub Col_OnReload(ByRef Success As Boolean) Handles dtgEdit.OnReload
+	Private Sub Col_OnReload(ByRef Success As Boolean) Handles dtgEdit.K
 		If Sys.DStore.Config.Is_Remote_Slave_Tool Then
 			' In remote mode the grid is filled from Sys.tempAM after the fetch, and the local
 			' access object is never queried.
 			Dim res = CType(Sys.TMD_Server, SyncClientHandler).Get_Data(Sync.eDataExchange.Autominer, Nothing)
-			dtgEdit.Col = Sys.tempAM
+			dtgEdit.P = Sys.tempAM
 			Success = True
 			Exit Sub
 		End If
 		' ShowOnlyPlayer 0 means all entries.
 		If ShowOnlyPlayer <> 0 Then
-			dtgEdit.Col = acc.GetPlayer(ShowOnlyPlayer)
+			dtgEdit.P = acc.GetPlayer(ShowOnlyPlayer)
 		Else
-			dtgEdit.Col = acc.GetAll
+			dtgEdit.P = acc.GetAll
 		End If
 		Success = True
 	End Sub
@@ -60,14 +60,14 @@ Public Class Autominer_Edit
 
 	Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
 		Sys.DStore.WindowSize_Col.Save(Me, "")
-		dtgEdit.Save()
+		dtgEdit.N()
 		Close()
 	End Sub
 
 	Private Sub Window_Closed(sender As Object, e As EventArgs)
-		dtgEdit.Cleanup()
+		dtgEdit.L()
 
-		' Setting a WithEvents field to Nothing detaches its OnReload handler.
+		' Setting a WithEvents field to Nothing detaches its K handler.
 		dtgEdit = Nothing
 	End Sub
 
@@ -76,7 +76,7 @@ Public Class Autominer_Edit
 
 		Dim res = acc.RemoveAll()
 
-		Dim t = dtgEdit.Build
+		Dim t = dtgEdit.H
 	End Sub
 
 	Private Sub btnCheckNames_Click(sender As Object, e As RoutedEventArgs)
@@ -101,7 +101,7 @@ Public Class Autominer_Edit
 		' data.
 		acc.SaveChanges()
 
-		dtgEdit.Build()
+		dtgEdit.H()
 	End Sub
 End Class
 End Namespace

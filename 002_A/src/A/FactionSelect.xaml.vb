@@ -38,9 +38,9 @@ Public Class FactionSelect
         ' round: CheckLock is True when this window took the lock).
         If LockHelper.LockHelper.CheckLock(LockTableName) = False OrElse DStore.Config.Is_Remote_Slave_Tool Then
             dtgFaction.IsReadOnly = True
-            dtgEdit.CanEdit = False
+            dtgEdit.C = False
         End If
-        Dim r = dtgEdit.Load
+        Dim r = dtgEdit.H
         cntPlayer.Fenster = Me
         cntPlayer.FullColumnVisible = Visibility.Hidden
     End Sub
@@ -59,7 +59,7 @@ Public Class FactionSelect
             End If
         Catch ex As Exception
         End Try
-        dtgEdit.SaveChanges()
+        dtgEdit.N()
         ' WPF only allows DialogResult on a window opened with ShowDialog, so Single mode has to
         ' close the window instead.
         If [Single] = True Then

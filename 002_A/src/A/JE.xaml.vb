@@ -25,15 +25,15 @@ Public Class JE
 
             If LockHelper.LockHelper.CheckLock(LockTableName) = False Then
                 dtgDaten.IsReadOnly = True
-                dtgEdit.CanEdit = False
+                dtgEdit.C = False
             End If
 
-            dtgEdit.Refresh_dtg()
+            dtgEdit.H()
         End With
     End Sub
 
     Private Sub Window_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
-        dtgEdit.Unlock_Base()
+        dtgEdit.L()
         dtgEdit = Nothing
     End Sub
 
@@ -41,7 +41,7 @@ Public Class JE
 
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
         DStore.WindowSize_Col.Save(Me, "")
-        dtgEdit.Update_Data()
+        dtgEdit.N()
 
         Me.Close()
     End Sub

@@ -25,18 +25,18 @@ Public Class PH
 
         If LockHelper.CheckLock(LockTableName) = False OrElse Sys.DStore.Config.Is_Remote_Slave_Tool = True Then
             dtgDaten.IsReadOnly = True
-            dtgEdit.AllowEdit = False
+            dtgEdit.C = False
         End If
 
-        Dim x = dtgEdit.LoadData
+        Dim x = dtgEdit.H
     End Sub
 
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
         Sys.DStore.WindowSize_Col.Save(Me)
 
         If Me.Offline_Job_DataAccess IsNot Nothing Then
-            If dtgEdit.AllowEdit = True Then
-                For Each i As clsOffline_Job In dtgEdit.ItemsSource
+            If dtgEdit.C = True Then
+                For Each i As clsOffline_Job In dtgEdit.P
                     If i.Entity_Name = "" Then
                         ' An ID above Integer.MaxValue is looked up as a player Steam ID, e.g.
                         ' 2147483648. A smaller ID is looked up as a structure first, then as a
@@ -62,7 +62,7 @@ Public Class PH
                 Next
 
                 ' The names filled in above are saved together with the grid edits.
-                dtgEdit.SaveAllData()
+                dtgEdit.N()
             End If
         End If
 
@@ -72,14 +72,14 @@ Public Class PH
     Private Sub Window_Closed(sender As Object, e As EventArgs)
         ' Undoes the flag set in Window_Loaded.
         Sys.Timers.CanStartOfflineJobs = True
-        dtgEdit.UnLockTable()
+        dtgEdit.L()
         dtgEdit = Nothing
     End Sub
 
     Private Sub mnuRemoveFromlist_Click(sender As Object, e As RoutedEventArgs)
         Try
             If Me.Offline_Job_DataAccess IsNot Nothing Then
-                If dtgEdit.AllowEdit = True Then
+                If dtgEdit.C = True Then
                     If dtgDaten.SelectedItems IsNot Nothing Then
                         If MsgBox("Wollen Sie die gewählten Aufträge löschen?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                             For i = 0 To dtgDaten.SelectedItems.Count - 1
@@ -91,7 +91,7 @@ Public Class PH
                             ' call. The reload then shows the remaining rows.
                             Me.Offline_Job_DataAccess.SaveChanges()
 
-                            Dim x = dtgEdit.LoadData
+                            Dim x = dtgEdit.H
                         End If
                     End If
                 End If

@@ -27,7 +27,7 @@ Public Class VD
       Me.M_Dao = New Event_Position_DataAccess()
       Me.dtgEdit_Positions = New WK(Me, Me.M_Dao, LockTableName, Me.dtgEvents_Positions, Me.txtOverlay)
 
-      Dim T As System.Threading.Tasks.Task = Me.dtgEdit_Positions.Add()
+      Dim T As System.Threading.Tasks.Task = Me.dtgEdit_Positions.H()
     Else ' No event yet.
       Me.dtgEvents_Positions.IsEnabled = False
       Me.dtgEvents_Positions.IsReadOnly = True
@@ -39,8 +39,8 @@ Public Class VD
 
   Private Sub Window_Closed(sender As Object, e As EventArgs)
     If Not Me.dtgEdit_Positions Is Nothing Then
-      Me.dtgEdit_Positions.Undo()
-      Me.dtgEdit_Positions.Unlock()
+      Me.dtgEdit_Positions.N()
+      Me.dtgEdit_Positions.L()
       Me.dtgEdit_Positions = Nothing
     End If
   End Sub
@@ -49,20 +49,20 @@ Public Class VD
     DStore.WindowSize_Col.Save(Me)
 
     If Not Me.dtgEdit_Positions Is Nothing Then
-      Me.dtgEdit_Positions.Undo()
+      Me.dtgEdit_Positions.N()
     End If
     Me.DialogResult = True
   End Sub
 
   ' The dtgEvents_Positions will not yet have an object to work with as the event yet does not exist. 
-  Private Sub Preload_Target(ByRef Handled As Boolean) Handles dtgEdit_Positions.Preload
-    Me.dtgEdit_Positions.Target_Object = Me.M_Dao.Get_Event(Me.P.Key)
+  Private Sub Preload_Target(ByRef Handled As Boolean) Handles dtgEdit_Positions.K
+    Me.dtgEdit_Positions.P = Me.M_Dao.Get_Event(Me.P.Key)
     Handled = True
   End Sub
 
-  Private Sub PreSave_Targets() Handles dtgEdit_Positions.PreSave_Targets
-    If Not Me.dtgEdit_Positions.Target_Object Is Nothing Then
-      For Each Pos As clsEvent_Position In Me.dtgEdit_Positions.Target_Object
+  Private Sub PreSave_Targets() Handles dtgEdit_Positions.D
+    If Not Me.dtgEdit_Positions.P Is Nothing Then
+      For Each Pos As clsEvent_Position In Me.dtgEdit_Positions.P
         ' Positions added while editing still have Event_ID 0 and receive this event's key before
         ' saving.
         If Pos.Event_ID = 0 Then

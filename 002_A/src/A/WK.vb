@@ -8,9 +8,7 @@ Imports EmpAdminHelper
 Namespace A
 ''' <summary>
 ''' Loads records from DataAccess into a grid on a background task behind a wait label, and deletes
-''' selected rows through DataAccess. The windows also know it as DataGridEditor and clsDataGrid_Edit and
-''' call its members under several names (region "Other names"): each is one of H (load), N (save),
-''' L (release), C (editing allowed) or P (the rows), and each event one of K, E or D.
+''' selected rows through DataAccess. H loads, N saves, L releases; C allows editing and P holds the rows.
 ''' </summary>
 Public Class WK
     Public P As Object
@@ -34,18 +32,6 @@ Public Class WK
     Public Event E As SK
     Public Event D As RK
 
-    ' K under the names the windows handle it by: raised on the loading task before DataAccess is read; a
-    ' handler that fills P itself sets Handled.
-    Public Event LoadValues As OK
-    Public Event Preload As OK
-    Public Event OnReload As OK
-    Public Event LoadDataAsync As OK
-    ' E under other names: raised on the window's thread once loading ended, before the grid is bound.
-    Public Event DisplayValues As SK
-    Public Event dtgData_Get_Data_Finished As SK
-    ' D under other names: raised before P is saved.
-    Public Event SaveValues As RK
-    Public Event PreSave_Targets As RK
     ''' <summary>
     ''' Raised on the window's thread after the edit of a row was committed. A handler may add rows to P;
     ''' unless it sets Handled, the grid is bound again when P's row count changed.
@@ -74,8 +60,6 @@ Public Class WK
         End If
         If Not C Then Exit Sub
         RaiseEvent D()
-        RaiseEvent SaveValues()
-        RaiseEvent PreSave_Targets()
         DataAccess.Delete(P)
     End Sub
 
@@ -103,10 +87,6 @@ Public Class WK
             ' Raised on the background thread; a handler setting Handled skips loading and leaves
             ' P unchanged.
             RaiseEvent K(bHandleBefore)
-            RaiseEvent LoadValues(bHandleBefore)
-            RaiseEvent Preload(bHandleBefore)
-            RaiseEvent OnReload(bHandleBefore)
-            RaiseEvent LoadDataAsync(bHandleBefore)
             If bHandleBefore Then Exit Sub
             P = DataAccess.GetAll
         Catch ex As Exception
@@ -133,8 +113,6 @@ Public Class WK
         ' The wait indicator is already cleared, so a handler that sets Handled only skips
         ' rebinding.
         RaiseEvent E(bHandleBefore)
-        RaiseEvent DisplayValues(bHandleBefore)
-        RaiseEvent dtgData_Get_Data_Finished(bHandleBefore)
         If bHandleBefore Then Exit Sub
 
         ' Clearing first forces a rebind even when P is the same object as before.
@@ -198,91 +176,7 @@ Public Class WK
         Return Rows.Count
     End Function
 
-#Region "Other names"
-    ' H: load the rows into the grid.
-    Public Function Refresh_dtg() As Task
-        Return H()
-    End Function
-
-    Public Function Reload() As Task
-        Return H()
-    End Function
-
-    Public Function Build() As Task
-        Return H()
-    End Function
-
-    Public Function Load() As Task
-        Return H()
-    End Function
-
-    Public Function LoadData() As Task
-        Return H()
-    End Function
-
-    Public Function Load_Data() As Task
-        Return H()
-    End Function
-
-    ''' <summary>The event editor (VD) starts its positions grid with it.</summary>
-    Public Function Add() As Task
-        Return H()
-    End Function
-
-    ' N: save the rows (only while editing is allowed).
-    Public Sub Update_Data()
-        N()
-    End Sub
-
-    Public Sub Save()
-        N()
-    End Sub
-
-    Public Sub SaveAllData()
-        N()
-    End Sub
-
-    Public Sub SaveChanges()
-        N()
-    End Sub
-
-    Public Sub CloseWindow()
-        N()
-    End Sub
-
-    ''' <summary>
-    ''' The event editor (VD) calls it on OK and on closing; its PreSave_Targets handler prepares the
-    ''' positions for saving, and nothing else there saves them, so it saves like N.
-    ''' </summary>
-    Public Sub Undo()
-        N()
-    End Sub
-
-    ' L: close DataAccess and release the table lock.
-    Public Sub Unlock_Base()
-        L()
-    End Sub
-
-    Public Sub Unload()
-        L()
-    End Sub
-
-    Public Sub Unlock()
-        L()
-    End Sub
-
-    Public Sub UnLockTable()
-        L()
-    End Sub
-
-    Public Sub Cleanup()
-        L()
-    End Sub
-
-    Public Sub Close_Async()
-        L()
-    End Sub
-
+#Region "Closing"
     ''' <summary>Saves (N), then closes DataAccess and releases the lock (L).</summary>
     Public Sub Save_OnClosing()
         N()
@@ -293,113 +187,6 @@ Public Class WK
     Public Sub Unlock_just_TableLock()
         LockHelper.LockHelper.Remove(LockName)
     End Sub
-
-    ' C: editing (saving and deleting) allowed.
-    Public Property CanEdit As Boolean
-        Get
-            Return C
-        End Get
-        Set(value As Boolean)
-            C = value
-        End Set
-    End Property
-
-    Public Property Allowed_Edit As Boolean
-        Get
-            Return C
-        End Get
-        Set(value As Boolean)
-            C = value
-        End Set
-    End Property
-
-    Public Property AllowEdit As Boolean
-        Get
-            Return C
-        End Get
-        Set(value As Boolean)
-            C = value
-        End Set
-    End Property
-
-    Public Property IsWriteAble As Boolean
-        Get
-            Return C
-        End Get
-        Set(value As Boolean)
-            C = value
-        End Set
-    End Property
-
-    Public Property IsEdit As Boolean
-        Get
-            Return C
-        End Get
-        Set(value As Boolean)
-            C = value
-        End Set
-    End Property
-
-    Public Property IsReadOnly As Boolean
-        Get
-            Return Not C
-        End Get
-        Set(value As Boolean)
-            C = Not value
-        End Set
-    End Property
-
-    ' P: the rows.
-    Public Property Data As Object
-        Get
-            Return P
-        End Get
-        Set(value As Object)
-            P = value
-        End Set
-    End Property
-
-    Public Property MyDataList As Object
-        Get
-            Return P
-        End Get
-        Set(value As Object)
-            P = value
-        End Set
-    End Property
-
-    Public Property Col As Object
-        Get
-            Return P
-        End Get
-        Set(value As Object)
-            P = value
-        End Set
-    End Property
-
-    Public Property Items As Object
-        Get
-            Return P
-        End Get
-        Set(value As Object)
-            P = value
-        End Set
-    End Property
-
-    Public Property Target_Object As Object
-        Get
-            Return P
-        End Get
-        Set(value As Object)
-            P = value
-        End Set
-    End Property
-
-    Public ReadOnly Property ItemsSource As IEnumerable
-        Get
-            Return CType(P, IEnumerable)
-        End Get
-    End Property
 #End Region
 End Class
 End Namespace

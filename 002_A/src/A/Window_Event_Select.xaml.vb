@@ -13,7 +13,7 @@ Namespace A
 #Region "Daten"
 
         ''' <summary>
-        ''' WithEvents attaches the LoadValues, SaveValues and DisplayValues handlers below.
+        ''' WithEvents attaches the K, D and E handlers below.
         ''' </summary>
         Private WithEvents dtgEdit_Events As WK
         Private WithEvents dtgEdit_Applications As WK
@@ -35,7 +35,7 @@ Namespace A
         ''' </summary>
         Private SelecteEventID As Long = 0
         ''' <summary>
-        ''' Gives new application rows their Event_ID in SaveValues.
+        ''' Gives new application rows their Event_ID in the D handler.
         ''' </summary>
         Private LastSelected_ApplicationData_EventID As Long = 0
 
@@ -66,14 +66,14 @@ Namespace A
                 dtgEvents.IsReadOnly = True
                 dtgEvents_Historie.IsReadOnly = True
                 dtgEvents_Applications.IsReadOnly = True
-                dtgEdit_Events.Allowed_Edit = False
-                dtgEdit_Applications.Allowed_Edit = False
+                dtgEdit_Events.C = False
+                dtgEdit_Applications.C = False
                 Me.mnuDeleteEvents.IsEnabled = False
             End If
 
             Load_Playfields()
 
-            dtgEdit_Events.Reload()
+            dtgEdit_Events.H()
 
         End Sub
 
@@ -94,28 +94,28 @@ Namespace A
             End Try
         End Sub
 
-        Private Sub dtgEdit_Events_LoadValues(ByRef Retval As Boolean) Handles dtgEdit_Events.LoadValues
+        Private Sub dtgEdit_Events_LoadValues(ByRef Retval As Boolean) Handles dtgEdit_Events.K
         End Sub
 
         Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
             ' The window size is saved only when closing through this button.
             Sys.DStore.WindowSize_Col.Save(Me, "")
-            dtgEdit_Events.CloseWindow()
-            dtgEdit_Applications.CloseWindow()
+            dtgEdit_Events.N()
+            dtgEdit_Applications.N()
             Me.Close()
         End Sub
 
         Private Sub Window_Closed(sender As Object, e As EventArgs)
-            dtgEdit_Events.Unload()
+            dtgEdit_Events.L()
             dtgEdit_Events = Nothing
 
-            dtgEdit_Applications.Unload()
+            dtgEdit_Applications.L()
             dtgEdit_Applications = Nothing
         End Sub
 
         Private Sub btnReload_Click(sender As Object, e As RoutedEventArgs)
-            dtgEdit_Events.CloseWindow()
-            dtgEdit_Events.Reload()
+            dtgEdit_Events.N()
+            dtgEdit_Events.H()
         End Sub
 
 #End Region
@@ -125,7 +125,7 @@ Namespace A
         ''' <summary>
         ''' Each events reload also reloads the applications of the selected event.
         ''' </summary>
-        Private Sub dtgEdit_Events_DisplayValues(ByRef Retval As Boolean) Handles dtgEdit_Events.DisplayValues
+        Private Sub dtgEdit_Events_DisplayValues(ByRef Retval As Boolean) Handles dtgEdit_Events.E
             Event_PlayerData_Load_SelectedData()
         End Sub
 
@@ -156,12 +156,12 @@ Namespace A
 
 #Region "Event_PlayerData"
 
-        Private Sub dtgEdit_Applications_LoadValues(ByRef Retval As Boolean) Handles dtgEdit_Applications.LoadValues
+        Private Sub dtgEdit_Applications_LoadValues(ByRef Retval As Boolean) Handles dtgEdit_Applications.K
 
-            ' With no event selected, MyDataList stays Nothing, so the applications grid stays
+            ' With no event selected, P stays Nothing, so the applications grid stays
             ' empty.
             If SelecteEventID <> 0 Then
-                dtgEdit_Applications.MyDataList = Event_PlayerData_List.Where(Function(x) x.Event_ID = SelecteEventID).ToList
+                dtgEdit_Applications.P = Event_PlayerData_List.Where(Function(x) x.Event_ID = SelecteEventID).ToList
                 Event_Historie_Selected = Event_Historie.Where(Function(x) x.Event_ID = SelecteEventID).ToList
 
             End If
@@ -170,10 +170,10 @@ Namespace A
 
         End Sub
 
-        Private Sub dtgEdit_Applications_SaveValues() Handles dtgEdit_Applications.SaveValues
+        Private Sub dtgEdit_Applications_SaveValues() Handles dtgEdit_Applications.D
 
-            If dtgEdit_Applications.MyDataList IsNot Nothing Then
-                For Each obj As clsEvent_ApplicationData In dtgEdit_Applications.MyDataList
+            If dtgEdit_Applications.P IsNot Nothing Then
+                For Each obj As clsEvent_ApplicationData In dtgEdit_Applications.P
 
                     ' Rows added in the grid arrive with Event_ID 0. They take the event captured
                     ' when the list was last loaded, not the current selection.
@@ -185,7 +185,7 @@ Namespace A
 
         End Sub
 
-        Private Sub dtgEdit_Applications_DisplayValues(ByRef Retval As Boolean) Handles dtgEdit_Applications.DisplayValues
+        Private Sub dtgEdit_Applications_DisplayValues(ByRef Retval As Boolean) Handles dtgEdit_Applications.E
 
             Try
 
@@ -211,28 +211,28 @@ Namespace A
         End Sub
 
         ''' <summary>
-        ''' Clearing MyDataList before Reload makes LoadValues refill it from SelecteEventID.
+        ''' Clearing P before H makes the K handler refill it from SelecteEventID.
         ''' Editing is switched back on only in multi-user mode and only with an event selected.
         ''' </summary>
         Private Sub Event_PlayerData_Load_SelectedData()
-            dtgEdit_Applications.CloseWindow()
+            dtgEdit_Applications.N()
 
             LastSelected_ApplicationData_EventID = SelecteEventID
-            dtgEdit_Applications.Allowed_Edit = False
+            dtgEdit_Applications.C = False
 
-            dtgEdit_Applications.MyDataList = Nothing
-            dtgEdit_Applications.Reload()
+            dtgEdit_Applications.P = Nothing
+            dtgEdit_Applications.H()
 
             If SingleUser = False Then
                 If SelecteEventID <> 0 Then
                     dtgEvents_Applications.IsReadOnly = False
-                    dtgEdit_Applications.Allowed_Edit = True
+                    dtgEdit_Applications.C = True
                 Else
                     If dtgEvents.SelectedItem IsNot Nothing Then
                         ' Reached when the selected row has key 0. The events grid is reloaded.
-                        dtgEdit_Events.CloseWindow()
+                        dtgEdit_Events.N()
 
-                        dtgEdit_Events.Reload()
+                        dtgEdit_Events.H()
                     End If
                 End If
             End If
@@ -249,7 +249,7 @@ Namespace A
 
             Event_DA.Write(fnc.P, True)
 
-            dtgEdit_Events.Reload()
+            dtgEdit_Events.H()
         End Sub
 
         Private Sub mnuEditEvent_Click(sender As Object, e As RoutedEventArgs)
@@ -269,7 +269,7 @@ Namespace A
 
                 If dtgEvents.SelectedItem IsNot Nothing Then
 
-                    dtgEdit_Events.CloseWindow()
+                    dtgEdit_Events.N()
 
                     Dim d = CType(dtgEvents.SelectedItem, clsEvent)
                     ' SaveChanges after the dialog stores what the dialog changed on the entity
@@ -278,7 +278,7 @@ Namespace A
                     fnc.ShowDialog()
                     Event_DA.SaveChanges()
 
-                    dtgEdit_Events.Reload()
+                    dtgEdit_Events.H()
 
 
                 End If
@@ -299,7 +299,7 @@ Namespace A
                         Event_DA.Remove(obj.Key, True)
                         Event_Hist_DA.Remove_Event(obj.Key)
                         Event_PlayerData.Remove_Event(obj.Key)
-                        dtgEdit_Events.Reload()
+                        dtgEdit_Events.H()
                     Next
 
                 End If
@@ -449,7 +449,7 @@ Namespace A
             Catch ex As Exception
                 Log_Exception(ex)
             End Try
-            dtgEdit_Events.Reload()
+            dtgEdit_Events.H()
 
 
             Dim meldung As MsgBoxResult = MsgBox(GetL(LangKey.Events_Imported), MsgBoxStyle.Information, Title)

@@ -23,10 +23,10 @@ Public Class YE
 
             If LockHelper.LockHelper.CheckLock(LockTableName) = False Then
                 dtgDaten.IsReadOnly = True
-                dtgEdit.CanEdit = False
+                dtgEdit.C = False
             End If
 
-            dtgEdit.Refresh_dtg()
+            dtgEdit.H()
         End With
     End Sub
 
@@ -40,7 +40,7 @@ Public Class YE
             TMD_Server.Get_Data(Sync.eDataExchange.PlayerAchievement, DateTime.MinValue)
         End If
         If Player.IsEmpty = False Then
-            dtgEdit.Data = PA_DA.GetAll.Cast(Of clsPlayerAchievement)().Where(Function(i) i.SteamID = Player.ID).ToList()
+            dtgEdit.P = PA_DA.GetAll.Cast(Of clsPlayerAchievement)().Where(Function(i) i.SteamID = Player.ID).ToList()
             ret = True
         End If
     End Sub
@@ -51,11 +51,11 @@ Public Class YE
     ''' </summary>
     Public Sub WorldGroup_Changed(ByRef ret As Boolean) Handles dtgEdit.dtgData_RowChange_Finished, dtgEdit.E
         If Player.IsEmpty = False Then
-            Dim existAchi As List(Of clsPlayerAchievement) = dtgEdit.Data
+            Dim existAchi As List(Of clsPlayerAchievement) = dtgEdit.P
 
             For Each Achi As clsAchievement In Achievement_DataAccess.GetAll_s()
                 If existAchi.Any(Function(i) i.SteamID = Player.ID AndAlso i.Achievement = Achi.Key) = False Then
-                    dtgEdit.Data.Add(New clsPlayerAchievement(Player.ID, Player.Name, Achi.Key, Achi.Name, False))
+                    dtgEdit.P.Add(New clsPlayerAchievement(Player.ID, Player.Name, Achi.Key, Achi.Name, False))
                 End If
             Next
         End If
@@ -64,17 +64,17 @@ Public Class YE
 
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
         DStore.WindowSize_Col.Save(Me, "")
-        dtgEdit.Update_Data()
+        dtgEdit.N()
 
         If DStore.Config.Is_Remote_Slave_Tool = True Then
-            Synchronization.Exchange_PlayerAchievements(dtgEdit.Data, 0, 0)
+            Synchronization.Exchange_PlayerAchievements(dtgEdit.P, 0, 0)
         End If
 
         Me.Close()
     End Sub
 
     Private Sub Window_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
-        dtgEdit.Unlock_Base()
+        dtgEdit.L()
         dtgEdit = Nothing
     End Sub
 End Class

@@ -45,9 +45,9 @@ Public Class wdItem_Edit
         Item_DA = New Item_DataAccess
 
         dtgEdit = New WK(Me, Item_DA, GB.I(42781), dtgItem, txtOverlay)
-        dtgEdit.IsReadOnly = Show_All 'Sperre, wenn schreibgeschützt
-        dtgEdit.IsEdit = False
-        Dim lf = dtgEdit.Load_Data
+        dtgEdit.C = Not Show_All 'Sperre, wenn schreibgeschützt
+        dtgEdit.C = False
+        Dim lf = dtgEdit.H
 
 
         If (Show_All = False) Then 'Bereits editiert zur Sperre des Tabs.
@@ -61,7 +61,7 @@ Public Class wdItem_Edit
     Private Sub Window_Closed(sender As Object, e As EventArgs)
 
         'wird gesperrt, so bremse ich es hier aus
-        dtgEdit.Close_Async()
+        dtgEdit.L()
         ' After this, any handler touching dtgEdit would throw, so nothing may use it once the
         ' window has closed.
         dtgEdit = Nothing
@@ -89,16 +89,16 @@ Public Class wdItem_Edit
 
     End Sub
 
-    Private Sub dtgEdit_LoadDataAsync(ByRef breakEvent As Boolean) Handles dtgEdit.LoadDataAsync
+    Private Sub dtgEdit_LoadDataAsync(ByRef breakEvent As Boolean) Handles dtgEdit.K
         Try
             ' breakEvent is set before loading so it stays True even when the load throws and is
             ' only logged.
             breakEvent = True
 
             If (Show_All = True) Then
-                dtgEdit.Items = Item_DA.GetAll
+                dtgEdit.P = Item_DA.GetAll
             Else
-                dtgEdit.Items = Item_DA.GetAll_Aktiv
+                dtgEdit.P = Item_DA.GetAll_Aktiv
             End If
 
         Catch ex As Exception
@@ -137,13 +137,13 @@ Public Class wdItem_Edit
                             Exit For
                         End If
                         Dim ob As Boolean = Item_DA.Remove(DirectCast(dtgItem.SelectedItems(i), clsItem).ID)
-                        dtgEdit.Items.Remove(dtgItem.SelectedItems(i))
+                        dtgEdit.P.Remove(dtgItem.SelectedItems(i))
                     Next
                     ' Changes are saved once after all removals, then the grid is rebound to show
                     ' the shortened list.
                     Item_DA.SaveChanges()
                     dtgItem.ItemsSource = Nothing
-                    dtgItem.ItemsSource = dtgEdit.Items
+                    dtgItem.ItemsSource = dtgEdit.P
                 End If
             End If
         Catch ex As Exception

@@ -21,10 +21,10 @@ Public Class ZE
 
             If LockHelper.LockHelper.CheckLock(LockTableName) = False Then
                 dtgDaten.IsReadOnly = True
-                dtgEdit.CanEdit = False
+                dtgEdit.C = False
             End If
 
-            dtgEdit.Refresh_dtg()
+            dtgEdit.H()
         End With
     End Sub
 
@@ -41,17 +41,17 @@ Public Class ZE
 
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
         DStore.WindowSize_Col.Save(Me, "")
-        dtgEdit.Update_Data()
+        dtgEdit.N()
 
         If DStore.Config.Is_Remote_Slave_Tool = True Then
-            Synchronization.Exchange_Achievements(dtgEdit.Data, 0, 0)
+            Synchronization.Exchange_Achievements(dtgEdit.P, 0, 0)
         End If
 
         Me.Close()
     End Sub
 
     Private Sub Window_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
-        dtgEdit.Unlock_Base()
+        dtgEdit.L()
         dtgEdit = Nothing
     End Sub
 End Class
