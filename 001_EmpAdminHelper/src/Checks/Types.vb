@@ -10,6 +10,7 @@ End Module
 ''' <summary>What a value dialog asks for.</summary>
 Public Enum eEditValue
     Factionchange
+    PlayerRole
 End Enum
 
 ''' <summary>The box a player's positions span (the tracking window widens it with each reading).</summary>

@@ -177,6 +177,8 @@ Partial Public Class CB
         Select Case What
             Case eEditValue.Factionchange
                 Values = [Enum].GetValues(GetType(eFactionChange))
+            Case eEditValue.PlayerRole
+                Values = [Enum].GetValues(GetType(ePlayerRole))
         End Select
         If Values Is Nothing Then
             Cancel = True

@@ -99,7 +99,7 @@ Partial Public Class CB
 
                 Dim Nr_out As Boolean = False
                 ' The value from GUI_EditValue is used as an ePlayerRole.
-                Dim role As ePlayerRole = GUI_EditValue(Me, eEditValue.Factionchange, "desired_Role", "Pleasechooserole", Nr_out)
+                Dim role As ePlayerRole = GUI_EditValue(Me, eEditValue.PlayerRole, "desired_Role", "Pleasechooserole", Nr_out)
                 If Nr_out = True Then Exit Sub
 
                 Sys.Telnet_Con.Change_Player_Role(thisplayer.ID, role)
