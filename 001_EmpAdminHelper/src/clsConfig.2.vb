@@ -424,14 +424,23 @@ Partial Public Class clsConfig
     ''' </summary>
     Public ReadOnly Property Save_Game_Path As String
         Get
-            Try
-                Dim Yaml = DedicatedYamlData.Deserialize(Game_Path & Dedicated)
-                Return Path.Combine(Game_Path, Yaml.ServerConfig.SaveDirectory, "Games", Yaml.GameConfig.GameName) & Path.DirectorySeparatorChar
-            Catch ex As Exception
-                Return ""
-            End Try
+            ' The yaml is read again only when its name or its time of writing changed.
+            Dim FileName = Game_Path & Dedicated
+            Dim Stamp = FileName & "|" & If(File.Exists(FileName), File.GetLastWriteTimeUtc(FileName).Ticks, 0L)
+            If Stamp <> m_SaveGamePath_Of Then
+                Try
+                    Dim Yaml = DedicatedYamlData.Deserialize(FileName)
+                    m_SaveGamePath = Path.Combine(Game_Path, Yaml.ServerConfig.SaveDirectory, "Games", Yaml.GameConfig.GameName) & Path.DirectorySeparatorChar
+                Catch ex As Exception
+                    m_SaveGamePath = ""
+                End Try
+                m_SaveGamePath_Of = Stamp
+            End If
+            Return m_SaveGamePath
         End Get
     End Property
+    Private m_SaveGamePath As String = ""
+    Private m_SaveGamePath_Of As String
 
     ''' <summary>Dedicated, under the name the settings window uses.</summary>
     <JsonIgnore>
