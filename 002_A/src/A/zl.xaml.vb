@@ -74,6 +74,7 @@ Partial Public Class ZL
         End If
 
         cmbAdminProfile.ItemsSource = DStore.AdminProfile_Col
+        cmbGameVersion.ItemsSource = [Enum].GetValues(GetType(eGameVersion))
         bLoading = True
 
     End Sub
