@@ -13,6 +13,10 @@ Public Class EAH_GameOptions
     ''' </summary>
     Public GameConfig As GameConfig_Options
 
+    ''' <summary>The options read by FromEAH_GameOptions and the block GameConfig was taken from.</summary>
+    Private m_Read As GameOptionsYamlData
+    Private m_Block As GameOptionsYamlData.Options_Data
+
     ''' <summary>
     ''' Each property here has a same-named field in Options_Data and is copied in both directions.
     ''' A property added here must be mapped in both ToEAH_GameOptions and FromEAH_GameOptions, or
@@ -78,12 +82,13 @@ Public Class EAH_GameOptions
     End Class
 
     ''' <summary>
-    ''' Builds a single options block from GameConfig. GameConfig must be assigned first, because
-    ''' every line below reads through it.
+    ''' Writes GameConfig into the block it was read from (a new block when none was read); the
+    ''' other blocks read stay as they were. GameConfig must be assigned first, because every line
+    ''' below reads through it.
     ''' </summary>
     Public Function ToEAH_GameOptions() As GameOptionsYamlData
-        Dim EAH_GameOptions As New GameOptionsYamlData
-        Dim oGameConfig As New GameOptionsYamlData.Options_Data
+        Dim EAH_GameOptions As GameOptionsYamlData = If(m_Read, New GameOptionsYamlData)
+        Dim oGameConfig As GameOptionsYamlData.Options_Data = If(m_Block, New GameOptionsYamlData.Options_Data)
         ' ValidFor is passed through as it was read. A block picked for its "MP" entry keeps that
         ' entry when written back, and a Nothing list stays Nothing.
         oGameConfig.ValidFor = Me.GameConfig.ValidFor
@@ -145,9 +150,8 @@ Public Class EAH_GameOptions
         oGameConfig.EnableUnlockCheckInBPF = Me.GameConfig.EnableUnlockCheckInBPF
         oGameConfig.CustomPlayerTab = Me.GameConfig.CustomPlayerTab
 
-        ' Only this one block is added, so blocks that were not picked when reading are not
-        ' carried into the result.
-        EAH_GameOptions.Options.Add(oGameConfig)
+        ' The blocks that were not picked when reading are carried into the result unchanged.
+        If Not EAH_GameOptions.Options.Contains(oGameConfig) Then EAH_GameOptions.Options.Add(oGameConfig)
 
         Return EAH_GameOptions
     End Function
@@ -183,6 +187,8 @@ Public Class EAH_GameOptions
             ' An empty Options list still yields a full GameConfig, with every field at the value
             ' of a new Options_Data.
             If oGameConfig Is Nothing Then oGameConfig = New GameOptionsYamlData.Options_Data
+            oEAH_GameOptions.m_Read = EAH_GameOptions
+            oEAH_GameOptions.m_Block = oGameConfig
 
             oEAH_GameOptions.GameConfig.ValidFor = oGameConfig.ValidFor
             oEAH_GameOptions.GameConfig.DecayTime = oGameConfig.DecayTime

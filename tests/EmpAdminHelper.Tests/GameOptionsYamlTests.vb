@@ -39,6 +39,9 @@ Public Class GameOptionsYamlTests
             Assert.False(back.GroundedStructureSpawn)
             Assert.Equal(DifficultySpeedExt.Instant, back.DiffBpProdTime)
             Assert.Equal(200UI, back.MaxStructures)
+            ' The SP block that was not edited is written back unchanged.
+            Dim sp = GameOptionsYamlData.Deserialize(f.FullName).Options.Single(Function(o) o.ValidFor.Contains("SP"))
+            Assert.Equal(1, sp.ProtectTime)
         End Using
     End Sub
 
