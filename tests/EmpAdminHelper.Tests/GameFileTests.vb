@@ -84,6 +84,16 @@ Public Class GameFileTests
     End Sub
 
     <Fact>
+    Public Sub PlayerBinary_CreditsReadFromFile()
+        Dim Bin As New clsBinary_File(New FileInfo(Players & "76562.bin")), Msg = ""
+        Bob().ToBinary(Bin)
+        ' The fields of a file are Friend to 001: the credits are set as the game would have written them.
+        GetType(clsBinary_File).GetProperty("Value", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(Bin, 1234.5, {eSp_Aufbau.Credits})
+        Assert.True(Bin.Write_Datei(Msg), Msg)
+        Assert.Equal(1234.5, ReadFile(76562).CreditsGame)
+    End Sub
+
+    <Fact>
     Public Sub LoadPlayers_FillsPlayerCol_OnlineKeepLiveValues_BrokenMarked_OldSkipped_Saved()
         ' Ann is online: she keeps her live values and takes only the inventory.
         Dim Ann As New clsPlayer With {.Id = 76561, .Online = True, .Playfield = "Live"}, AnnFile = Bob()

@@ -18,6 +18,13 @@ Public Class clsDevlogs
         End Set
     End Property
 
+    ''' <summary>The players and structures marked for the dev log (Sys.DStore.DevLogMark_Col), as the window lists them.</summary>
+    Public ReadOnly Property Premarked_Objects As clsDevLogMark_Col
+        Get
+            Return Sys.Sys.DStore.DevLogMark_Col
+        End Get
+    End Property
+
     ''' <summary>False when the backup folder is missing.</summary>
     Public Property Backup As Boolean
         Get

@@ -11,6 +11,9 @@ Partial Public Class clsPlayer
     <JsonIgnore>
     Public Property Inventar_Col As New clsInventar_Col
 
+    ''' <summary>The player's credits as his file holds them (Credits); FromBinary reads them, ToBinary leaves them.</summary>
+    Public Property CreditsGame As Double
+
     ''' <summary>
     ''' Takes the player's values from the file read into Bin: the Steam ID (the file's name), entity id, name, playfield,
     ''' start playfield, position (pos1), faction id and role, origin, deaths, played hours (TimePlayed, which ToBinary
@@ -35,6 +38,7 @@ Partial Public Class clsPlayer
             Origin = CInt(Bin.Value(eSp_Aufbau.Origin_ID))
             Tode = CInt(Bin.Value(eSp_Aufbau.Death))
             Playtime_Hours = CInt(Bin.Value(eSp_Aufbau.TimePlayed)) \ 3600
+            CreditsGame = CDbl(Bin.Value(eSp_Aufbau.Credits))
         End If
         Dim Items As New clsInventar_Col
         Items.AddRange(CType(Bin.Value(eSp_Aufbau.Toolbar), clsInventar_Col).Select(Function(x) x.Copy()))

@@ -13,6 +13,8 @@ Public Class clsOnlinePlayer
     Public Property Name As String
     Public Property Faction_Abrev As String
     Public Property Playfield As String
+    ''' <summary>The number of the player's structures (as CopyFrom found it).</summary>
+    Public Property Struc As Integer
 
     ''' <summary>The player's name as the playfield grid shows it.</summary>
     Public ReadOnly Property DisplayName As String
@@ -31,6 +33,7 @@ Public Class clsOnlinePlayer
         Name = Player.Name
         Faction_Abrev = Player.Faction_Abrev
         Playfield = Player.Playfield
+        Struc = Structure_DataAccess.Get_PlayerStructures_Count_s(Player, False, False, False)
         If Notify Then OnPropertyChanged(String.Empty)
     End Sub
 End Class

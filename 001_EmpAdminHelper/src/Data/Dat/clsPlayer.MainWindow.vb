@@ -35,6 +35,13 @@ Partial Public Class clsPlayer
         End Get
     End Property
 
+    ''' <summary>The player's Steam profile page (the grid's Steam link).</summary>
+    Public ReadOnly Property Steam_Profile_Link As String
+        Get
+            Return "http://steamcommunity.com/profiles/" & Id
+        End Get
+    End Property
+
     ''' <summary>The player's name in the game (the player holds no temporary name).</summary>
     Public ReadOnly Property GameNameOrTmpName As String
         Get
