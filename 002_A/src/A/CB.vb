@@ -206,6 +206,11 @@ Partial Public Class CB
         End If
     End Sub
 
+    Private Sub mnuDevLogCreate_Click(sender As Object, e As RoutedEventArgs)
+        Dim wd As New TN With {.Owner = Me}
+        wd.Show()
+    End Sub
+
 
     Private Sub DataGridRow_MouseDoubleClick(sender As Object, e As Input.MouseButtonEventArgs)
 

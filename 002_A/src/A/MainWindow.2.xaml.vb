@@ -575,7 +575,7 @@ Partial Public Class CB
         If P IsNot Nothing Then
             ' Upper-casing both sides makes every check case-insensitive.
             Pattern = Pattern.ToUpper()
-            If P.Name.ToUpper().Contains(Pattern) Then
+            If If(P.Name, "").ToUpper().Contains(Pattern) Then
                 _erg = True
             End If
             ' A numeric pattern also matches the exact ID; for example "42" matches ID 42 and any
@@ -584,10 +584,10 @@ Partial Public Class CB
             If IsNumeric(Pattern) AndAlso P.ID = Long.Parse(Pattern) Then
                 _erg = True
             End If
-            If P.Faction_Abrev.ToUpper().Contains(Pattern) Then
+            If If(P.Faction_Abrev, "").ToUpper().Contains(Pattern) Then
                 _erg = True
             End If
-            If P.Playfield.ToUpper().Contains(Pattern) Then
+            If If(P.Playfield, "").ToUpper().Contains(Pattern) Then
                 _erg = True
             End If
         End If
@@ -710,6 +710,7 @@ Partial Public Class CB
 
         ' This runs in every connection mode.
         ctTelnet.Control_Player_in_Game()
+        ctTelnet.EnableGetOnlinePlayerButton()
 
         Log.Log("Reload Data, finished...")
 

@@ -589,7 +589,7 @@ Public Class LE
             ' Read under a lock on the collection itself. Code that changes OnlinePlayerIds must
             ' lock the same object.
             SyncLock Sys.TMD_Server.OnlinePlayerIds
-                txtWhoOnline.Text = GB.I(10958) & Sys.TMD_Server.OnlinePlayerIds.Count & GB.I(10979)
+                txtWhoOnline.Text = GB.I(10958) & If(Sys.TMD_Server.OnlinePlayerIds.Count > 0, Sys.TMD_Server.OnlinePlayerIds.Count, If(Count > 0, Count, Sys.DStore.OnlinePlayer_Col.GetSortFilter_Playfield().Count)) & GB.I(10979)
             End SyncLock
         Catch ex As Exception
             Log.Log_Exception(ex, GB.I(10982), "")
