@@ -166,15 +166,19 @@ Public Class ChatBotTests
     <Fact>
     Public Sub WarpRescue_BringsShipFromOtherSideOfLastWarp()
         Sys.DStore.Config.Activate_WarpRescue = True
-        Ann.Online_Since = Now
-        Using da As New PlayerActivity_DataAccess
-            da.Add(New clsPlayerActivity With {.Player_ID = 76561, .DateT = Now.AddMinutes(-2), .Activity = ePlayerActivityType.Playfield, .Before = "Space", .After = "Alpha"})
-            da.Add(New clsPlayerActivity With {.Player_ID = 76561, .DateT = Now.AddMinutes(-1), .Activity = ePlayerActivityType.Online}, True)
-        End Using
+        ' Ann warps from Space to Alpha and logs in again, as the server reports it.
+        For Each Pf In {"Space", "Alpha"}
+            GsAnn.Playfield = Pf
+            Server.SendPlayerEvent(SCmd.Event_Player_ChangedPlayfield, GsAnn)
+        Next
+        Server.SendPlayerEvent(SCmd.Event_Player_Disconnected, GsAnn)
+        Server.SendPlayerEvent(SCmd.Event_Player_Connected, GsAnn)
+        WaitFor(Function() PlayerActivity_DataAccess.GetID_s(76561).Count = 4)
         AddStructure(7000, "Space", eStruct_Type.CV)
         Say(C & Chr(119) & Chr(114) & " 7000")
         Expect(T(E.Chatbot_CB_WarpRescue_Completed))
         WaitFor(Function() Locked(Function() Server.State.Structures.Single(Function(x) x.Id = 7000).Playfield) = "Alpha")
+        WaitFor(Function() Player_Log_DataAccess.GetID_s(76561).Any(Function(x) x.Type = ePlayerLog_Type.WarpRescue))
     End Sub
 
     <Fact>

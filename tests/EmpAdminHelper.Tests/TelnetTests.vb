@@ -116,7 +116,7 @@ Public Class TelnetTests
             Dim Watch = Diagnostics.Stopwatch.StartNew()
             Assert.True(R.Con.Player_KickAndWait(Ann, "edit"))
             Assert.True(Watch.ElapsedMilliseconds >= 900)
-            Assert.True(R.Con.Send_Command(Telnet.CMD_Ban & " 76562 " & Telnet.Quote("1 day")))
+            Assert.True(Player_Edit.BanPlayer(76562, "1 day"))
             R.Con.Chat(Ann, "it's me", "Admin", False, eIngameMessagePrio.high, False, "Eve: ")
             R.Con.Chat(Ann, "team", , True, eIngameMessagePrio.medium, False)
             R.Con.Chat(Nothing, "all")
@@ -128,6 +128,7 @@ Public Class TelnetTests
                 Assert.Equal({"player 101 high Admin Eve: it's me", "faction 7 medium  team", "all  chatMessage  all"},
                              .Chat.Select(Function(c) String.Join(" ", c.Target, c.Recipient, c.Prio, c.Sender, c.Text)))
             End With
+            Assert.Equal({"76561 Kick edit", "76562 Ban 1 day"}, Player_Log_DataAccess.GetAll_s().Select(Function(x) String.Join(" ", x.Player_ID, x.Type, x.Text)))
         End Using
     End Sub
 
@@ -170,6 +171,7 @@ Public Class TelnetTests
             R.Server.ConsoleChangePlayfield(R.Bob, "Gamma")
             WaitFor(Function() R.Online().SequenceEqual({"Bob"}) AndAlso Sys.DStore.Player_Col(1).Playfield = "Gamma")
             Assert.False(Sys.DStore.Player_Col(0).Online)
+            Assert.Equal({"Online False True", "Playfield Beta Gamma"}, PlayerActivity_DataAccess.GetID_s(76562).Select(Function(x) String.Join(" ", x.Activity, x.Before, x.After)))
         End Using
     End Sub
 

@@ -180,13 +180,18 @@ Partial Public Class ChatBot
         Return True
     End Function
 
-    ''' <summary>A row of the chat bot log: the command, its values and whether it was carried out.</summary>
+    ''' <summary>
+    ''' A row of the chat bot log: the command, its values and whether it was carried out; one carried out also goes
+    ''' into the player log (a warp rescue and the survival kit under their types).
+    ''' </summary>
     Private Shared Sub Write_Log(Player As clsPlayer, Todo As clsChatBotTodo, Done As Boolean)
         Safe(Sub()
+                 Dim Text = Trim(Sys.GetEnumDescription(Todo.Comand) & " " & Todo.Param1 & " " & Todo.Param2)
                  Using da As New ChatBot_Log_DataAccess
-                     da.Add(New clsChatBot_Log With {.DateT = Now, .Player_ID = Player.ID, .Name = Player.Name,
-                            .Text = Trim(Sys.GetEnumDescription(Todo.Comand) & " " & Todo.Param1 & " " & Todo.Param2) & ": " & If(Done, "done", "failed")}, True)
+                     da.Add(New clsChatBot_Log With {.DateT = Now, .Player_ID = Player.ID, .Name = Player.Name, .Text = Text & ": " & If(Done, "done", "failed")}, True)
                  End Using
+                 If Done Then Player_Log_DataAccess.Add_s(Player.Id, If(Todo.Comand = eChatBotDoComand.WarpRescue, ePlayerLog_Type.WarpRescue,
+                                                         If(Todo.Comand = eChatBotDoComand.Full_Survival, ePlayerLog_Type.Survival, ePlayerLog_Type.Info)), Text)
              End Sub, "log")
     End Sub
 End Class

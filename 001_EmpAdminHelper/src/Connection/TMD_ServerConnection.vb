@@ -277,10 +277,10 @@ Partial Public Class TMD_ServerConnection
     End Function
 
     ''' <summary>
-    ''' A player connected, disconnected or changed the playfield: his entry in Player_Col (a new one for an unknown
-    ''' Steam ID), OnlinePlayer_Col and OnlinePlayerIds, and a playfield log row (a playfield change writes the leave
-    ''' of the old playfield and the enter of the new one); then the server console is told. A Steam ID of 0 carries
-    ''' no player.
+    ''' A player connected, disconnected or changed the playfield: his activities (going on- or offline, the playfield
+    ''' and name changes), his entry in Player_Col (a new one for an unknown Steam ID), OnlinePlayer_Col and
+    ''' OnlinePlayerIds, and a playfield log row (a playfield change writes the leave of the old playfield and the enter
+    ''' of the new one); then the server console is told. A Steam ID of 0 carries no player.
     ''' </summary>
     Private Sub Receive_Player(Cmd As SCmd, Info As ModPlayerInfo)
         If Info.SteamId = 0 Then Exit Sub
@@ -289,6 +289,7 @@ Partial Public Class TMD_ServerConnection
             P = New clsPlayer With {.Id = Info.SteamId, .Creation = Now}
             Sys.DStore.Player_Col.Add(P)
         End If
+        PlayerActivity_DataAccess.Add_Changes_s(P, Cmd <> SCmd.Event_Player_Disconnected, If(Cmd = SCmd.Event_Player_Disconnected, "", Info.Playfield), Info.Name)
         P.Private_ID = Info.PlayerId
         If Trim(P.Name) = "" AndAlso Trim(Info.Name) <> "" Then P.Name = Trim(Info.Name)
         Set_Coordinates(P.Coordinates, Info.NS, Info.Height, Info.EW)

@@ -242,7 +242,7 @@ Public Class Telnet
 
     ''' <summary>Kicks the player with this Steam ID.</summary>
     Public Function Kick_Player(ID As Long, Reason As String) As Boolean
-        Return Send(CMD_Kick, ID, Quote(Reason))
+        Return Logged(Send(CMD_Kick, ID, Quote(Reason)), ID, ePlayerLog_Type.Kick, Reason)
     End Function
 
     ''' <summary>Kicks every online player.</summary>
@@ -262,16 +262,22 @@ Public Class Telnet
     End Function
 
     Public Function UnBan_Player(ID As Long) As Boolean
-        Return Send(CMD_UnBan, ID)
+        Return Logged(Send(CMD_UnBan, ID), ID, ePlayerLog_Type.Info, "Unban")
     End Function
 
     ''' <summary>Mutes the player with this Steam ID for the duration as the duration dialog gives it.</summary>
     Public Function Mute_Player(ID As Long, Duration As String) As Boolean
-        Return Send(CMD_Mute, ID, Quote(Duration))
+        Return Logged(Send(CMD_Mute, ID, Quote(Duration)), ID, ePlayerLog_Type.Info, "Mute " & Duration)
     End Function
 
     Public Function UnMute_Player(ID As Long) As Boolean
-        Return Send(CMD_UnMute, ID)
+        Return Logged(Send(CMD_UnMute, ID), ID, ePlayerLog_Type.Info, "Unmute")
+    End Function
+
+    ''' <summary>A command on a player that was sent goes into the player log (Type, Text); gives Sent back.</summary>
+    Private Shared Function Logged(Sent As Boolean, ID As Long, Type As ePlayerLog_Type, Text As String) As Boolean
+        If Sent Then Player_Log_DataAccess.Add_s(ID, Type, Text)
+        Return Sent
     End Function
 
     Public Function Change_Player_Role(ID As Long, Role As ePlayerRole) As Boolean

@@ -102,7 +102,7 @@ Public Class Telnet_Ergebnis_Extraction
             Args = SplitArgs(Line.Substring(Out_Player.Length))
             If Args.Count < 4 OrElse Not Long.TryParse(Args(0), SteamID) Then Exit Sub
             Dim InList = m_PlayersLeft > 0
-            RaiseEvent SetPlayer(SteamID, True, Args(3), ePlayfieldLogAction.Refresh, If(InList, m_OnlineCount, 0), Args(2))
+            Set_Player(SteamID, True, Args(3), ePlayfieldLogAction.Refresh, If(InList, m_OnlineCount, 0), Args(2))
             If InList Then
                 m_ListedPlayers.Add(SteamID)
                 m_PlayersLeft -= 1
@@ -112,7 +112,7 @@ Public Class Telnet_Ergebnis_Extraction
         ElseIf Line.StartsWith(Out_Login) Then
             Args = SplitArgs(Line.Substring(Out_Login.Length))
             If Args.Count < 1 OrElse Not Long.TryParse(Args(0), SteamID) Then Exit Sub
-            RaiseEvent SetPlayer(SteamID, True, "", ePlayfieldLogAction.Enter_Server, 0, If(Args.Count > 1, Args(1), ""))
+            Set_Player(SteamID, True, "", ePlayfieldLogAction.Enter_Server, 0, If(Args.Count > 1, Args(1), ""))
             Dim Config = Sys.Sys.DStore.Config
             If Config.ActivateEmergencyWarp AndAlso Config.ActivateEmergencyWarpOnLogin Then
                 Dim Player = Sys.Sys.DStore.Player_Col.Find_SteamID(SteamID)
@@ -122,13 +122,13 @@ Public Class Telnet_Ergebnis_Extraction
         ElseIf Line.StartsWith(Out_Logout) Then
             Args = SplitArgs(Line.Substring(Out_Logout.Length))
             If Args.Count < 1 OrElse Not Long.TryParse(Args(0), SteamID) Then Exit Sub
-            RaiseEvent SetPlayer(SteamID, False, "", ePlayfieldLogAction.Leave_Server, 0, If(Args.Count > 1, Args(1), ""))
+            Set_Player(SteamID, False, "", ePlayfieldLogAction.Leave_Server, 0, If(Args.Count > 1, Args(1), ""))
 
         ElseIf Line.StartsWith(Out_EnterPlayfield) OrElse Line.StartsWith(Out_LeavePlayfield) Then
             Dim Enter = Line.StartsWith(Out_EnterPlayfield)
             Args = SplitArgs(Line.Substring(If(Enter, Out_EnterPlayfield, Out_LeavePlayfield).Length))
             If Args.Count < 2 OrElse Not Long.TryParse(Args(0), SteamID) Then Exit Sub
-            RaiseEvent SetPlayer(SteamID, True, Args(1), If(Enter, ePlayfieldLogAction.Enter_Playfield, ePlayfieldLogAction.Leave_Playfield), 0, "")
+            Set_Player(SteamID, True, Args(1), If(Enter, ePlayfieldLogAction.Enter_Playfield, ePlayfieldLogAction.Leave_Playfield), 0, "")
 
         ElseIf Line.StartsWith(Out_Processes) Then
             m_ProcessesLeft = CInt(Val(Line.Substring(Out_Processes.Length)))
@@ -146,11 +146,18 @@ Public Class Telnet_Ergebnis_Extraction
         End If
     End Sub
 
+    ''' <summary>Writes the changes of a known player that the line tells (PlayerActivity_DataAccess.Add_Changes_s), then raises SetPlayer.</summary>
+    Private Sub Set_Player(SteamID As Long, Online As Boolean, Playfield As String, LogAction As ePlayfieldLogAction, OnlineCount As Integer, Name As String)
+        Dim P = Sys.Sys.DStore.Player_Col.Find_SteamID(SteamID)
+        If Not P.IsEmpty Then PlayerActivity_DataAccess.Add_Changes_s(P, Online, Playfield, Name)
+        RaiseEvent SetPlayer(SteamID, Online, Playfield, LogAction, OnlineCount, Name)
+    End Sub
+
     ''' <summary>After a complete player list: the players the tool holds online who are not in it have left.</summary>
     Private Sub SetUnlistedOffline()
         Dim Gone = Sys.Sys.DStore.Player_Col.Where(Function(p) p.Online AndAlso Not m_ListedPlayers.Contains(p.Id)).Select(Function(p) p.Id).ToList()
         For Each SteamID In Gone
-            RaiseEvent SetPlayer(SteamID, False, "", ePlayfieldLogAction.Leave_Server, m_OnlineCount, "")
+            Set_Player(SteamID, False, "", ePlayfieldLogAction.Leave_Server, m_OnlineCount, "")
         Next
     End Sub
 

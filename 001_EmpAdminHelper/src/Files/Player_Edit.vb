@@ -65,6 +65,7 @@ Namespace Player_Edit
                 End If
             End If
             If Not Ok Then Log.Log(Reason & " of player " & Player.Id & " failed: " & Meldung, Log.eTyp.Warning, "Player_Edit")
+            If Ok Then Player_Log_DataAccess.Add_s(Player.Id, ePlayerLog_Type.Info, Reason & " (player file)")
             GameFile.LoadPlayer_Binary(Player.Id)
             Return Ok
         End Function
@@ -98,6 +99,7 @@ Namespace Player_Edit
             If WriteLog Then
                 Log.Log(String.Format("Warp of {0} ({1}) to {2} {3}{4}: {5}", Player.Name, SteamID, Playfield, Target.ToText,
                                       If(Ok, "", " failed"), LogText), Log.eTyp.Information, "Player_Edit")
+                If Ok Then Player_Log_DataAccess.Add_s(SteamID, ePlayerLog_Type.Info, "Warp to " & Playfield & " " & Target.ToText & ": " & LogText)
             End If
             Return Ok
         End Function
@@ -109,6 +111,7 @@ Namespace Player_Edit
         Public Function BanPlayer(SteamID As Long, Duration As String) As Boolean
             Dim Sent = Sys.Telnet_Con.Send_Command(Telnet.CMD_Ban & " " & SteamID & " " & Telnet.Quote(Duration))
             If Not Sent Then Return False
+            Player_Log_DataAccess.Add_s(SteamID, ePlayerLog_Type.Ban, Duration)
             Dim Player = Sys.DStore.Player_Col.Find_SteamID(SteamID)
             If Not Player.IsEmpty Then
                 Player.Baned = True
@@ -173,6 +176,7 @@ Namespace Player_Edit
                                     Player.Letzte_Reset = Now
                                     Player.Inventar_Col = New clsInventar_Col
                                     Log.Log("Restart given to " & Player.Name & " (" & Player.Id & ")", Log.eTyp.Information, "Player_Edit")
+                                    Player_Log_DataAccess.Add_s(Player.Id, ePlayerLog_Type.Info, "Restart")
                                     Return True
                                 Catch ex As Exception
                                     Log.Log_Exception(ex, "Restart of player " & Player.Id, "Player_Edit")

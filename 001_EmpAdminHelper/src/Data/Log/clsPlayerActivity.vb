@@ -62,6 +62,31 @@ Public Class PlayerActivity_DataAccess
         End Using
     End Function
 
+    ''' <summary>
+    ''' Writes what the server tells of the player before the caller takes it over: going on- or offline, another
+    ''' playfield (Before: the old one, After: the new one) and another name, which is taken over at once. A playfield
+    ''' or name not given ("") or not known before is no change.
+    ''' </summary>
+    Public Shared Sub Add_Changes_s(Player As clsPlayer, Online As Boolean, Playfield As String, Name As String)
+        Dim Rows As New List(Of clsPlayerActivity)
+        Dim Change = Sub(Activity As ePlayerActivityType, Before As String, After As String)
+                         If Trim(Before) <> "" AndAlso Trim(After) <> "" AndAlso Trim(Before) <> Trim(After) Then
+                             Rows.Add(New clsPlayerActivity With {.DateT = Now, .Player_ID = Player.Id, .Activity = Activity, .Before = Trim(Before), .After = Trim(After)})
+                         End If
+                     End Sub
+        Change(ePlayerActivityType.Online, Player.Online.ToString(), Online.ToString())
+        Change(ePlayerActivityType.Playfield, Player.Playfield, Playfield)
+        Change(ePlayerActivityType.Name, Player.Name, Name)
+        If Rows.Count = 0 Then Exit Sub
+        If Rows.Any(Function(x) x.Activity = ePlayerActivityType.Name) Then Player.Name = Trim(Name)
+        Using da As New PlayerActivity_DataAccess
+            For Each Row In Rows
+                da.Add(Row)
+            Next
+            da.SaveChanges()
+        End Using
+    End Sub
+
     Public Overrides Function Remove_Old(Days As Integer) As Boolean
         Return Remove_Older(Of clsPlayerActivity)(Function(x) x.DateT, Days)
     End Function

@@ -34,6 +34,13 @@ Public Class Player_Log_DataAccess
         End Using
     End Function
 
+    ''' <summary>Writes what the tool did to the player (Steam ID), with his name as Player_Col holds it.</summary>
+    Public Shared Sub Add_s(Player_ID As Long, Type As ePlayerLog_Type, Text As String)
+        Using da As New Player_Log_DataAccess
+            da.Add(New clsPlayer_Log With {.DateT = Now, .Player_ID = Player_ID, .Name = Sys.DStore.Player_Col.Find_SteamID(Player_ID).Name, .Type = Type, .Text = Text}, True)
+        End Using
+    End Sub
+
     Public Overrides Function Remove_Old(Days As Integer) As Boolean
         Return Remove_Older(Of clsPlayer_Log)(Function(x) x.DateT, Days)
     End Function
