@@ -26,6 +26,8 @@ Partial Public Class GameServer
     Public ReadOnly StructureBlocks As New Dictionary(Of Integer, Dictionary(Of Integer, Integer))
     ''' <summary>Where the structures are (by id): NS, Height, EW and rotation; unlisted ones are at 0 / 0 / 0.</summary>
     Public ReadOnly StructurePositions As New Dictionary(Of Integer, ModEntityPos)
+    ''' <summary>The FPS, memory, chunks and devices of the loaded playfields by name; an unlisted one has none. Players and structures are counted from State.</summary>
+    Public ReadOnly PlayfieldLoad As New Dictionary(Of String, ModPlayfieldStats)
     ''' <summary>Every message the mod port received, in order. Lock State.SyncRoot to read it.</summary>
     Public ReadOnly ModRequests As New List(Of ModPackage)
 
@@ -232,6 +234,22 @@ Partial Public Class GameServer
                     Else
                         Result.Add(Err)
                     End If
+                Case SCmd.Request_Playfield_Stats
+                    Dim Name = Request.GetData(Of PString)().pstr
+                    If State.Playfields.Contains(Name) Then
+                        Dim Load = If(PlayfieldLoad.ContainsKey(Name), PlayfieldLoad(Name), New ModPlayfieldStats)
+                        Result.Add(New ModPackage(SCmd.Event_Playfield_Stats, No, New ModPlayfieldStats With {.Playfield = Name, .FPS = Load.FPS, .Memory = Load.Memory,
+                            .Chunks = Load.Chunks, .Devices = Load.Devices, .Players = State.Players.Where(Function(x) x.Online AndAlso x.Playfield = Name).Count(),
+                            .Structs = State.Structures.Where(Function(x) x.Playfield = Name).Count()}))
+                    Else
+                        Result.Add(Err)
+                    End If
+                Case SCmd.Request_AlliancesAll
+                    Dim Alliances As New ModAllianceList
+                    For Each F In State.Factions
+                        Alliances.Alliances.AddRange(F.Allies.Select(Function(x) New ModAlliance With {.Faction1 = F.Id, .Faction2 = x}))
+                    Next
+                    Result.Add(New ModPackage(SCmd.Event_AlliancesAll, No, Alliances))
                 Case SCmd.Request_Player_SetInventory
                     Dim Inventory = Request.GetData(Of ModInventory)()
                     Inventories(Inventory.PlayerId) = Inventory.Items

@@ -22,6 +22,8 @@ Public Class GsFaction
     Public Id As Integer
     Public Abbrev As String
     Public Name As String
+    ''' <summary>The ids of the factions allied with this one.</summary>
+    Public Allies As New List(Of Integer)
 End Class
 
 ''' <summary>One structure (base, ship...) of the server.</summary>

@@ -119,6 +119,7 @@ Public Class GameFileTests
         End Using
         Assert.True(GameFile.LoadGamedat_Binary(Msg))
         Assert.Equal({"ABC", "DEF", ""}, {7, 8, 9}.Select(Function(i) If(Faction_DataAccess.GetEntity_s(i).Abreviation, "")))
+        Assert.Equal({"7 OLD ABC", "8  DEF", "9 GONE "}, FactionActivity_DataAccess.GetAll_s().Select(Function(x) String.Join(" ", x.Faction_ID, x.Before, x.After)).OrderBy(Function(x) x))
 
         Sys.DStore.Player_Col.AddRange({New clsPlayer With {.Id = 1}, New clsPlayer With {.Id = 2}, New clsPlayer With {.Id = 3, .Baned = True}, New clsPlayer With {.Id = 4, .Role = ePlayerRole.Moderator}})
         Assert.False(GameFile.LoadAdminConfig_File())

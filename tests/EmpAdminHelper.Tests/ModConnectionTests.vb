@@ -43,13 +43,20 @@ Public Class ModConnectionTests
     End Sub
 
     <Fact>
-    Public Sub GetCoordinates_UpdatesPlayer_AndStructureInStore()
+    Public Sub GetCoordinates_UpdatesPlayer_AndStructureInStore_AndLogsThem()
         Using R As New Rig
-            Dim P As New clsPlayer With {.Id = 76561, .Private_ID = 101}
+            Dim P As New clsPlayer With {.Id = 76561, .Private_ID = 101, .Name = "Ann"}
             Sys.DStore.Player_Col.Add(P)
+            With Sys.DStore.Config
+                .Activate_Coordinate_Logs = True : .Intruder_Log_Active = True : .CombatLog_OrbitDistance = 10
+            End With
+            Using da As New Structure_DataAccess ' Bob's base, 4 away from where Ann will be
+                da.Add(New clsStructure With {.Id = 6000, .Playfield = "Alpha", .Owner_Typ = eOwnership.Privat, .Owner_ID = 102}, True)
+            End Using
             Assert.Equal(eTCPAntwortResult.Ok, R.Tmd.GetCoordinatesAndWait(101))
             Assert.Equal({1, 2, 3}, {P.Coordinates.NS, P.Coordinates.Height, P.Coordinates.EW})
             Assert.Equal("Alpha", P.Playfield)
+            Assert.Equal(6000L, Intruder_Log_DataAccess.GetAll_s().Single(Function(x) x.Player_ID = 76561).Intruded_Structure_ID)
 
             Using da As New Structure_DataAccess
                 da.Add(New clsStructure With {.Id = 5000, .Playfield = "Alpha"}, True)
@@ -60,6 +67,8 @@ Public Class ModConnectionTests
             Dim S = Structure_DataAccess.GetEntity_s(5000)
             Assert.Equal({10, 20, 30}, {S.Coordinates.NS, S.Coordinates.Height, S.Coordinates.EW})
             Assert.Equal("Beta", S.Playfield)
+            Assert.Equal({"101 Ann Alpha 1 / 2 / 3", "5000  Beta 10 / 20 / 30"},
+                         Entity_Coordinates_Log_DataAccess.GetAll_s().Select(Function(x) String.Join(" ", x.ID, x.Name, x.Playfield, x.Coordinates.ToText)))
 
             Assert.Equal(eTCPAntwortResult.Error, R.Tmd.GetCoordinatesAndWait(999)) ' the server knows no such entity
         End Using
@@ -165,6 +174,11 @@ Public Class ModConnectionTests
             Dim S = Structure_DataAccess.GetEntity_s(5000)
             Assert.Equal({"Base", "Alpha"}, {S.Name, S.Playfield})
             Assert.Equal(eOwnership.Privat, S.Owner_Typ)
+            R.Server.State.Structures(0).Name = "Fort"
+            R.Server.State.Structures(0).Playfield = "Beta"
+            Assert.Equal(eTCPAntwortResult.Ok, R.Tmd.GetStructureUpdateAndWait("Beta"))
+            Dim Moved = Structure_Log_DataAccess.GetID_s(5000).Single()
+            Assert.Equal({"Fort", "Alpha", "Beta"}, {Moved.New_Name, Moved.Old_Playfield, Moved.New_Playfield})
 
             Assert.True(R.Tmd.LoadPlayfieldAndWait("Gamma"))
             WaitFor(Function() R.Tmd.OnlinePlayfields.Contains("Gamma"))
@@ -176,6 +190,21 @@ Public Class ModConnectionTests
             Assert.True(Structure_DataAccess.GetEntity_s(5000).Deleted)
             Assert.Equal(eTCPAntwortResult.Ok, R.Tmd.Player_SetPosition(101, New clsCoordinates(5, 6, 7), New clsRotation(0, 90, 0), 5))
             Assert.Equal({7.0F, 6.0F, 5.0F}, {R.Ann.X, R.Ann.Y, R.Ann.Z})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ReloadAll_WritesTheAlliancesThatChanged()
+        Using R As New Rig
+            Dim A As New GS.GsFaction With {.Id = 8}, B As New GS.GsFaction With {.Id = 9}
+            R.Server.State.Factions.AddRange({A, B})
+            A.Allies.Add(7)
+            R.Tmd.ReloadAll()
+            A.Allies.Clear()
+            B.Allies.Add(8)
+            R.Tmd.ReloadAll()
+            R.Tmd.ReloadAll() ' nothing changed
+            Assert.Equal({"7 8 True", "8 9 True", "7 8 False"}, AllianceDifference_DataAccess.GetAll_s().Select(Function(x) String.Join(" ", x.Faction1_ID, x.Faction2_ID, x.Allied)))
         End Using
     End Sub
 

@@ -171,3 +171,28 @@ Public Class ModEntityFaction
     <ProtoMember(1)> Public Id As Integer
     <ProtoMember(2)> Public Faction As FactionData
 End Class
+
+''' <summary>The load of one loaded playfield (Event_Playfield_Stats, the answer to Request_Playfield_Stats with its name).</summary>
+<ProtoContract>
+Public Class ModPlayfieldStats
+    <ProtoMember(1)> Public Playfield As String
+    <ProtoMember(2)> Public FPS As Single
+    <ProtoMember(3)> Public Memory As Long
+    <ProtoMember(4)> Public Players As Integer
+    <ProtoMember(5)> Public Chunks As Integer
+    <ProtoMember(6)> Public Devices As Integer
+    <ProtoMember(7)> Public Structs As Integer
+End Class
+
+''' <summary>Two allied factions by their ids.</summary>
+<ProtoContract>
+Public Class ModAlliance
+    <ProtoMember(1)> Public Faction1 As Integer
+    <ProtoMember(2)> Public Faction2 As Integer
+End Class
+
+''' <summary>The alliances between factions (Event_AlliancesAll, the answer to Request_AlliancesAll).</summary>
+<ProtoContract>
+Public Class ModAllianceList
+    <ProtoMember(1)> Public Alliances As New List(Of ModAlliance)
+End Class

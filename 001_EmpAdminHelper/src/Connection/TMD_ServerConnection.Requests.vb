@@ -26,11 +26,15 @@ Partial Public Class TMD_ServerConnection
         Return eTCPAntwortResult.Ok
     End Function
 
-    ''' <summary>Asks for the online players, the loaded playfields and all structures, and waits for the three answers.</summary>
+    ''' <summary>
+    ''' Asks for the online players, the loaded playfields, all structures and the alliances (changes of which go into
+    ''' the alliance differences), and waits for the four answers.
+    ''' </summary>
     Public Overridable Sub ReloadAll()
         Dim Waiters = {BeginRequest(SCmd.Request_Player_List, Nothing),
                        BeginRequest(SCmd.Request_Playfield_List, Nothing),
-                       BeginRequest(SCmd.Request_GlobalStructure_List, New PString(""))}
+                       BeginRequest(SCmd.Request_GlobalStructure_List, New PString("")),
+                       BeginRequest(SCmd.Request_AlliancesAll, Nothing)}
         For Each W In Waiters
             EndRequest(W, -1)
         Next
@@ -50,9 +54,15 @@ Partial Public Class TMD_ServerConnection
         Return Request(SCmd.Request_Load_Playfield, New ModPlayfieldLoad With {.Playfield = Playfield, .Seconds = Seconds}, False)
     End Function
 
+    ''' <summary>Asks for the load of the loaded playfield; the answer (Event_Playfield_Stats) goes into the playfield statistics.</summary>
+    Public Function GetPlayfield_Stats(Playfield As String) As eTCPAntwortResult
+        Return Request(SCmd.Request_Playfield_Stats, New PString(Playfield), False)
+    End Function
+
     ''' <summary>
     ''' Fetches where the entity is: a player (by his entity id) gets his coordinates and playfield in Player_Col, a
-    ''' structure in the Struct store. A failure is logged with LogTyp.
+    ''' structure in the Struct store; both go into the coordinates log, and a player near another's structure into
+    ''' the intruder log (see Receive_Position). A failure is logged with LogTyp.
     ''' </summary>
     Public Function GetCoordinatesAndWait(Id As Integer, Optional LogTyp As Log.eTyp = Log.eTyp.Information) As eTCPAntwortResult
         Dim Result = Request(SCmd.Request_Entity_PosAndRot, New ModEntity With {.Id = Id}, True)

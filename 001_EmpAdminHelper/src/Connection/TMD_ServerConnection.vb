@@ -215,6 +215,12 @@ Partial Public Class TMD_ServerConnection
                     m_YesNoDialogs.Remove(Package.RequestNo)
                 End SyncLock
                 RaiseEvent DialogAnswer_Yes_No(PlayerId, Package.GetData(Of ModDialogAnswer)().ButtonIdx = 0)
+            Case SCmd.Event_Playfield_Stats
+                Dim Stats = Package.GetData(Of ModPlayfieldStats)()
+                Write(New Statistics_Playfield_DataAccess, {New clsStatistics_Playfield With {.DateT = Now, .Playfield = If(Stats.Playfield, ""), .FPS = Stats.FPS,
+                      .Memory = Stats.Memory, .Players = Stats.Players, .Chunks = Stats.Chunks, .Devices = Stats.Devices, .Structs = Stats.Structs}})
+            Case SCmd.Event_AlliancesAll
+                AllianceDifference_DataAccess.Update_s(Package.GetData(Of ModAllianceList)().Alliances.Select(Function(x) Tuple.Create(x.Faction1, x.Faction2)))
         End Select
     End Sub
 
@@ -346,12 +352,17 @@ Partial Public Class TMD_ServerConnection
         Coordinates.EW = CInt(EW)
     End Sub
 
-    ''' <summary>The position of an entity: a player's (by entity id) in Player_Col, else a structure's in the Struct store.</summary>
+    ''' <summary>
+    ''' The position of an entity: a player's (by entity id) in Player_Col, else a structure's in the Struct store; it
+    ''' goes into the coordinates log, and the structures of others near a player into the intruder log.
+    ''' </summary>
     Private Shared Sub Receive_Position(Pos As ModEntityPos)
         Dim P = Sys.DStore.Player_Col.Find_PrivateID(Pos.Id)
         If Not P.IsEmpty Then
             Set_Coordinates(P.Coordinates, Pos.NS, Pos.Height, Pos.EW)
             If Not String.IsNullOrEmpty(Pos.Playfield) Then P.Playfield = Pos.Playfield
+            Log_Coordinates({Coordinates_Row(Pos.Id, P.Name, P.Playfield, P.Coordinates)})
+            Log_Intruders(P)
             Exit Sub
         End If
         Using da As New Structure_DataAccess
@@ -361,14 +372,49 @@ Partial Public Class TMD_ServerConnection
             S.Rotation = New clsRotation(Pos.RotX, Pos.RotY, Pos.RotZ)
             If Not String.IsNullOrEmpty(Pos.Playfield) Then S.Playfield = Pos.Playfield
             da.SaveChanges()
+            Log_Coordinates({Coordinates_Row(S.Id, S.Name, S.Playfield, S.Coordinates)})
+        End Using
+    End Sub
+
+    Private Shared Function Coordinates_Row(ID As Long, Name As String, Playfield As String, Coordinates As clsCoordinates) As clsEntity_Coordinates_Log
+        Return New clsEntity_Coordinates_Log With {.ID = ID, .DateT = Now, .Name = Name, .Playfield = Playfield,
+            .Coordinates = New clsCoordinates(Coordinates.NS, Coordinates.Height, Coordinates.EW)}
+    End Function
+
+    ''' <summary>Writes the positions into the coordinates log while Activate_Coordinate_Logs is on.</summary>
+    Private Shared Sub Log_Coordinates(Rows As IEnumerable(Of clsEntity_Coordinates_Log))
+        If Sys.DStore.Config.Activate_Coordinate_Logs Then Write(New Entity_Coordinates_Log_DataAccess, Rows)
+    End Sub
+
+    ''' <summary>
+    ''' While Intruder_Log_Active is on: the structures of other players and player factions near the player (on a
+    ''' planet within CombatLog_PlanetDistance, else within CombatLog_OrbitDistance) go into the intruder log.
+    ''' </summary>
+    Private Shared Sub Log_Intruders(P As clsPlayer)
+        Dim Config = Sys.DStore.Config
+        If Not Config.Intruder_Log_Active Then Exit Sub
+        Dim Distance = If(Sys.DStore.Playfield_Planets.ContainsKey(If(P.Playfield, "")), Config.CombatLog_PlanetDistance, Config.CombatLog_OrbitDistance)
+        Write(New Intruder_Log_DataAccess, Structure_DataAccess.Get_EnemyStructures_Nearby_s(P, Distance, True).
+              Select(Function(S) New clsIntruder_Log With {.DateT = Now, .Player_ID = P.Id, .Intruded_Structure_ID = S.Id}).ToList())
+    End Sub
+
+    ''' <summary>Adds the rows (if any) through the data access and saves; the access is disposed.</summary>
+    Private Shared Sub Write(da As BaseDataAccess, Rows As IEnumerable(Of BaseEntity))
+        Using da
+            For Each Row In Rows
+                da.Add(Row)
+            Next
+            If Rows.Any() Then da.SaveChanges()
         End Using
     End Sub
 
     ''' <summary>
     ''' A structure list into the Struct store: listed structures are added or updated; those of the listed playfield
-    ''' (of all playfields when the list names none) that are not listed are marked Deleted.
+    ''' (of all playfields when the list names none) that are not listed are marked Deleted. A known structure with
+    ''' another name or playfield goes into the structure log, one new or moved into the coordinates log.
     ''' </summary>
     Private Shared Sub Receive_Structures(List As ModStructureList)
+        Dim Changed As New List(Of clsStructure_Log), Moved As New List(Of clsEntity_Coordinates_Log)
         Using da As New Structure_DataAccess
             Dim Listed As New HashSet(Of Long)
             For Each Info In List.Structures
@@ -376,7 +422,11 @@ Partial Public Class TMD_ServerConnection
                 If S Is Nothing Then
                     S = New clsStructure With {.Id = Info.Id, .Created_Date = Now}
                     da.Add(S)
+                ElseIf S.Name <> Info.Name OrElse S.Playfield <> Info.Playfield Then
+                    Changed.Add(New clsStructure_Log With {.ID = S.Id, .DateT = Now, .New_Name = Info.Name, .Old_Playfield = S.Playfield, .New_Playfield = Info.Playfield,
+                                .Coordinates = New clsCoordinates(CInt(Info.NS), CInt(Info.Height), CInt(Info.EW))})
                 End If
+                Dim Was = S.Playfield & " " & S.Coordinates.ToText
                 S.Name = Info.Name
                 S.Typ = CType(Info.Type, eStruct_Type)
                 S.Playfield = Info.Playfield
@@ -386,6 +436,7 @@ Partial Public Class TMD_ServerConnection
                 S.Aktiv = Info.Powered
                 S.Deleted = False
                 Listed.Add(Info.Id)
+                If Was <> S.Playfield & " " & S.Coordinates.ToText Then Moved.Add(Coordinates_Row(S.Id, S.Name, S.Playfield, S.Coordinates))
             Next
             For Each S In da.GetAll.Cast(Of clsStructure)().Where(Function(x) Not x.Deleted AndAlso Not Listed.Contains(x.Id) AndAlso
                                                                      (String.IsNullOrEmpty(List.Playfield) OrElse x.Playfield = List.Playfield))
@@ -393,6 +444,8 @@ Partial Public Class TMD_ServerConnection
             Next
             da.SaveChanges()
         End Using
+        Write(New Structure_Log_DataAccess, Changed)
+        Log_Coordinates(Moved)
     End Sub
 
 #End Region

@@ -144,7 +144,8 @@ Namespace GameFile
 #Region "Save game"
         ''' <summary>
         ''' Takes the factions of the save game's faction file (GamedatFile in Save_Game_Path) into the Faction store: new
-        ''' ones are added, abbreviations updated, factions no longer in the file removed. The file's layout (the tool's
+        ''' ones are added, abbreviations updated, factions no longer in the file removed, and each of these goes into the
+        ''' faction activities (Before / After: the abbreviation, "" for none). The file's layout (the tool's
         ''' own, as BinaryWriter writes it): Int32 count, then per faction Int32 id and a string abbreviation. False, with
         ''' the reason in Meldung, when it cannot be read.
         ''' </summary>
@@ -165,20 +166,27 @@ Namespace GameFile
                         Factions(Id) = Reader.ReadString()
                     Next
                 End Using
-                Using DA As New Faction_DataAccess
+                Using DA As New Faction_DataAccess, Activities As New FactionActivity_DataAccess
+                    Dim Activity = Sub(Id As Long, Before As String, After As String)
+                                       If If(Before, "") <> If(After, "") Then Activities.Add(New clsFactionActivity With {.DateT = Now, .Faction_ID = CInt(Id), .Before = If(Before, ""), .After = If(After, "")})
+                                   End Sub
                     Dim Known = DA.GetAll.Cast(Of clsFaction)().ToList()
                     For Each Faction In Known.Where(Function(x) Not Factions.ContainsKey(x.Id))
                         DA.Remove(Faction, False)
+                        Activity(Faction.Id, Faction.Abreviation, "")
                     Next
                     For Each Entry In Factions
                         Dim Faction = Known.FirstOrDefault(Function(x) x.Id = Entry.Key)
                         If Faction Is Nothing Then
                             DA.Add(New clsFaction With {.Id = Entry.Key, .Abreviation = Entry.Value})
+                            Activity(Entry.Key, "", Entry.Value)
                         Else
+                            Activity(Entry.Key, Faction.Abreviation, Entry.Value)
                             Faction.Abreviation = Entry.Value
                         End If
                     Next
                     DA.SaveChanges()
+                    Activities.SaveChanges()
                 End Using
                 Return True
             Catch ex As Exception
