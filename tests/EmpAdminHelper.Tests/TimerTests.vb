@@ -228,6 +228,35 @@ Public Class TimerTests
     End Sub
 
     <Fact>
+    Public Sub Tick_WritesStatistics_AndDropsOldRows()
+        Using R As New Rig(Folder)
+            Dim Ann As New GameServer.GsPlayer With {.SteamID = "76561", .EntityId = 101, .Playfield = "Alpha"}
+            R.Server.State.Players.Add(Ann)
+            R.Server.PlayfieldLoad("Alpha") = New ModPlayfieldStats With {.FPS = 30, .Memory = 900, .Chunks = 4, .Devices = 5}
+            R.Processes = {New clsProzess With {.Memory = 2048, .ProcessorTime = 12.5}, New clsProzess With {.Memory = 1024, .ProcessorTime = 20}}
+            With Sys.DStore.Config
+                .API_IP = "127.0.0.1" : .API_Port = R.Server.ModListenPort : .Mod_WaitForAnswerTimeout = 5
+                .DediStats_Minutes = 10 : .PlayfieldStats_Minutes = 10 : .KeepBigDataForDays = 3
+            End With
+            Using da As New Statistics_Dedi_DataAccess
+                da.Add(New clsStatistics_Dedi With {.EventTime = Now.AddDays(-4)}, True)
+            End Using
+            Sys.TMD_Server = New TMD_ServerConnection
+            Assert.True(Sys.TMD_Server.Connect())
+            Assert.True(Sys.TMD_Server.LoadPlayfieldAndWait("Alpha"))
+            R.Server.SendPlayerEvent(Sync.SCmd.Event_Player_Connected, Ann)
+            WaitFor(Function() Sys.DStore.OnlinePlayer_Col.Count = 1)
+
+            R.Timer.Start_Global()
+            WaitFor(Function() Statistics_Playfield_DataAccess.GetAll_s().Count = 1)
+            Dim Pf = Statistics_Playfield_DataAccess.GetAll_s().Single()
+            Assert.Equal({"Alpha", "30", "900", "1", "4", "5", "0"}, {Pf.Playfield, CStr(Pf.FPS), CStr(Pf.Memory), CStr(Pf.Players), CStr(Pf.Chunks), CStr(Pf.Devices), CStr(Pf.Structs)})
+            Dim Dedi = Statistics_Dedi_DataAccess.GetAll_s().Single() ' the old sample is gone
+            Assert.Equal({3, 32.5, 1, 1}, {Dedi.MemoryUsedMB, Dedi.ProcessorTime, Dedi.ActivePlayer, Dedi.PlayfieldCount})
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PlayerCleanup_RemovesOldCopies_BackupTool_CopiesTheStores()
         Using R As New Rig(Folder)
             Dim C = Sys.DStore.Config

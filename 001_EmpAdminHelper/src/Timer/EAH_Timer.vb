@@ -4,7 +4,8 @@ Imports System.Threading
 ''' The tool's clock (Sys.Timers). While started (Start_Global) it ticks once a second on a worker thread: it carries
 ''' out each active timetable entry of Sys.DStore.Timetable_Col whose time has come, once (a Specific_Time entry is
 ''' then taken out of the timetable; a repeating entry due several times while the clock stood runs once), runs the
-''' offline jobs of the online players unless CanStartOfflineJobs is off, and raises UpdatePlayfieldList.
+''' offline jobs of the online players unless CanStartOfflineJobs is off, raises UpdatePlayfieldList and writes the
+''' statistics and drops old log rows when they are due (Write_Logs, EAH_Timer.Logs.vb).
 ''' A tick still running when the next is due makes that one drop out. CloseTool, Reload_All and TimetableChange_*
 ''' are raised on the window's thread (Sys.AppDispatcher), the others on the clock's.
 ''' How the actions are carried out:
@@ -105,6 +106,7 @@ Public Class EAH_Timer
             m_LastCheck = Until
             If CanStartOfflineJobs Then m_OfflineJobs.Run()
             RaiseEvent UpdatePlayfieldList()
+            Write_Logs()
         Catch ex As Exception
             Log.Log_Exception(ex, "Timer")
         Finally

@@ -7,6 +7,8 @@ Public Class clsProzess
     Public Property Playfield As String = ""
     ''' <summary>Working set in kilobytes.</summary>
     Public Property Memory As Long
+    ''' <summary>The share (percent) of the machine's processors the process used since it started.</summary>
+    Public Property ProcessorTime As Double
     ''' <summary>The operating system's process (for KillRunningGame); Nothing for one the console listed.</summary>
     Friend Property Process As Process
 End Class
@@ -48,7 +50,8 @@ Public Class clsProzess_Col
         For Each P In Process.GetProcesses()
             Try
                 If P.MainModule.FileName.StartsWith(Folder, StringComparison.OrdinalIgnoreCase) Then
-                    Result.Add(New clsProzess With {.ID = P.Id, .Name = P.ProcessName, .Memory = P.WorkingSet64 \ 1024, .Process = P})
+                    Result.Add(New clsProzess With {.ID = P.Id, .Name = P.ProcessName, .Memory = P.WorkingSet64 \ 1024, .Process = P,
+                        .ProcessorTime = P.TotalProcessorTime.TotalMilliseconds * 100 / Math.Max(1, (Now - P.StartTime).TotalMilliseconds) / Environment.ProcessorCount})
                     Continue For
                 End If
             Catch ex As Exception
