@@ -84,7 +84,7 @@ Namespace Sys
         ''' <summary>The window's dispatcher; lists the windows bind to are changed through it.</summary>
         Public AppDispatcher As System.Windows.Threading.Dispatcher
 
-        ''' <summary>Chat lines fetched from the master for the console.</summary>
+        ''' <summary>The console's private list: the players' private chat lines as they come in (TMD_ServerConnection).</summary>
         Public tempChat_Col As New clsChat_Col
 
         ''' <summary>The master's chat bot options, fetched for editing on a slave.</summary>

@@ -106,7 +106,7 @@ Partial Public Class clsConfig
     Public Property PlayfieldStats_Minutes As Integer
     Public Property PlayerReload_Seconds As Integer
     Public Property StructureReload_Minutes As Integer
-    Public Property Mod_WaitForAnswerTimeout As Integer
+    Public Property Mod_WaitForAnswerTimeout As Integer = 10
     Public Property Chat_Alerts As String
     Public Property Intruder_Log_Active As Boolean
     Public Property Master_ConfigPath As String

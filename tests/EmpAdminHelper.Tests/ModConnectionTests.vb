@@ -154,6 +154,50 @@ Public Class ModConnectionTests
     End Sub
 
     <Fact>
+    Public Sub PlayerList_AtConnect_SetsOnline_AndOnlinePlayerCol()
+        Using R As New Rig
+            R.Ann.Online = True
+            Dim Ann As New clsPlayer With {.Id = 76561, .Private_ID = 101}, Bob As New clsPlayer With {.Id = 76562, .Private_ID = 102, .Online = True}
+            Sys.DStore.Player_Col.AddRange({Ann, Bob})
+            Sys.DStore.OnlinePlayer_Col.Add(New clsOnlinePlayer With {.ID = 76562})
+            R.Tmd.ReloadAll()
+            WaitFor(Function() Ann.Online AndAlso Not Bob.Online)
+            Assert.Equal(101, Sys.DStore.OnlinePlayer_Col.Single().Private_ID)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FreshConfig_WaitsForTheAnswer()
+        Using R As New Rig
+            Sys.DStore.Config = clsConfig.Load()
+            Assert.Equal(eTCPAntwortResult.Ok, R.Tmd.GetCoordinatesAndWait(101))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PlayerChat_ReachesDiscord_PrivateLineTheAlarmList()
+        Using R As New Rig
+            Sys.DStore.Player_Col.Add(New clsPlayer With {.Id = 76561, .Private_ID = 101, .Name = "Ann"})
+            With Sys.DStore.Config
+                .Discord_Token = "t" : .Discord_Public_Channel = 11 : .Discord_Admin_Channel = 22
+            End With
+            DSharpPlus.DiscordClient.ClearPosted()
+            Sys.tempChat_Col.Clear()
+            Sys.Discord.Connect()
+            Try
+                R.Server.SendChat(101, "hi")
+                R.Server.SendChat(101, "psst", Eleon.MsgChannel.SinglePlayer)
+                WaitFor(Function() DSharpPlus.DiscordClient.Posted(22).Count = 2 AndAlso Sys.tempChat_Col.Count = 1)
+            Finally
+                Sys.Discord.DeInit()
+            End Try
+            Assert.Equal({"Ann: hi"}, DSharpPlus.DiscordClient.Posted(11))
+            Assert.Equal({"hi", "psst"}, Sys.DStore.Chat_Col.Select(Function(x) x.Text))
+            Assert.Equal(eChat_Type.PM_From_Other, Sys.tempChat_Col.Single().Type)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub StructureList_FillsStore_MarksMissingDeleted_AndCommandsChangeServer()
         Using R As New Rig
             Using da As New Structure_DataAccess

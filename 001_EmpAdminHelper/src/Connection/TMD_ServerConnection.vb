@@ -8,7 +8,8 @@ Imports EmpAdminHelper.Sync
 ''' The connection to the server-side mod (Sys.TMD_Server) at API_IP:API_Port of the config: requests go as
 ''' ModPackage messages (SCmd ids, protobuf bodies); a request that waits gets the answer with its request number
 ''' within Mod_WaitForAnswerTimeout seconds (Ok, Error, or NoAnswer). What the server sends on its own comes in on a
-''' reader thread: chat lines (into DStore.Chat_Col, the chat log and the Chat_Received event), player connects, disconnects and
+''' reader thread: chat lines (into DStore.Chat_Col, the chat log, Discord and the Chat_Received event; a player's private line
+''' also into Sys.tempChat_Col), player connects, disconnects and
 ''' playfield changes (into Player_Col, OnlinePlayer_Col, OnlinePlayerIds and the playfield log), loaded playfields,
 ''' and the answers of yes/no dialogs (DialogAnswer_Yes_No); the server console hears of them through Sys.IUIEvents.
 ''' On a remote slave tool SyncClientHandler takes its place.
@@ -192,8 +193,9 @@ Partial Public Class TMD_ServerConnection
                 Dim Info = Package.GetData(Of ModPlayerInfo)()
                 OnUiThread(Sub() Receive_Player(Package.Cmd, Info))
             Case SCmd.Event_Player_List
-                Replace_Items(OnlinePlayerIds, Package.GetData(Of ModIdList)().Ids)
-                OnUiThread(Sub() UIEvents()?.SetOnlinePlayers())
+                Dim Ids = Package.GetData(Of ModIdList)().Ids
+                Replace_Items(OnlinePlayerIds, Ids)
+                OnUiThread(Sub() Receive_PlayerList(Ids))
             Case SCmd.Event_Playfield_List
                 Replace_Items(OnlinePlayfields, Package.GetData(Of ModNameList)().Names)
                 OnUiThread(Sub() UIEvents()?.SetOnlinePlayfields())
@@ -253,16 +255,21 @@ Partial Public Class TMD_ServerConnection
             .Name = If(String.IsNullOrEmpty(Data.SenderNameOverride), If(Sender.Name, ""), Data.SenderNameOverride),
             .Faction = If(Sender.Faction_Abrev, ""),
             .Text = If(Data.Text, ""),
-            .Type = If(Data.SenderType = SenderType.Player, eChat_Type.Normal, eChat_Type.Server),
+            .Type = If(Data.SenderType <> SenderType.Player, eChat_Type.Server, If(Data.Channel = MsgChannel.SinglePlayer, eChat_Type.PM_From_Other, eChat_Type.Normal)),
             .Reciever = Reciever(Data.Channel),
             .Sender = If(Sender.IsEmpty, Nothing, Sender)}
         OnUiThread(Sub()
                        Sys.DStore.Chat_Col.Add(Chat)
+                       If Chat.Type = eChat_Type.PM_From_Other Then Sys.tempChat_Col.Add(Chat)
                        UIEvents()?.UpdateChat(Chat)
                    End Sub)
         Using da As New Chat_DataAccess
             da.Add(Chat, True)
         End Using
+        If Chat.Type <> eChat_Type.Server Then
+            Sys.Discord.ChatMessage(Chat, False)
+            Sys.Discord.ChatMessage(Chat, True)
+        End If
         RaiseEvent Chat_Received(Chat)
     End Sub
 
@@ -313,6 +320,26 @@ Partial Public Class TMD_ServerConnection
             OnlinePlayerIds.Remove(P.Private_ID)
             If P.Online Then OnlinePlayerIds.Add(P.Private_ID)
         End SyncLock
+        Set_OnlinePlayer(P)
+        UIEvents()?.SetOnlinePlayers()
+        UIEvents()?.Reload_Playfield_List()
+    End Sub
+
+    ''' <summary>The list of online players (entity ids) the server sends when asked: Online of every player in Player_Col.</summary>
+    Private Sub Receive_PlayerList(Ids As List(Of Integer))
+        For Each P In Sys.DStore.Player_Col
+            If P.Online <> Ids.Contains(P.Private_ID) Then
+                P.Online = Not P.Online
+                If P.Online Then P.Online_Since = Now
+            End If
+            Set_OnlinePlayer(P)
+        Next
+        UIEvents()?.SetOnlinePlayers()
+        UIEvents()?.Reload_Playfield_List()
+    End Sub
+
+    ''' <summary>The player's entry in OnlinePlayer_Col: brought up to date while he is online, else taken out.</summary>
+    Private Shared Sub Set_OnlinePlayer(P As clsPlayer)
         Dim OP = Sys.DStore.OnlinePlayer_Col.Find_SteamID(P.Id)
         If P.Online Then
             OP.CopyFrom(P, True)
@@ -320,8 +347,6 @@ Partial Public Class TMD_ServerConnection
         Else
             Sys.DStore.OnlinePlayer_Col.Remove(OP)
         End If
-        UIEvents()?.SetOnlinePlayers()
-        UIEvents()?.Reload_Playfield_List()
     End Sub
 
     ''' <summary>Writes a playfield log row for the player where he is now; a death is logged once.</summary>

@@ -700,7 +700,7 @@ Public Class LE
                 If dtgChat.ItemsSource Is Nothing Then dtgChat.ItemsSource = Sys.DStore.Chat_Col
                 If chbAutoScroll.IsChecked Then dtgChat.ScrollIntoView(Chat)
             Else
-                If Chat.Type = eChat_Type.Private Then
+                If Chat.Type = eChat_Type.Private OrElse Chat.Type = eChat_Type.PM_From_Other Then
                     If dtgChat.ItemsSource Is Nothing Then dtgChat.ItemsSource = Sys.tempChat_Col
                     If chbAutoScroll.IsChecked Then dtgChat.ScrollIntoView(Chat)
 
