@@ -294,10 +294,11 @@ Namespace Sys
             End Try
         End Sub
 
-        ''' <summary>Stores a changed player.</summary>
+        ''' <summary>Stores a changed player; a master sends him to its slaves.</summary>
         Public Sub ExChangePlayer(Player As clsPlayer)
             If Not DStore.Player_DA.GetAll.Cast(Of clsPlayer)().Contains(Player) Then DStore.Player_DA.Add(Player)
             DStore.Player_DA.SaveChanges()
+            Synchronization.Exchange_Players({Player})
         End Sub
 
         ''' <summary>Asks for a file to open (or, with Save, to write); "" when cancelled.</summary>

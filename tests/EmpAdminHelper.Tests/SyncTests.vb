@@ -150,6 +150,36 @@ Public Class SyncTests
     End Sub
 
     <Fact>
+    Public Sub Players_ReachTheSlave_AtLogin_AndWhenChanged()
+        Using R As New Rig
+            Dim Ann As New clsPlayer With {.Id = 76561, .Name = "Ann"}
+            R.MasterStore.Player_Col.Add(Ann)
+            Assert.True(R.Slave.Connect())
+            Dim OnSlave = Sys.DStore.Player_Col.Single()
+            Assert.Equal("Ann", OnSlave.Name)
+            Ann.Name = "Anna"
+            Sys.ExChangePlayer(Ann)
+            Assert.True(Threading.SpinWait.SpinUntil(Function() OnSlave.Name = "Anna", 5000))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BackupRequest_MakesTheBackupOnTheMaster()
+        Using R As New Rig
+            Dim Game = IO.Path.Combine(Folder, "Game") & IO.Path.DirectorySeparatorChar
+            IO.Directory.CreateDirectory(Game)
+            WELLEVAN.DedicatedYamlData.Serialize(Game & "d.yaml", New WELLEVAN.DedicatedYamlData())
+            With Sys.DStore.Config ' the master's Backup reads Sys.DStore, here the same process's
+                .Game_Path = Game : .Dedicated = "d.yaml" : .Backup_Path = IO.Path.Combine(Folder, "Backup")
+            End With
+            IO.Directory.CreateDirectory(Sys.DStore.Config.Save_Game_Path)
+            Synchronization.Request_Backup()
+            Assert.True(Threading.SpinWait.SpinUntil(Function() IO.Directory.Exists(Sys.DStore.Config.Backup_Path) AndAlso
+                                                         IO.Directory.GetDirectories(Sys.DStore.Config.Backup_Path).Length = 1, 5000))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub StarterService_StartsTheTool_OnlyForTheSyncPassword()
         Dim ServiceStore As New DataStore, Started As Integer = 0
         Sys.DStore = New DataStore

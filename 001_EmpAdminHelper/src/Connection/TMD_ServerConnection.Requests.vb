@@ -168,6 +168,18 @@ Partial Public Class TMD_ServerConnection
     End Function
 
     ''' <summary>
+    ''' Spawns a copy of the structure beside it: Struct is moved by 10 / 30 / 10 (NS / Height / EW), the server exports
+    ''' it, and the copy is spawned there from its backup folder. True when the spawn request was sent.
+    ''' </summary>
+    Public Function EntityClone(Struct As clsStructure) As Boolean
+        Struct.Coordinates.EW += 10
+        Struct.Coordinates.Height += 30
+        Struct.Coordinates.NS += 10
+        Request_Entity_Export(Struct)
+        Return EntitySpawn(Struct, clsStructure_XML.GetFolder(Struct.Id))
+    End Function
+
+    ''' <summary>
     ''' Destroys the entity on the playfield; with SetDeleted its entry in the Struct store is marked Deleted (False
     ''' for a copy left on an old playfield, whose id the live structure keeps). True when the request was sent.
     ''' </summary>

@@ -236,7 +236,7 @@ Partial Public Class TMD_ServerConnection
     End Function
 
     ''' <summary>Runs an action on the window's thread (Sys.AppDispatcher, without waiting for it), or here when there is none.</summary>
-    Private Shared Sub OnUiThread(Action As Action)
+    Protected Shared Sub OnUiThread(Action As Action)
         Dim Safe As Action = Sub()
                                  Try
                                      Action()

@@ -173,7 +173,7 @@ End Class
 ''' <summary>
 ''' The listening side of the sync (the master at Sync_Port, the starter service at SyncStarter_Port): it accepts
 ''' connections on every address of the machine. A new connection must log in first (within LogInTimeoutSeconds):
-''' a Sync_LogIn with the right check and version gets Sync_LogInOk (with the LogInOk data), anything else
+''' a Sync_LogIn with the right check and version gets Sync_LogInOk (with the data LogInOk gives for the connection), anything else
 ''' Sync_Event_Error and the end of the connection. After the login, Sync_LogOut and Sync_Event_Close end it, and
 ''' every other message goes to the receive action (on the connection's reader thread).
 ''' </summary>
@@ -182,14 +182,14 @@ Friend Class SyncListener
 
     Private ReadOnly m_Port As Integer
     Private ReadOnly m_Password As Func(Of String)
-    Private ReadOnly m_LogInOk As Func(Of Object)
+    Private ReadOnly m_LogInOk As Func(Of SyncChannel, Object)
     Private ReadOnly m_Receive As Action(Of SyncChannel, ModPackage)
     Private ReadOnly m_Source As String
     Private m_Listener As TcpListener
     Private ReadOnly m_Channels As New List(Of SyncChannel)
     Private m_LastNumber As Integer
 
-    Public Sub New(Port As Integer, Password As Func(Of String), LogInOk As Func(Of Object), Receive As Action(Of SyncChannel, ModPackage), Source As String)
+    Public Sub New(Port As Integer, Password As Func(Of String), LogInOk As Func(Of SyncChannel, Object), Receive As Action(Of SyncChannel, ModPackage), Source As String)
         m_Port = Port
         m_Password = Password
         m_LogInOk = LogInOk
@@ -259,7 +259,7 @@ Friend Class SyncListener
         Channel.ID = ID
         Channel.LoggedIn = True
         Channel.Client.ReceiveTimeout = 0
-        Channel.Send(SCmd.Sync_LogInOk, Package.RequestNo, If(m_LogInOk Is Nothing, Nothing, m_LogInOk()))
+        Channel.Send(SCmd.Sync_LogInOk, Package.RequestNo, If(m_LogInOk Is Nothing, Nothing, m_LogInOk(Channel)))
         Log.Log(ID & " logged in", Log.eTyp.Information, m_Source)
     End Sub
 

@@ -84,13 +84,18 @@ Public Class SyncClientHandler
         Return Current.Request(Cmd, Data, Config.Mod_WaitForAnswerTimeout, Answer)
     End Function
 
-    ''' <summary>What the master sends on its own: its config, rows changed elsewhere, the end of the connection.</summary>
+    ''' <summary>What the master sends on its own: its config, rows changed elsewhere, players and factions, the end of the connection.</summary>
     Private Sub Receive_Master(Channel As SyncChannel, Package As ModPackage)
         Dim Exchange As eDataExchange
         If Package.Cmd = SCmd.Sync_Event_Config Then
             Master_Config = Synchronization.Config_FromMessage(Package)
         ElseIf Package.Cmd = SCmd.Sync_Event_Close Then
             Channel.Close()
+        ElseIf Package.Cmd = SCmd.Sync_Event_PlayerExchange Then
+            Dim Rows = clsMasterEntity.FromMessage(Package)
+            OnUiThread(Sub() SyncData.Apply(Sys.DStore.Player_Col, Rows))
+        ElseIf Package.Cmd = SCmd.Sync_Event_FactionExchange Then
+            SyncData.Store_Factions(clsMasterEntity.FromMessage(Package))
         ElseIf SyncData.ExchangeCmds.TryGetValue(Package.Cmd, Exchange) Then
             Store_Data(Exchange, clsMasterEntity.FromMessage(Package))
         End If
@@ -140,9 +145,14 @@ Public Class SyncClientHandler
         Return Result
     End Function
 
-    ''' <summary>Fetches every kind kept in the stores again: the logs and statistics since FromDate, the tables whole.</summary>
+    ''' <summary>
+    ''' Fetches every kind kept in the stores again: the logs and statistics since FromDate, the tables whole; the master
+    ''' sends its players and factions first.
+    ''' </summary>
     Public Sub ReloadData(FromDate As Date)
         If Channel(True) Is Nothing Then Exit Sub
+        Dim Answer As ModPackage = Nothing
+        Request_Master(SCmd.Sync_ReloadData, Nothing, Answer)
         For Each Exchange In SyncData.Stored
             Dim Result = Get_Data(Exchange, FromDate)
             If Result <> eTCPAntwortResult.Ok Then Log.Log("Reload of " & Exchange.ToString() & " from the master: " & Result.ToString(), Log.eTyp.Information, Source)

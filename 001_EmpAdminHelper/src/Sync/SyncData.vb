@@ -87,6 +87,16 @@ Friend NotInheritable Class SyncData
     Public Shared Function Store(Exchange As eDataExchange, Rows As List(Of clsMasterEntity), Config As clsConfig) As Boolean
         Dim Kind As Kind = Nothing
         If Not Kinds.TryGetValue(Exchange, Kind) Then Return False
+        Store(Kind, Rows, Config)
+        Return True
+    End Function
+
+    ''' <summary>The factions the master sends (with the players, at login and reload), stored as Store stores a kind's rows.</summary>
+    Public Shared Sub Store_Factions(Rows As List(Of clsMasterEntity))
+        Store(K(Of clsFaction)(Function() New Faction_DataAccess), Rows, Nothing)
+    End Sub
+
+    Private Shared Sub Store(Kind As Kind, Rows As List(Of clsMasterEntity), Config As clsConfig)
         Dim Newest = Date.MinValue
         Using da As BaseDataAccess = Kind.Access()
             For Each Row In Rows
@@ -112,8 +122,7 @@ Friend NotInheritable Class SyncData
                 Kind.Mark(Config, Newest)
             End If
         End If
-        Return True
-    End Function
+    End Sub
 
     ''' <summary>Applies rows to a collection the same way: update or add by Id (Id 0 adds), or remove.</summary>
     Public Shared Sub Apply(Of T As BaseEntity)(Col As List(Of T), Rows As List(Of clsMasterEntity))

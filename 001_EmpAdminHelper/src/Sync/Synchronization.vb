@@ -9,7 +9,8 @@ Imports EmpAdminHelper.Sync
 ''' (SyncListener), lets slaves in after their login (password check and version), and answers them: the rows of a
 ''' kind since a date (Sync_Request_Data), its config (Sync_Request_Config); it takes in what they send (config,
 ''' playfields, achievements, chat bot options: stored, then passed on to the other slaves; errors: logged) and hands
-''' their requests to its events. The shared calls are what the windows use: on a slave they go to the master through
+''' their requests to its events, which it carries out itself as the master's own buttons do (the tool's restart: its
+''' main window). The shared calls are what the windows use: on a slave they go to the master through
 ''' the slave's SyncClientHandler (Sys.TMD_Server) and wait for its answer; on the master the Exchange_* calls send the
 ''' master's changes to its slaves, and the Request_* calls go to its own events.
 ''' The events are raised on the slave's connection thread, and the slave waits for them (up to its answer timeout):
@@ -58,8 +59,7 @@ Public Class Synchronization
     ''' <summary>Listens for slaves on Sync_Port (a running listener is stopped first); False when the port cannot be opened.</summary>
     Public Function Start() As Boolean
         [Stop]()
-        Dim Listener As New SyncListener(Store.Config.Sync_Port, Function() Store.Config.Sync_PW,
-                                         Function() New PLong(CLng(Store.Config.SlaveRights)), AddressOf Receive, Source)
+        Dim Listener As New SyncListener(Store.Config.Sync_Port, Function() Store.Config.Sync_PW, AddressOf LogInOk, AddressOf Receive, Source)
         If Not Listener.Start() Then Return False
         m_Listener = Listener
         m_Master = Me
@@ -106,6 +106,20 @@ Public Class Synchronization
 
 #Region "Master: answering the slaves"
 
+    ''' <summary>A slave's login: it gets the players and factions first, then the rights it has (the login's answer).</summary>
+    Private Function LogInOk(Channel As SyncChannel) As Object
+        Send_PlayersAndFactions(Channel)
+        Return New PLong(CLng(Store.Config.SlaveRights))
+    End Function
+
+    ''' <summary>The master's factions (Faction_DataAccess) and players (Player_Col) to the slave.</summary>
+    Private Sub Send_PlayersAndFactions(Channel As SyncChannel)
+        Using da As New Faction_DataAccess
+            Channel.Send(SCmd.Sync_Event_FactionExchange, 0, clsMasterEntity.ToMessage(clsMasterEntity.FromList(da.GetAll, clsMasterEntity.eSync_Action.Update_Or_Insert)))
+        End Using
+        Channel.Send(SCmd.Sync_Event_PlayerExchange, 0, clsMasterEntity.ToMessage(clsMasterEntity.FromList(Store.Player_Col.ToArray(), clsMasterEntity.eSync_Action.Update_Or_Insert)))
+    End Sub
+
     ''' <summary>A slave's message; one the master cannot take in is logged and answered with Sync_Event_Error.</summary>
     Private Sub Receive(Channel As SyncChannel, Package As ModPackage)
         Try
@@ -130,6 +144,9 @@ Public Class Synchronization
                 End If
             Case SCmd.Sync_Request_Config
                 Channel.Send(SCmd.Sync_Event_Config, Package.RequestNo, Config_ToMessage(Store.Config))
+            Case SCmd.Sync_ReloadData
+                Send_PlayersAndFactions(Channel)
+                Channel.Send(SCmd.Sync_Event_Ok, Package.RequestNo, Nothing)
             Case SCmd.Sync_Request_TimeTable
                 Channel.Send(SCmd.Sync_Event_TimeTable, Package.RequestNo, New PString(JsonConvert.SerializeObject(Store.Timetable_Col.ToList(), BaseDatabaseContext.JsonSettings)))
             Case SCmd.Sync_Event_ErrorExchange
@@ -213,6 +230,57 @@ Public Class Synchronization
 
 #End Region
 
+#Region "Master: carrying out the slaves' requests"
+
+    ' The same calls as the master's own buttons. They run on a worker: the slave waits for the answer meanwhile.
+    ' The tool's restart (RestartTool_Requested) is the program's: its main window handles it.
+
+    Private Sub On_ServerOption(ServerOption As eServerOption) Handles Me.ServerOption_Requested
+        Dim Action As eTimetableAction, Parameter2 As String = "GameStart"
+        Select Case ServerOption
+            Case eServerOption.Start : Action = eTimetableAction.StartGame
+            Case eServerOption.Stop : Action = eTimetableAction.StopServerCrashcount : Parameter2 = ""
+            Case eServerOption.Restart : Action = eTimetableAction.RestartServerCrashcount : Parameter2 = ""
+            Case eServerOption.Stop_Now : Action = eTimetableAction.StopServer
+            Case eServerOption.Restart_Now : Action = eTimetableAction.CrashAndRestartServer
+            Case Else : Exit Sub
+        End Select
+        If Sys.Timers IsNot Nothing Then Sys.Timers.Set_TimeTable_InternalActions(Action, "", Parameter2, Nothing)
+    End Sub
+
+    Private Sub On_Backup() Handles Me.Backup_Requested
+        Task.Run(Function() Backup.Backup_Game())
+    End Sub
+
+    Private Sub On_BackupStructures() Handles Me.BackupStructures_Requested
+        Backup.Backup_Structures_Async(False)
+    End Sub
+
+    Private Sub On_CloneStructure(StructureId As Long) Handles Me.CloneStructure_Requested
+        Dim S = Structure_DataAccess.GetEntity_s(StructureId)
+        If S.IsEmpty Then Exit Sub
+        Task.Run(Sub()
+                     Sys.TMD_Server.LoadPlayfieldAndWait(S.Playfield)
+                     Sys.TMD_Server.EntityClone(S)
+                 End Sub)
+    End Sub
+
+    ''' <summary>Spawns the structure's last backup at the place the slave gave (the structure as the store or the backup holds it).</summary>
+    Private Sub On_RestoreLastStructure(StructureId As Long, Playfield As String, Coordinates As clsCoordinates) Handles Me.RestoreLastStructure_Requested
+        Dim Folder = clsStructure_XML.GetFolder(StructureId)
+        If Folder = "" Then
+            Log.Log("Restore of structure " & StructureId & " for a slave: no backup of it", Log.eTyp.Warning, Source)
+            Exit Sub
+        End If
+        Dim S = Structure_DataAccess.GetEntity_s(StructureId)
+        If S.IsEmpty Then S = clsStructure_XML.Load(Folder)
+        S.Playfield = Playfield
+        S.Coordinates = Coordinates
+        Sys.TMD_Server.EntitySpawn(S, Folder)
+    End Sub
+
+#End Region
+
 #Region "The shared calls"
 
     Private Shared Function Slave() As SyncClientHandler
@@ -291,6 +359,12 @@ Public Class Synchronization
     ''' <summary>Sends the chat bot options (the master keeps them in DStore.ChatBotOption_Col, a slave in Sys.tempChatBotOption).</summary>
     Public Shared Sub Exchange_ChatBotOption(ChatBotOptions As Object, Action As clsMasterEntity.eSync_Action, FromClient As Integer)
         Exchange(SCmd.Sync_Event_ChatBotOptionExchange, clsMasterEntity.ToMessage(clsMasterEntity.FromList(ChatBotOptions, Action)), FromClient)
+    End Sub
+
+    ''' <summary>On the master: sends changed players to the slaves (Sys.ExChangePlayer). A slave's go nowhere.</summary>
+    Public Shared Sub Exchange_Players(Players As IList)
+        If Master Is Nothing Then Exit Sub
+        Master.Send_Slaves(SCmd.Sync_Event_PlayerExchange, clsMasterEntity.ToMessage(clsMasterEntity.FromList(Players, clsMasterEntity.eSync_Action.Update_Or_Insert)), 0)
     End Sub
 
     ''' <summary>Sends a slave's edited timetable to the master, which takes it over whole (Msg and FromClient are not used).</summary>

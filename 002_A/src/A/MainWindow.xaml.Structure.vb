@@ -527,11 +527,6 @@ Partial Public Class ucStructures
       If dtgBuilding.SelectedItem Is Nothing Then Return
 
       Dim struct As clsStructure = CType(dtgBuilding.SelectedItem, clsStructure)
-      ' These offsets are written into the selected grid item itself. Example: NS 100, Height 50,
-      ' EW 200 becomes 110, 80, 210, and each further clone of the same row adds again.
-      struct.Coordinates.EW += 10
-      struct.Coordinates.Height += 30
-      struct.Coordinates.NS += 10
 
       If Not Sys.Sys.DStore.Config.Is_Remote_Slave_Tool Then
         If Not Sys.Sys.TMD_Server.LoadPlayfieldAndWait(struct.Playfield) Then
@@ -541,10 +536,9 @@ Partial Public Class ucStructures
           End If
         End If
 
-        ' An export is requested first, then the spawn reads the backup folder of the original ID
-        ' while using the shifted coordinates.
-        Dim antw = Sys.Sys.TMD_Server.Request_Entity_Export(CType(dtgBuilding.SelectedItem, clsStructure))
-        If Sys.Sys.TMD_Server.EntitySpawn(struct, clsStructure_XML.GetFolder(CType(dtgBuilding.SelectedItem, clsStructure).ID)) Then
+        ' EntityClone writes its offsets into the selected grid item itself. Example: NS 100, Height 50,
+        ' EW 200 becomes 110, 80, 210, and each further clone of the same row adds again.
+        If Sys.Sys.TMD_Server.EntityClone(struct) Then
           MsgBox("Spawn request send. Please wait for an answer and check the playfield", MsgBoxStyle.Information, Me.ParentWindow.Title)
         End If
 

@@ -36,6 +36,7 @@ Partial Public Class CB
         Me.Title = GB.I(44017)
 
         ctTelnet.Init()
+        If Synchronization.Master IsNot Nothing Then AddHandler Synchronization.Master.RestartTool_Requested, AddressOf RestartTool
 
         If Not Another_Tool_Instance_Is_Running_Flag Then
             'Bereinigung für alte Backupdateien
@@ -126,6 +127,14 @@ Partial Public Class CB
     Private Sub AF() Handles Global_Timer.CloseTool
         Me.Close()
 
+    End Sub
+
+    ''' <summary>A slave asked this master tool to restart (raised on its connection): the window closes, the program starts again.</summary>
+    Private Sub RestartTool()
+        Dispatcher.BeginInvoke(New Action(Sub()
+                                              Me.Close()
+                                              Process.Start(Reflection.Assembly.GetEntryAssembly().Location)
+                                          End Sub))
     End Sub
 
     Private Sub MainWindow_OnClosing(sender As Object, e As System.ComponentModel.CancelEventArgs)
