@@ -278,7 +278,12 @@ Partial Public Class GameServer
                 Case SCmd.Request_ConsoleCommand
                     State.Commands.Add(Request.GetData(Of PString)().pstr)
                     Result.Add(Ok)
-                Case SCmd.Request_Structure_Touch, SCmd.Request_Entity_Export, SCmd.Request_Player_SetPlayerInfo, SCmd.Request_Playfield_Entity_List
+                Case SCmd.Request_Player_SetPlayerInfo
+                    Dim Info = Request.GetData(Of ModPlayerInfoSet)()
+                    Dim P = State.Players.FirstOrDefault(Function(x) x.EntityId = Info.PlayerId)
+                    If P IsNot Nothing AndAlso Info.AddCredits.HasValue Then P.Credits += Info.AddCredits.Value
+                    Result.Add(If(P IsNot Nothing, Ok, Err))
+                Case SCmd.Request_Structure_Touch, SCmd.Request_Entity_Export, SCmd.Request_Playfield_Entity_List
                     Result.Add(Ok)
                 Case Else
                     Result.Add(Err)

@@ -15,6 +15,7 @@ Public Class GsPlayer
     Public Online As Boolean
     ''' <summary>The role as the console's role command sets it (an ePlayerRole name).</summary>
     Public Role As String = "Player"
+    Public Credits As Double
 End Class
 
 ''' <summary>One faction of the server.</summary>

@@ -206,8 +206,28 @@ Public Class ChatBotTests
             Expect(T(E.Chatbot_CB_Survival_Completed))
             WaitFor(Function() Ann.Bonus_Given.Year <> 1900 AndAlso Locked(Function() Server.Inventories.ContainsKey(101)))
             Assert.Equal(9, Locked(Function() Server.Inventories(101).Single(Function(x) x.Id = 4).Count))
+            WaitFor(Function() Locked(Function() GsAnn.Credits) = 100)
             Say(Survival)
             Expect(T(E.Chatbot_CB_Survival_GotItAlready))
+
+            ' Without the mod connection: into Bob's file (slot 1 taken, so slot 2), with the money.
+            Dim Game = Path.Combine(Folder, "Game") & Path.DirectorySeparatorChar
+            Directory.CreateDirectory(Game)
+            WELLEVAN.DedicatedYamlData.Serialize(Game & "d.yaml", New WELLEVAN.DedicatedYamlData())
+            Sys.DStore.Config.Game_Path = Game : Sys.DStore.Config.Dedicated = "d.yaml"
+            Directory.CreateDirectory(Sys.Pfad_Player)
+            Dim Bob = Sys.DStore.Player_Col.Find_SteamID(76562), Msg = ""
+            Bob.Inventar_Col.Add(New clsInventar With {.Platz = 1, .Item_ID = 10, .Menge = 2})
+            Dim Bin As New clsBinary_File(New FileInfo(Sys.Pfad_Player & "76562.bin"))
+            Bob.ToBinary(Bin)
+            Assert.True(Bin.Write_Datei(Msg), Msg)
+            Bot.Doing(Bob, eChatBotDoComand.Full_Survival, True, "", "")
+            WaitFor(Function() Bob.Bonus_Given.Year <> 1900)
+            Assert.True(Bin.Read_Datei(Msg), Msg)
+            Dim FromFile As New clsPlayer
+            FromFile.FromBinary(Bin, False)
+            Assert.Equal({"1:10x2", "2:4x9"}, FromFile.Inventar_Col.Select(Function(x) x.Platz & ":" & x.Item_ID & "x" & x.Menge).OrderBy(Function(x) x))
+            Assert.Equal(100.0, Bin.GetType().GetProperty("Value", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Bin, {eSp_Aufbau.Credits}))
         Finally
             File.Delete(Template)
         End Try

@@ -156,15 +156,12 @@ Partial Public Class ChatBot
     End Function
 
     ''' <summary>
-    ''' The survival kit: the items of its inventory template (in Pfad_Inventory) into the online player's inventory
-    ''' (Player_Edit.BuyItem); Bonus_Given marks it given. DoEverything (no mod connection) would need the player's file
-    ''' changed, which Player_Edit does not offer: then nothing is given.
+    ''' The survival kit: the items of its inventory template (in Pfad_Inventory) and Survival_Money, into the online
+    ''' player's inventory (Player_Edit.BuyItem) and credits, or with DoEverything (no mod connection) through his file
+    ''' (Player_Edit.GiveItems_Offline); Bonus_Given marks it given.
     ''' </summary>
     Private Shared Function Give_Survival(Player As clsPlayer, DoEverything As Boolean) As Boolean
-        If DoEverything Then
-            Log.Log("Chat bot: the survival kit of " & Player.Name & " needs the player's file changed; not given", Log.eTyp.Warning, "ChatBot")
-            Return False
-        End If
+        Dim Money = Sys.DStore.Config.Survival_Money
         Dim Items As New clsItem_Fillup_Col
         Dim Template = Sys.Pfad_Inventory & Chr(99) & Chr(115) & Chr(117) & Chr(114) & Chr(46) & Chr(105) & Chr(110) & Chr(118)
         If File.Exists(Template) Then
@@ -174,7 +171,12 @@ Partial Public Class ChatBot
                 If Item.Item_ID <> 0 AndAlso Item.Menge > 0 Then Items.Add(New clsItem_Fillup(Item.Item_ID, Item.Menge))
             Next
         End If
-        If Not Player_Edit.BuyItem(Player, Items, False, True) Then Return False
+        If DoEverything Then
+            If Not Player_Edit.GiveItems_Offline(Player, Items, Money) Then Return False
+        Else
+            If Not Player_Edit.BuyItem(Player, Items, False, True) Then Return False
+            If Money <> 0 AndAlso Sys.TMD_Server.Set_PlayerInfos_AddCredits(Player.Private_ID, Money) <> eTCPAntwortResult.Ok Then Return False
+        End If
         Player.Bonus_Given = Now
         Sys.ExChangePlayer(Player)
         Return True

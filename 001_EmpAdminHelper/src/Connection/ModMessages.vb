@@ -128,6 +128,8 @@ Public Class ModPlayerInfoSet
     ''' <summary>Restore the player's health.</summary>
     <ProtoMember(7)> Public Heal As Boolean?
     <ProtoMember(8)> Public GodMode As Boolean?
+    ''' <summary>Money added to the player's credits.</summary>
+    <ProtoMember(9)> Public AddCredits As Double?
 End Class
 
 ''' <summary>One structure of a structure list; Type is the tool's eStruct_Type, Owner the owning faction or player.</summary>

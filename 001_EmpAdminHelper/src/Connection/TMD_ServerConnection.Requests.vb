@@ -242,6 +242,11 @@ Partial Public Class TMD_ServerConnection
         Return SetPlayerInfo(New ModPlayerInfoSet With {.PlayerId = PlayerId, .StartPlayfield = Playfield})
     End Function
 
+    ''' <summary>Adds the money to the player's credits.</summary>
+    Public Function Set_PlayerInfos_AddCredits(PlayerId As Integer, Credits As Double) As eTCPAntwortResult
+        Return SetPlayerInfo(New ModPlayerInfoSet With {.PlayerId = PlayerId, .AddCredits = Credits})
+    End Function
+
     ''' <summary>Has the server send the player his last Count log entries.</summary>
     Public Function Set_PlayerInfos_SendLastLogs(PlayerId As Integer, Count As Integer) As eTCPAntwortResult
         Return SetPlayerInfo(New ModPlayerInfoSet With {.PlayerId = PlayerId, .SendLastLogs = Count})

@@ -142,6 +142,24 @@ Namespace Player_Edit
         End Function
 
         ''' <summary>
+        ''' Gives the player the items and the money through his file (the way without the mod connection): each item
+        ''' goes into a slot no item holds (those that find none are left out), the money is added to his credits.
+        ''' False when it failed.
+        ''' </summary>
+        Public Function GiveItems_Offline(Player As clsPlayer, Items As clsItem_Fillup_Col, Credits As Double) As Boolean
+            Return Edit_PlayerFile(Player, "Items", "",
+                                   Sub(P, Bin)
+                                       Dim Free = Enumerable.Range(1, clsInventar_Col.SlotCount).Except(P.Inventar_Col.Where(Function(x) x.Item_ID <> 0).Select(Function(x) x.Platz)).ToList()
+                                       For i = 0 To Math.Min(Items.Count, Free.Count) - 1
+                                           Dim Platz = Free(i)
+                                           P.Inventar_Col.RemoveAll(Function(x) x.Platz = Platz)
+                                           P.Inventar_Col.Add(New clsInventar With {.Platz = Platz, .Item_ID = Items(i).Item_ID, .Menge = Items(i).Menge})
+                                       Next
+                                       Bin.Value(eSp_Aufbau.Credits) = CDbl(Bin.Value(eSp_Aufbau.Credits)) + Credits
+                                   End Sub)
+        End Function
+
+        ''' <summary>
         ''' Puts an offline player into the faction (its id) through his file: faction id and group (a player faction)
         ''' are set; Player then shows the faction. False when it failed.
         ''' </summary>
