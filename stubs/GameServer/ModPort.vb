@@ -137,7 +137,7 @@ Partial Public Class GameServer
 
     Private Function ModStructureOf(S As GsStructure) As ModStructureInfo
         Dim Pos = ModStructurePos(S.Id)
-        Return New ModStructureInfo With {.Id = S.Id, .Name = S.Name, .Playfield = S.Playfield, .NS = Pos.NS, .Height = Pos.Height, .EW = Pos.EW,
+        Return New ModStructureInfo With {.Id = S.Id, .Name = S.Name, .Type = S.Type, .Playfield = S.Playfield, .NS = Pos.NS, .Height = Pos.Height, .EW = Pos.EW,
             .Owner = New FactionData With {.Group = If(S.OwnerId <> 0, FactionGroup.Player, FactionGroup.Faction), .Id = If(S.OwnerId <> 0, S.OwnerId, S.FactionId)}}
     End Function
 
@@ -261,7 +261,7 @@ Partial Public Class GameServer
                 Case SCmd.Request_Entity_Spawn
                     Dim Spawn = Request.GetData(Of ModEntitySpawn)()
                     Dim S As New GsStructure With {.Id = Math.Max(999999, State.Structures.Select(Function(x) x.Id).DefaultIfEmpty(0).Max()) + 1,
-                        .Name = Spawn.Name, .Playfield = Spawn.Playfield}
+                        .Name = Spawn.Name, .Type = Spawn.Type, .Playfield = Spawn.Playfield}
                     If Spawn.Owner.Group = FactionGroup.Player Then S.OwnerId = Spawn.Owner.Id Else S.FactionId = Spawn.Owner.Id
                     State.Structures.Add(S)
                     ModMoveEntity(New ModEntityPos With {.Id = S.Id, .NS = Spawn.NS, .Height = Spawn.Height, .EW = Spawn.EW})

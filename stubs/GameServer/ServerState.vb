@@ -29,6 +29,8 @@ End Class
 Public Class GsStructure
     Public Id As Integer
     Public Name As String
+    ''' <summary>The type as the mod messages carry it (a number of the tool's eStruct_Type).</summary>
+    Public Type As Integer
     Public FactionId As Integer
     ''' <summary>Entity id of the owning player when the structure is private, else 0.</summary>
     Public OwnerId As Integer

@@ -203,11 +203,11 @@ Public Class ModConnectionTests
             Using da As New Structure_DataAccess
                 da.Add(New clsStructure With {.Id = 7, .Playfield = "Alpha"}, True)
             End Using
-            R.Server.State.Structures.Add(New GS.GsStructure With {.Id = 5000, .Name = "Base", .Playfield = "Alpha", .OwnerId = 101})
+            R.Server.State.Structures.Add(New GS.GsStructure With {.Id = 5000, .Name = "Base", .Type = eStruct_Type.CV, .Playfield = "Alpha", .OwnerId = 101})
             Assert.Equal(eTCPAntwortResult.Ok, R.Tmd.GetStructureUpdateAndWait_Forced("Alpha"))
             Assert.True(Structure_DataAccess.GetEntity_s(7).Deleted)
             Dim S = Structure_DataAccess.GetEntity_s(5000)
-            Assert.Equal({"Base", "Alpha"}, {S.Name, S.Playfield})
+            Assert.Equal({"Base", "Alpha", "CV"}, {S.Name, S.Playfield, S.Typ.ToString()})
             Assert.Equal(eOwnership.Privat, S.Owner_Typ)
 
             Assert.True(R.Tmd.LoadPlayfieldAndWait("Gamma"))
@@ -218,6 +218,8 @@ Public Class ModConnectionTests
             Assert.Equal(9, R.Server.Inventories(101).Single().Count)
             Assert.True(R.Tmd.Entity_Destroy(5000, "Alpha"))
             Assert.True(Structure_DataAccess.GetEntity_s(5000).Deleted)
+            Assert.True(R.Tmd.EntitySpawn(New clsStructure With {.Name = "Copy", .Typ = eStruct_Type.CV, .Playfield = "Alpha"}, ""))
+            WaitFor(Function() R.Server.State.Structures.Any(Function(x) x.Name = "Copy" AndAlso x.Type = eStruct_Type.CV))
             Assert.Equal(eTCPAntwortResult.Ok, R.Tmd.Player_SetPosition(101, New clsCoordinates(5, 6, 7), New clsRotation(0, 90, 0), 5))
             Assert.Equal({7.0F, 6.0F, 5.0F}, {R.Ann.X, R.Ann.Y, R.Ann.Z})
         End Using
