@@ -7,7 +7,8 @@ Imports EmpAdminHelper.Sync
 ''' <summary>
 ''' The master/slave sync. An instance is the master's side: started on the master tool, it listens on Sync_Port
 ''' (SyncListener), lets slaves in after their login (password check and version), and answers them: the rows of a
-''' kind since a date (Sync_Request_Data), its config (Sync_Request_Config); it takes in what they send (config,
+''' kind since a date (Sync_Request_Data), its config (Sync_Request_Config), its players and factions (at the login and
+''' on Sync_ReloadData); it takes in what they send (config,
 ''' playfields, achievements, chat bot options: stored, then passed on to the other slaves; errors: logged) and hands
 ''' their requests to its events, which it carries out itself as the master's own buttons do (the tool's restart: its
 ''' main window). The shared calls are what the windows use: on a slave they go to the master through
