@@ -84,7 +84,7 @@ Namespace Sys
         ''' <summary>The window's dispatcher; lists the windows bind to are changed through it.</summary>
         Public AppDispatcher As System.Windows.Threading.Dispatcher
 
-        ''' <summary>Chat lines fetched from the master for the console.</summary>
+        ''' <summary>The console's private list: the players' private chat lines as they come in (TMD_ServerConnection).</summary>
         Public tempChat_Col As New clsChat_Col
 
         ''' <summary>The master's chat bot options, fetched for editing on a slave.</summary>
@@ -294,10 +294,11 @@ Namespace Sys
             End Try
         End Sub
 
-        ''' <summary>Stores a changed player.</summary>
+        ''' <summary>Stores a changed player; a master sends him to its slaves.</summary>
         Public Sub ExChangePlayer(Player As clsPlayer)
             If Not DStore.Player_DA.GetAll.Cast(Of clsPlayer)().Contains(Player) Then DStore.Player_DA.Add(Player)
             DStore.Player_DA.SaveChanges()
+            Synchronization.Exchange_Players({Player})
         End Sub
 
         ''' <summary>Asks for a file to open (or, with Save, to write); "" when cancelled.</summary>

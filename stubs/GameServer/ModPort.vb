@@ -139,7 +139,7 @@ Partial Public Class GameServer
 
     Private Function ModStructureOf(S As GsStructure) As ModStructureInfo
         Dim Pos = ModStructurePos(S.Id)
-        Return New ModStructureInfo With {.Id = S.Id, .Name = S.Name, .Playfield = S.Playfield, .NS = Pos.NS, .Height = Pos.Height, .EW = Pos.EW,
+        Return New ModStructureInfo With {.Id = S.Id, .Name = S.Name, .Type = S.Type, .Playfield = S.Playfield, .NS = Pos.NS, .Height = Pos.Height, .EW = Pos.EW,
             .Owner = New FactionData With {.Group = If(S.OwnerId <> 0, FactionGroup.Player, FactionGroup.Faction), .Id = If(S.OwnerId <> 0, S.OwnerId, S.FactionId)}}
     End Function
 
@@ -279,7 +279,7 @@ Partial Public Class GameServer
                 Case SCmd.Request_Entity_Spawn
                     Dim Spawn = Request.GetData(Of ModEntitySpawn)()
                     Dim S As New GsStructure With {.Id = Math.Max(999999, State.Structures.Select(Function(x) x.Id).DefaultIfEmpty(0).Max()) + 1,
-                        .Name = Spawn.Name, .Playfield = Spawn.Playfield}
+                        .Name = Spawn.Name, .Type = Spawn.Type, .Playfield = Spawn.Playfield}
                     If Spawn.Owner.Group = FactionGroup.Player Then S.OwnerId = Spawn.Owner.Id Else S.FactionId = Spawn.Owner.Id
                     State.Structures.Add(S)
                     ModMoveEntity(New ModEntityPos With {.Id = S.Id, .NS = Spawn.NS, .Height = Spawn.Height, .EW = Spawn.EW})
@@ -296,7 +296,12 @@ Partial Public Class GameServer
                 Case SCmd.Request_ConsoleCommand
                     State.Commands.Add(Request.GetData(Of PString)().pstr)
                     Result.Add(Ok)
-                Case SCmd.Request_Structure_Touch, SCmd.Request_Entity_Export, SCmd.Request_Player_SetPlayerInfo, SCmd.Request_Playfield_Entity_List
+                Case SCmd.Request_Player_SetPlayerInfo
+                    Dim Info = Request.GetData(Of ModPlayerInfoSet)()
+                    Dim P = State.Players.FirstOrDefault(Function(x) x.EntityId = Info.PlayerId)
+                    If P IsNot Nothing AndAlso Info.AddCredits.HasValue Then P.Credits += Info.AddCredits.Value
+                    Result.Add(If(P IsNot Nothing, Ok, Err))
+                Case SCmd.Request_Structure_Touch, SCmd.Request_Entity_Export, SCmd.Request_Playfield_Entity_List
                     Result.Add(Ok)
                 Case Else
                     Result.Add(Err)
