@@ -332,9 +332,10 @@ Partial Public Class TMD_ServerConnection
         UIEvents()?.Reload_Playfield_List()
     End Sub
 
-    ''' <summary>The list of online players (entity ids) the server sends when asked: Online of every player in Player_Col.</summary>
+    ''' <summary>The list of online players (entity ids) the server sends when asked: Online of every player in Player_Col (a change into his activities).</summary>
     Private Sub Receive_PlayerList(Ids As List(Of Integer))
         For Each P In Sys.DStore.Player_Col
+            PlayerActivity_DataAccess.Add_Changes_s(P, Ids.Contains(P.Private_ID), "", "")
             If P.Online <> Ids.Contains(P.Private_ID) Then
                 P.Online = Not P.Online
                 If P.Online Then P.Online_Since = Now
