@@ -64,6 +64,7 @@ Partial Public Class TH
         ' The check runs before the refill, so the rebuilt list is read after it.
         DStore.Player_Col.Check_FamShareAmount()
         Fill_StatisticsCollection()
+        cntPlayer.DataContext = Statistic_Players
     End Sub
 
     Private Sub btnFillStatistics_Click(sender As Object, e As RoutedEventArgs)
@@ -77,6 +78,8 @@ Partial Public Class TH
         Next
 
         Mouse.OverrideCursor = Nothing
+        ' The rows do not notify, so the grid is emptied first to show the filled counts.
+        cntPlayer.DataContext = Nothing
         cntPlayer.DataContext = Statistic_Players
     End Sub
 End Class
