@@ -16,6 +16,27 @@ Public Class clsInventar
     Public Property Haltbarkeit As Integer
     Public Property Platz As Integer
 
+    ''' <summary>The item of Sys.DStore.Item_Col with this Item_ID; Nothing for an empty slot or an item not in the list.</summary>
+    Public ReadOnly Property ItemDef As clsItem
+        Get
+            Return Sys.DStore.Item_Col.FirstOrDefault(Function(x) x.Id = Item_ID)
+        End Get
+    End Property
+
+    ''' <summary>The slot (Platz).</summary>
+    Public ReadOnly Property Pos As Integer
+        Get
+            Return Platz
+        End Get
+    End Property
+
+    ''' <summary>The item's name, else its id.</summary>
+    Public ReadOnly Property Item_Text As String
+        Get
+            Return If(ItemDef?.Name, CStr(Item_ID))
+        End Get
+    End Property
+
     ''' <summary>The slot as an element with one attribute per value.</summary>
     Public ReadOnly Property ToXML As XElement
         Get
