@@ -24,7 +24,7 @@ Namespace GameFile
 
 #Region "Players"
         ''' <summary>The player's file in Pfad_Player (the newest when there are several); Nothing when he has none.</summary>
-        Friend Function PlayerFile(SteamID As Long) As FileInfo
+        Public Function PlayerFile(SteamID As Long) As FileInfo
             Return PlayerFiles().Where(Function(x) x.Key = SteamID).Select(Function(x) x.Value).FirstOrDefault()
         End Function
 

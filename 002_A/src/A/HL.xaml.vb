@@ -27,10 +27,10 @@ Public Class PlayerEditWindow
                 Log.Log("Fehler bei Download des Players", Log.eTyp.Warning, "", False)
                 Exit Sub
             End If
-            ' The path is plain concatenation. For example, ID 42 gives Pfad_Player & "42.bin", so
-            ' Pfad_Player must end with a separator.
-            Bin = New EmpAdminHelper.clsBinary_File(New System.IO.FileInfo(Sys.Pfad_Player & Player.ID & ".bin"))
-            If Bin.Read_Datei(errmsg) Then
+            ' The player's file in Pfad_Player, whatever its extension; Nothing when he has none.
+            Dim tmpFile = GameFile.GameFile.PlayerFile(Player.ID)
+            Bin = New EmpAdminHelper.clsBinary_File(tmpFile)
+            If tmpFile IsNot Nothing AndAlso Bin.Read_Datei(errmsg) Then
                 PlayerFromFile = New EmpAdminHelper.clsPlayer
                 PlayerFromFile.FromBinary(Bin, False)
                 ' The dialog edits the copy read from file, not the passed Player. That object

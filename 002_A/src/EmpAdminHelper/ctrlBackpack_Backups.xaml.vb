@@ -79,11 +79,11 @@ Namespace EmpAdminHelper
                     Log.Log("Player wurde nicht erfolgreich heruntergeladen. Abbruch.", Log.eTyp.Warning, "", False)
                     Exit Sub
                 End If
-                ' The path is joined without a separator, so Pfad_Player must end with one. ID 42
-                ' gives Pfad_Player & "42.eco".
-                Dim tmpBinary As New clsBinary_File(New IO.FileInfo(Sys.Pfad_Player & tmpPlayer.ID & ".eco"))
+                ' The player's file in Pfad_Player, whatever its extension; Nothing when he has none.
+                Dim tmpFile = GameFile.PlayerFile(tmpPlayer.ID)
+                Dim tmpBinary As New clsBinary_File(tmpFile)
 
-                If tmpBinary.Read_Datei(tmpRemote_Path) Then
+                If tmpFile IsNot Nothing AndAlso tmpBinary.Read_Datei(tmpRemote_Path) Then
                     ' From here on, tmpPlayer comes from the downloaded file, and its ID is used
                     ' to reload the player below.
                     tmpPlayer = New clsPlayer
