@@ -150,7 +150,7 @@ Public Class TimeTableWindow
                     tempEntry = Items(i)
                     tempTimetableSubEntry = New clsTimetable_SubAction
                     If UBound(tempEntry) > 0 Then tempTimetableSubEntry.Active = Sys.blnFromString(tempEntry(0))
-                    If UBound(tempEntry) > 1 Then tempTimetableSubEntry.VisibleAction = EnumTypeConverter.GetEnumFromDescription(tempEntry(1), eVisibleMainTimetableAction.Undefined)
+                    If UBound(tempEntry) > 1 Then tempTimetableSubEntry.VisibleAction = EnumTypeConverter.GetEnumFromDescription(tempEntry(1), eVisibleSubTimetableAction.AutoChat)
                     If UBound(tempEntry) > 2 Then tempTimetableSubEntry.Parameter = tempEntry(2)
                     If UBound(tempEntry) > 3 Then tempTimetableSubEntry.Parameter2 = tempEntry(3)
 
