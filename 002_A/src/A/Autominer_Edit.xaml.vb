@@ -18,7 +18,7 @@ Public Class Autominer_Edit
 
 		' Without the table lock, or in remote slave mode, both the grid and the editor are made
 		' read-only so neither can write.
-		If Not LockHelper.CheckLock(LockTableName) OrElse Sys.DStore.Config.Is_Remote_Slave_Tool Then
+		If Not dtgEdit.CheckLock() OrElse Sys.DStore.Config.Is_Remote_Slave_Tool Then
 			dtgAutoMiner.IsReadOnly = True
 			dtgEdit.C = False
 		End If

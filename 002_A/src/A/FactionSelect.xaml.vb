@@ -36,7 +36,7 @@ Public Class FactionSelect
         dtgEdit = New WK(Me, DataAccess, LockTableName, dtgFaction, txtOverlay)
         ' A lock held elsewhere, or a remote slave tool, makes the grid read-only (the test read the other way
         ' round: CheckLock is True when this window took the lock).
-        If LockHelper.LockHelper.CheckLock(LockTableName) = False OrElse DStore.Config.Is_Remote_Slave_Tool Then
+        If dtgEdit.CheckLock() = False OrElse DStore.Config.Is_Remote_Slave_Tool Then
             dtgFaction.IsReadOnly = True
             dtgEdit.C = False
         End If

@@ -23,7 +23,7 @@ Public Class JE
             Data_DA = New Origin_DataAccess
             dtgEdit = New WK(Me, Data_DA, LockTableName, dtgDaten, txtOverlay)
 
-            If LockHelper.LockHelper.CheckLock(LockTableName) = False Then
+            If dtgEdit.CheckLock() = False Then
                 dtgDaten.IsReadOnly = True
                 dtgEdit.C = False
             End If

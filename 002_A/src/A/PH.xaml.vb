@@ -23,7 +23,7 @@ Public Class PH
 
         dtgEdit = New WK(Me, Me.Offline_Job_DataAccess, LockTableName, dtgDaten, txtOverlay)
 
-        If LockHelper.CheckLock(LockTableName) = False OrElse Sys.DStore.Config.Is_Remote_Slave_Tool = True Then
+        If dtgEdit.CheckLock() = False OrElse Sys.DStore.Config.Is_Remote_Slave_Tool = True Then
             dtgDaten.IsReadOnly = True
             dtgEdit.C = False
         End If

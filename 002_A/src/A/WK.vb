@@ -15,6 +15,8 @@ Public Class WK
 
     Private DataAccess As BaseDataAccess
     Private LockName As String
+    ''' <summary>True while this editor holds the lock of LockName (taken by CheckLock); only then does it release it.</summary>
+    Private Locked As Boolean
     Public WithEvents MyDataGrid As EditCheckDataGrid
     Private WaitLabel As Label
 
@@ -48,10 +50,16 @@ Public Class WK
         MyDataGrid.CanUserDeleteRows = False
     End Sub
 
+    ''' <summary>Takes the table lock of LockName for this editor; False when another editor holds it.</summary>
+    Public Function CheckLock() As Boolean
+        Locked = LockHelper.LockHelper.CheckLock(LockName)
+        Return Locked
+    End Function
+
     Public Sub L()
         If DataAccess IsNot Nothing Then DataAccess.Dispose()
         DataAccess = Nothing
-        LockHelper.LockHelper.Remove(LockName)
+        Unlock_just_TableLock()
     End Sub
 
     Public Sub N()
@@ -183,9 +191,10 @@ Public Class WK
         L()
     End Sub
 
-    ''' <summary>Releases the table lock only; DataAccess stays open.</summary>
+    ''' <summary>Releases the table lock only, if this editor took it; DataAccess stays open.</summary>
     Public Sub Unlock_just_TableLock()
-        LockHelper.LockHelper.Remove(LockName)
+        If Locked Then LockHelper.LockHelper.Remove(LockName)
+        Locked = False
     End Sub
 #End Region
 End Class

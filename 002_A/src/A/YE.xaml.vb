@@ -21,7 +21,7 @@ Public Class YE
             PA_DA = New PlayerAchievement_DataAccess
             dtgEdit = New WK(Me, PA_DA, LockTableName, dtgDaten, txtOverlay)
 
-            If LockHelper.LockHelper.CheckLock(LockTableName) = False Then
+            If dtgEdit.CheckLock() = False Then
                 dtgDaten.IsReadOnly = True
                 dtgEdit.C = False
             End If

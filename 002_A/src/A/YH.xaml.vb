@@ -35,16 +35,16 @@ Public Class wdItem_Edit
         C.Load(Me)
 
         Dim S = GB.I(42781)
+        Item_DA = New Item_DataAccess
+
+        dtgEdit = New WK(Me, Item_DA, S, dtgItem, txtOverlay)
         ' If CheckLock returns False, Show_All stays False, so the grid ends up read-only below.
-        Dim lo As Boolean = LockHelper.LockHelper.CheckLock(S)
+        Dim lo As Boolean = dtgEdit.CheckLock()
 
         If lo = False Then
             Show_All = False
         End If
 
-        Item_DA = New Item_DataAccess
-
-        dtgEdit = New WK(Me, Item_DA, GB.I(42781), dtgItem, txtOverlay)
         dtgEdit.C = Not Show_All 'Sperre, wenn schreibgeschützt
         dtgEdit.C = False
         Dim lf = dtgEdit.H

@@ -19,7 +19,7 @@ Public Class ZE
             Data_DA = New Achievement_DataAccess
             dtgEdit = New WK(Me, Data_DA, LockTableName, dtgDaten, txtOverlay)
 
-            If LockHelper.LockHelper.CheckLock(LockTableName) = False Then
+            If dtgEdit.CheckLock() = False Then
                 dtgDaten.IsReadOnly = True
                 dtgEdit.C = False
             End If

@@ -30,7 +30,7 @@ Namespace A
             Me.dtgEdit = New WK(Me, DA, LockTableName, Me.dtgDaten, Me.txtOverlay)
 
             '*** Kann ich die Daten verändern?
-            If LockHelper.LockHelper.CheckLock(LockTableName) = False OrElse Sys.DStore.Config.Is_Remote_Slave_Tool = False Then
+            If Me.dtgEdit.CheckLock() = False OrElse Sys.DStore.Config.Is_Remote_Slave_Tool = False Then
                 Me.dtgDaten.IsReadOnly = True ''*** Dann KEINEN Zugriff erlauben
                 Me.dtgEdit.C = False
             End If

@@ -36,7 +36,7 @@ Namespace A
 
             Me.DataContext = Sys.DStore.Config
 
-            If LockHelper.LockHelper.CheckLock(GB.I(34654)) = False Then
+            If dtgEdit.CheckLock() = False Then
                 dtgDaten.IsReadOnly = True
                 dtgEdit.C = False
             End If
