@@ -56,12 +56,12 @@ Namespace A
             Event_Historie = Event_Hist_DA.GetAll()
             Event_PlayerData_List = Event_PlayerData.GetAll()
 
-            dtgEdit_Events = New WK(Me, Event_DA, LangKey.Table_Events, dtgEvents, txtOverlay)
+            dtgEdit_Events = New WK(Me, Event_DA, LockTableName, dtgEvents, txtOverlay)
             dtgEdit_Applications = New WK(Me, Event_PlayerData, LangKey.Table_Event_ApplicationData, dtgEvents_Applications, txtOverlay)
 
             ' If the wdEvents lock is not obtained, or this is a remote slave tool, the window
             ' opens read-only. All three grids become read-only and Delete is disabled.
-            If Not LockHelper.LockHelper.CheckLock(LockTableName) OrElse Sys.DStore.Config.Is_Remote_Slave_Tool Then
+            If Not dtgEdit_Events.CheckLock() OrElse Sys.DStore.Config.Is_Remote_Slave_Tool Then
                 SingleUser = True
                 dtgEvents.IsReadOnly = True
                 dtgEvents_Historie.IsReadOnly = True
@@ -314,8 +314,8 @@ Namespace A
 
                 If dtgEdit_Applications.MyDataGrid.SelectedItems IsNot Nothing Then
                     If MsgBox(GetL(LangKey.Players_removed_from_team_event), MsgBoxStyle.YesNo, Title) = MsgBoxResult.No Then Exit Sub
-                    ' Yes sends each player through Player_ExitRequest using the history data
-                    ' access. No only removes the application row.
+                    ' Yes also sends each player through Player_ExitRequest using the history data
+                    ' access first; either way the application row is removed.
                     Dim bmkl_Leave As Boolean = MsgBox(GetL(LangKey.Do_u_want_leave_the_current_team), MsgBoxStyle.YesNo, Title) = MsgBoxResult.Yes
                     Using et As New Event_Historie_DataAccess
                         For Each row In dtgEdit_Applications.MyDataGrid.SelectedItems
@@ -325,9 +325,10 @@ Namespace A
 
                                 Events_EAH.Player_ExitRequest(et, player, True, False)
 
-                            Else
-                                Event_PlayerData.Remove(obj, False)
                             End If
+                            ' The row leaves the store and the grid's rows, else the next save (N) adds it again.
+                            Event_PlayerData.Remove(obj, False)
+                            dtgEdit_Applications.P.Remove(obj)
                         Next
 
                         Event_PlayerData.SaveChanges()
