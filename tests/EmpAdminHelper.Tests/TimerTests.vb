@@ -184,6 +184,21 @@ Public Class TimerTests
     End Sub
 
     <Fact>
+    Public Sub StopWithSteps_WipesWhileTheServerIsUp_OtherStepsOnceItIsDown()
+        Using R As New Rig(Folder)
+            Dim Ev As New List(Of String)
+            AddHandler R.Timer.CloseTool, Sub() Ev.Add("close")
+            Dim Steps As New List(Of clsTimetable_SubAction) From {[Step](TA.Close_Tool), [Step](TA.Wipe_POI, "A")}
+            R.Timer.StartTimeTableEintrag(New clsTimetable(W.Einmalig, TA.ServerStopSubActions_Direct, "", Now, "", "", Steps), True)
+            WaitFor(Function() R.Server.State.Commands.Count = 3)
+            Assert.Equal({"wipe 'A' poi", Game_Server.CMD_Save, Game_Server.CMD_Stop}, R.Server.State.Commands)
+            Assert.Empty(Ev)
+            R.Server.Dispose()
+            WaitFor(Function() Ev.Count = 1)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub OfflineJobs_RunWhenTheirPlayerComesOnline_StructureJobsWhenTheOwnerDoes()
         Using R As New Rig(Folder)
             R.Server.State.Players.Add(New GameServer.GsPlayer With {.EntityId = 101, .Playfield = "A", .Online = True})

@@ -11,8 +11,8 @@ Imports System.Threading
 ''' - ServerStop_Auto / ServerRestart_Auto warn the players for 5 minutes, ServerStopInX for Parameter minutes, and
 '''   the stop and restart buttons (Set_TimeTable_InternalActions) for 15: the warnings and the stop itself are added
 '''   to the timetable as one-time entries. The stop (ServerStopSubActions_Direct, ServerRestartSubActions_Direct)
-'''   saves and stops the server through its console, waits until it is down, runs the SubActions and, for a restart,
-'''   starts it again (Game_Server), on a worker thread.
+'''   runs the wipe SubActions, saves and stops the server through its console, waits until it is down, runs the other
+'''   SubActions and, for a restart, starts it again (Game_Server), on a worker thread.
 ''' - Every other entry runs its active SubActions right after its own action.
 ''' - The actions on listed playfields (Parameter), players and structure limits are Timetable_Jobs'; Player_Cleanup is
 '''   PlayerFile_Cleanup's, Backup_Tool is Backup's.
@@ -186,7 +186,9 @@ Public Class EAH_Timer
 
             Case eTimetableAction.ServerStopSubActions_Direct, eTimetableAction.ServerRestartSubActions_Direct
                 Dim StartAgain = Action = eTimetableAction.ServerRestartSubActions_Direct
-                Task.Run(Sub() Game_Server.Stop_And_Start(Sub() Run_SubActions(SubActions), StartAgain))
+                ' The wipes go to the server's console, so they run before the stop; the other steps once it is down.
+                Dim Wipes = If(SubActions, New List(Of clsTimetable_SubAction)).Where(Function(x) clsTimetable_Col.IsWipe(x.Action)).ToList()
+                Task.Run(Sub() Game_Server.Stop_And_Start(Sub() Run_SubActions(SubActions?.Except(Wipes).ToList()), StartAgain, Sub() Run_SubActions(Wipes)))
 
             Case eTimetableAction.ServerStart_Direct
                 Game_Server.Start()

@@ -76,15 +76,17 @@ Public NotInheritable Class Game_Server
     End Function
 
     ''' <summary>
-    ''' Stops the server, waits until it is down, runs Down (Nothing: nothing) and with StartAgain starts it. A server that
-    ''' was down already is only started. False, with a warning, when it did not go down or another stop runs.
+    ''' Runs Up (Nothing: nothing) while the server is still up, stops it, waits until it is down, runs Down (Nothing:
+    ''' nothing) and with StartAgain starts it. A server that was down already is only started. False, with a warning,
+    ''' when it did not go down or another stop runs.
     ''' </summary>
-    Friend Shared Function Stop_And_Start(Down As Action, StartAgain As Boolean) As Boolean
+    Friend Shared Function Stop_And_Start(Down As Action, StartAgain As Boolean, Optional Up As Action = Nothing) As Boolean
         If Interlocked.Exchange(m_Busy, 1) = 1 Then
             Log.Log("Server stop: another stop or restart is running", Log.eTyp.Warning, "Game_Server")
             Return False
         End If
         Try
+            If Up IsNot Nothing Then Up()
             Dim Sent = [Stop]()
             If Not WaitForStop(If(Sent, StopTimeoutSeconds, 0)) Then
                 Log.Log("Server stop: the server is still running", Log.eTyp.Warning, "Game_Server")

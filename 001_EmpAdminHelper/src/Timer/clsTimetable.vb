@@ -4,7 +4,7 @@ Imports Newtonsoft.Json
 ''' <summary>
 ''' One entry of the timetable (Sys.DStore.Timetable_Col, rows of the Dat store): what it does (Action and its
 ''' parameters) and when (Wiederholung and DurchführungsZeit). A server stop or restart carries SubActions, which
-''' run while the server is down. EAH_Timer carries an entry out once each time it is due.
+''' run while the server is down (the wipes just before the stop). EAH_Timer carries an entry out once each time it is due.
 ''' When it is due, by Wiederholung:
 ''' - One_Minute … One_Day: every interval, counted from DurchführungsZeit (a date and time, or a time of day;
 '''   empty counts from midnight). Example: Five_Minutes from "10:02" runs at 10:07, 10:12, …
@@ -158,7 +158,7 @@ Public Class clsTimetable
     End Function
 End Class
 
-''' <summary>One step a server stop or restart entry runs while the server is down (clsTimetable.SubActions).</summary>
+''' <summary>One step a server stop or restart entry runs while the server is down, a wipe just before the stop (clsTimetable.SubActions).</summary>
 Public Class clsTimetable_SubAction
     Public Property Active As Boolean
     Public Property Action As eTimetableAction
@@ -225,7 +225,7 @@ Public Class clsTimetable_Col
                                      x.Action = eTimetableAction.ServerRestartSubActions_Direct)).ToList()
     End Function
 
-    Private Shared Function IsWipe(Action As eTimetableAction) As Boolean
+    Friend Shared Function IsWipe(Action As eTimetableAction) As Boolean
         Select Case Action
             Case eTimetableAction.Wipe_Deposit, eTimetableAction.Wipe_Ground, eTimetableAction.Wipe_POI,
                  eTimetableAction.Wipe_PlayerStructures, eTimetableAction.Wipe_All, eTimetableAction.WipeEmptyPlayfield
