@@ -108,6 +108,25 @@ Public Class GameFileTests
     End Sub
 
     <Fact>
+    Public Sub OfflineBackpackRestore_WritesThePlayersFile_WhateverItsExtension()
+        ' As the backup window restores an offline player: his file downloaded and found by GameFile.PlayerFile, the
+        ' backup's inventory put in, the file uploaded and read again.
+        Dim B = Bob(), Msg = "", Bin As New clsBinary_File(New FileInfo(Players & B.Id & ".ply")), P As New clsPlayer
+        B.ToBinary(Bin)
+        Assert.True(Bin.Write_Datei(Msg), Msg)
+        Assert.True(Sys.FTransfer.Download_Player(B.Id, False, True))
+        Bin = New clsBinary_File(GameFile.PlayerFile(B.Id))
+        Assert.True(Bin.Read_Datei(Msg), Msg)
+        P.FromBinary(Bin, False)
+        P.Inventar_Col.Clear()
+        P.Inventar_Col.Add(New clsInventar With {.Platz = 1, .Item_ID = 77, .Menge = 9})
+        P.Inventar_Col.FillUp()
+        Assert.True(Player_Edit.Upload_PlayerChange(P, Bin, Msg, "", False, False, False), Msg)
+        Assert.True(GameFile.LoadPlayer_Binary(B.Id))
+        Assert.Equal({"77/9"}, Pl(B.Id).Inventar_Col.Where(Function(i) i.Item_ID <> 0).Select(Function(i) i.Item_ID & "/" & i.Menge))
+    End Sub
+
+    <Fact>
     Public Sub Gamedat_FactionsIntoStore_AdminConfig_RolesAndBans()
         Dim Msg = ""
         Assert.False(GameFile.LoadGamedat_Binary(Msg))
