@@ -3,8 +3,7 @@ Imports System.ComponentModel
 ''' <summary>
 ''' The tool's part in the master/slave sync. The code names each mode under several names, so they
 ''' share values: 0 no sync; 1 the master, which owns the game server; 2 a slave on another machine,
-''' which fetches its data from the master over the sync connection (Is_Remote_Slave_Tool);
-''' 3 a slave that works on a local database and the master's files.
+''' which fetches its data from the master over the sync connection (Is_Remote_Slave_Tool).
 ''' </summary>
 <TypeConverter(GetType(EnumTypeConverter))>
 Public Enum eSyncType
@@ -18,7 +17,7 @@ Public Enum eSyncType
   Client = 2
   Is_Client = 2
   eRemote = 2
-  Slave_to_local_Database_Master_File = 3
+  Slave_to_local_Database_Master_File = 2
 End Enum
 ''' <summary>
 ''' Every value is explicit, so reordering keeps the numbers. NoData is -1, below the 0 to 6 range.

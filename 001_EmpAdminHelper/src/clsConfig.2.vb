@@ -376,7 +376,7 @@ Partial Public Class clsConfig
         End Get
     End Property
 
-    ''' <summary>Either kind of slave: a Client, or a slave on a local database with the master's files.</summary>
+    ''' <summary>A slave (Client, also named Slave_to_local_Database_Master_File).</summary>
     Public ReadOnly Property Is_Slave_Tool As Boolean
         Get
             Return Sync_Type = eSyncType.Client OrElse Sync_Type = eSyncType.Slave_to_local_Database_Master_File

@@ -121,7 +121,6 @@ Public Class ConfigTests
     <InlineData(eSyncType.None_Active, False, False, False, False)>
     <InlineData(eSyncType.eLocal, False, True, False, False)>
     <InlineData(eSyncType.Is_Client, False, False, True, True)>
-    <InlineData(eSyncType.Slave_to_local_Database_Master_File, False, False, True, False)>
     <InlineData(eSyncType.Off, True, False, False, False)>
     Public Sub Sync_Flags(Typ As eSyncType, Ftp As Boolean, Master As Boolean, Slave As Boolean, Remote As Boolean)
         Dim Config As New clsConfig With {.Sync_Type = Typ, .FTP_Active = Ftp, .GrantedAccessLevel = eSlaveRights.Read_Only}
