@@ -219,7 +219,7 @@ Partial Public Class TMD_ServerConnection
                 RaiseEvent DialogAnswer_Yes_No(PlayerId, Package.GetData(Of ModDialogAnswer)().ButtonIdx = 0)
             Case SCmd.Event_Playfield_Stats
                 Dim Stats = Package.GetData(Of ModPlayfieldStats)()
-                Write(New Statistics_Playfield_DataAccess, {New clsStatistics_Playfield With {.DateT = Now, .Playfield = If(Stats.Playfield, ""), .FPS = Stats.FPS,
+                BaseDataAccess.Write(New Statistics_Playfield_DataAccess, {New clsStatistics_Playfield With {.DateT = Now, .Playfield = If(Stats.Playfield, ""), .FPS = Stats.FPS,
                       .Memory = Stats.Memory, .Players = Stats.Players, .Chunks = Stats.Chunks, .Devices = Stats.Devices, .Structs = Stats.Structs}})
             Case SCmd.Event_AlliancesAll
                 AllianceDifference_DataAccess.Update_s(Package.GetData(Of ModAllianceList)().Alliances.Select(Function(x) Tuple.Create(x.Faction1, x.Faction2)))
@@ -409,7 +409,7 @@ Partial Public Class TMD_ServerConnection
 
     ''' <summary>Writes the positions into the coordinates log while Activate_Coordinate_Logs is on.</summary>
     Private Shared Sub Log_Coordinates(Rows As IEnumerable(Of clsEntity_Coordinates_Log))
-        If Sys.DStore.Config.Activate_Coordinate_Logs Then Write(New Entity_Coordinates_Log_DataAccess, Rows)
+        If Sys.DStore.Config.Activate_Coordinate_Logs Then BaseDataAccess.Write(New Entity_Coordinates_Log_DataAccess, Rows)
     End Sub
 
     ''' <summary>
@@ -420,18 +420,8 @@ Partial Public Class TMD_ServerConnection
         Dim Config = Sys.DStore.Config
         If Not Config.Intruder_Log_Active Then Exit Sub
         Dim Distance = If(Sys.DStore.Playfield_Planets.ContainsKey(If(P.Playfield, "")), Config.CombatLog_PlanetDistance, Config.CombatLog_OrbitDistance)
-        Write(New Intruder_Log_DataAccess, Structure_DataAccess.Get_EnemyStructures_Nearby_s(P, Distance, True).
+        BaseDataAccess.Write(New Intruder_Log_DataAccess, Structure_DataAccess.Get_EnemyStructures_Nearby_s(P, Distance, True).
               Select(Function(S) New clsIntruder_Log With {.DateT = Now, .Player_ID = P.Id, .Intruded_Structure_ID = S.Id}).ToList())
-    End Sub
-
-    ''' <summary>Adds the rows (if any) through the data access and saves; the access is disposed.</summary>
-    Private Shared Sub Write(da As BaseDataAccess, Rows As IEnumerable(Of BaseEntity))
-        Using da
-            For Each Row In Rows
-                da.Add(Row)
-            Next
-            If Rows.Any() Then da.SaveChanges()
-        End Using
     End Sub
 
     ''' <summary>
@@ -470,7 +460,7 @@ Partial Public Class TMD_ServerConnection
             Next
             da.SaveChanges()
         End Using
-        Write(New Structure_Log_DataAccess, Changed)
+        BaseDataAccess.Write(New Structure_Log_DataAccess, Changed)
         Log_Coordinates(Moved)
     End Sub
 

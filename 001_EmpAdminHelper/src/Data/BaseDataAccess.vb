@@ -45,6 +45,16 @@ Public MustInherit Class BaseDataAccess
         If Save Then SaveChanges()
     End Sub
 
+    ''' <summary>Adds the rows (if any) through the data access and saves; the access is disposed.</summary>
+    Friend Shared Sub Write(da As BaseDataAccess, Rows As IEnumerable(Of BaseEntity))
+        Using da
+            For Each Row In Rows
+                da.Add(Row)
+            Next
+            If Rows.Any() Then da.SaveChanges()
+        End Using
+    End Sub
+
     ''' <summary>Removes an entity, given as itself or by its Id; False when it is not there.</summary>
     Public Function Remove(EntityOrId As Object, Optional Save As Boolean = True) As Boolean
         Dim Entity As BaseEntity = TryCast(EntityOrId, BaseEntity)

@@ -79,12 +79,7 @@ Public Class PlayerActivity_DataAccess
         Change(ePlayerActivityType.Name, Player.Name, Name)
         If Rows.Count = 0 Then Exit Sub
         If Rows.Any(Function(x) x.Activity = ePlayerActivityType.Name) Then Player.Name = Trim(Name)
-        Using da As New PlayerActivity_DataAccess
-            For Each Row In Rows
-                da.Add(Row)
-            Next
-            da.SaveChanges()
-        End Using
+        Write(New PlayerActivity_DataAccess, Rows)
     End Sub
 
     Public Overrides Function Remove_Old(Days As Integer) As Boolean
