@@ -79,9 +79,13 @@ Partial Public Class GameServer
     Public Sub SendPlayerEvent(Cmd As SCmd, Player As GsPlayer)
         If Cmd = SCmd.Event_Player_Connected Then Player.Online = True
         If Cmd = SCmd.Event_Player_Disconnected Then Player.Online = False
-        SendToTools(New ModPackage(Cmd, 0, New ModPlayerInfo With {.PlayerId = Player.EntityId, .SteamId = CLng(Player.SteamID),
-            .Name = Player.Name, .Playfield = Player.Playfield, .NS = Player.Z, .Height = Player.Y, .EW = Player.X}))
+        SendToTools(New ModPackage(Cmd, 0, ModPlayerInfoOf(Player)))
     End Sub
+
+    Private Shared Function ModPlayerInfoOf(Player As GsPlayer) As ModPlayerInfo
+        Return New ModPlayerInfo With {.PlayerId = Player.EntityId, .SteamId = CLng(Player.SteamID),
+            .Name = Player.Name, .Playfield = Player.Playfield, .NS = Player.Z, .Height = Player.Y, .EW = Player.X}
+    End Function
 
     Private Sub SendToTools(Package As ModPackage)
         SyncLock m_ModClients
@@ -190,6 +194,10 @@ Partial Public Class GameServer
                     Else
                         Result.Add(Err)
                     End If
+                Case SCmd.Request_Player_Info
+                    Dim Id = Request.GetData(Of ModEntity)().Id
+                    Dim P = State.Players.FirstOrDefault(Function(x) x.EntityId = Id)
+                    Result.Add(If(P Is Nothing, Err, New ModPackage(SCmd.Event_Player_Info, No, ModPlayerInfoOf(P))))
                 Case SCmd.Request_Player_List
                     Dim Ids As New ModIdList
                     Ids.Ids.AddRange(State.Players.Where(Function(x) x.Online).Select(Function(x) x.EntityId))

@@ -166,12 +166,30 @@ Public Class ModConnectionTests
     Public Sub PlayerList_AtConnect_SetsOnline_AndOnlinePlayerCol()
         Using R As New Rig
             R.Ann.Online = True
-            Dim Ann As New clsPlayer With {.Id = 76561, .Private_ID = 101}, Bob As New clsPlayer With {.Id = 76562, .Private_ID = 102, .Online = True}
+            Dim Ann As New clsPlayer With {.Id = 76561, .Private_ID = 101, .Playfield = "Beta"}, Bob As New clsPlayer With {.Id = 76562, .Private_ID = 102, .Online = True}
             Sys.DStore.Player_Col.AddRange({Ann, Bob})
             Sys.DStore.OnlinePlayer_Col.Add(New clsOnlinePlayer With {.ID = 76562})
             R.Tmd.ReloadAll()
-            WaitFor(Function() Ann.Online AndAlso Not Bob.Online)
+            ' Ann moved to Alpha while the tool was off: the info asked for her corrects it
+            WaitFor(Function() Ann.Online AndAlso Not Bob.Online AndAlso Sys.DStore.OnlinePlayer_Col.Count = 1 AndAlso Sys.DStore.OnlinePlayer_Col(0).Playfield = "Alpha")
             Assert.Equal(101, Sys.DStore.OnlinePlayer_Col.Single().Private_ID)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PlayerList_OnAnEmptyTool_AddsThePlayersOnline_OnTheirPlayfield()
+        Using R As New Rig
+            R.Ann.Online = True
+            R.Tmd.ReloadAll()
+            R.Tmd.ReloadAll() ' the same again: no new playfield log row
+            Assert.True(R.Tmd.LoadPlayfieldAndWait("Alpha")) ' answered after the player infos the lists asked for
+            Dim P = Sys.DStore.Player_Col.Single()
+            Assert.Equal({76561L, 101L}, {P.Id, CLng(P.Private_ID)})
+            Assert.True(P.Online)
+            Assert.Equal({"Ann", "Alpha", "1 2 3"}, {P.Name, P.Playfield, P.Coordinates.NS & " " & P.Coordinates.Height & " " & P.Coordinates.EW})
+            Dim OP = Sys.DStore.OnlinePlayer_Col.Single()
+            Assert.Equal({"101", "Alpha"}, {CStr(OP.Private_ID), OP.Playfield})
+            Assert.Equal(ePlayfieldLogAction.Login, Playfield_Log_DataAccess.GetID_s(76561).Single().Action)
         End Using
     End Sub
 

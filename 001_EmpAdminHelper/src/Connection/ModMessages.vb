@@ -101,7 +101,7 @@ Public Class ModItemExchange
     <ProtoMember(6)> Public Items As New List(Of ModItem)
 End Class
 
-''' <summary>A player as the server reports him (Event_Player_Connected / _Disconnected / _ChangedPlayfield).</summary>
+''' <summary>A player as the server reports him (Event_Player_Connected / _Disconnected / _ChangedPlayfield / _Info).</summary>
 <ProtoContract>
 Public Class ModPlayerInfo
     ''' <summary>The player's entity id (clsPlayer.Private_ID).</summary>

@@ -10,7 +10,7 @@ Imports EmpAdminHelper.Sync
 ''' within Mod_WaitForAnswerTimeout seconds (Ok, Error, or NoAnswer). What the server sends on its own comes in on a
 ''' reader thread: chat lines (into DStore.Chat_Col, the chat log, Discord and the Chat_Received event; a player's private line
 ''' also into Sys.tempChat_Col), player connects, disconnects and
-''' playfield changes (into Player_Col, OnlinePlayer_Col, OnlinePlayerIds and the playfield log), loaded playfields,
+''' playfield changes, and the info of each player in a list of online players (into Player_Col, OnlinePlayer_Col, OnlinePlayerIds and the playfield log), loaded playfields,
 ''' and the answers of yes/no dialogs (DialogAnswer_Yes_No); the server console hears of them through Sys.IUIEvents.
 ''' On a remote slave tool SyncClientHandler takes its place.
 ''' </summary>
@@ -189,13 +189,16 @@ Partial Public Class TMD_ServerConnection
         Select Case Package.Cmd
             Case SCmd.Event_Chat
                 Receive_Chat(Package.GetData(Of MessageData)())
-            Case SCmd.Event_Player_Connected, SCmd.Event_Player_Disconnected, SCmd.Event_Player_ChangedPlayfield
+            Case SCmd.Event_Player_Connected, SCmd.Event_Player_Disconnected, SCmd.Event_Player_ChangedPlayfield, SCmd.Event_Player_Info
                 Dim Info = Package.GetData(Of ModPlayerInfo)()
                 OnUiThread(Sub() Receive_Player(Package.Cmd, Info))
             Case SCmd.Event_Player_List
                 Dim Ids = Package.GetData(Of ModIdList)().Ids
                 Replace_Items(OnlinePlayerIds, Ids)
                 OnUiThread(Sub() Receive_PlayerList(Ids))
+                For Each Id In Ids
+                    Request(SCmd.Request_Player_Info, New ModEntity With {.Id = Id}, False)
+                Next
             Case SCmd.Event_Playfield_List
                 Replace_Items(OnlinePlayfields, Package.GetData(Of ModNameList)().Names)
                 OnUiThread(Sub() UIEvents()?.SetOnlinePlayfields())
@@ -293,7 +296,9 @@ Partial Public Class TMD_ServerConnection
     ''' A player connected, disconnected or changed the playfield: his activities (going on- or offline, the playfield
     ''' and name changes), his entry in Player_Col (a new one for an unknown Steam ID), OnlinePlayer_Col and
     ''' OnlinePlayerIds, and a playfield log row (a playfield change writes the leave of the old playfield and the enter
-    ''' of the new one); then the server console is told. A Steam ID of 0 carries no player.
+    ''' of the new one); then the server console is told. A Steam ID of 0 carries no player. The info asked for each
+    ''' listed online player (Event_Player_Info) counts as a connect for a player not online here and as a playfield
+    ''' change for one held on another playfield; else it only brings him up to date.
     ''' </summary>
     Private Sub Receive_Player(Cmd As SCmd, Info As ModPlayerInfo)
         If Info.SteamId = 0 Then Exit Sub
@@ -302,6 +307,8 @@ Partial Public Class TMD_ServerConnection
             P = New clsPlayer With {.Id = Info.SteamId, .Creation = Now}
             Sys.DStore.Player_Col.Add(P)
         End If
+        If Cmd = SCmd.Event_Player_Info AndAlso Not P.Online Then Cmd = SCmd.Event_Player_Connected
+        If Cmd = SCmd.Event_Player_Info AndAlso P.Playfield <> "" AndAlso P.Playfield <> Info.Playfield Then Cmd = SCmd.Event_Player_ChangedPlayfield
         PlayerActivity_DataAccess.Add_Changes_s(P, Cmd <> SCmd.Event_Player_Disconnected, If(Cmd = SCmd.Event_Player_Disconnected, "", Info.Playfield), Info.Name)
         P.Private_ID = Info.PlayerId
         If Trim(P.Name) = "" AndAlso Trim(Info.Name) <> "" Then P.Name = Trim(Info.Name)
@@ -321,6 +328,8 @@ Partial Public Class TMD_ServerConnection
                 Add_PlayfieldLog(P, ePlayfieldLogAction.Leave_Playfield)
                 P.Playfield = Info.Playfield
                 Add_PlayfieldLog(P, ePlayfieldLogAction.Enter_Playfield)
+            Case SCmd.Event_Player_Info
+                P.Playfield = Info.Playfield
         End Select
 
         SyncLock OnlinePlayerIds
@@ -332,7 +341,10 @@ Partial Public Class TMD_ServerConnection
         UIEvents()?.Reload_Playfield_List()
     End Sub
 
-    ''' <summary>The list of online players (entity ids) the server sends when asked: Online of every player in Player_Col (a change into his activities).</summary>
+    ''' <summary>
+    ''' The list of online players (entity ids) the server sends when asked: Online of every player in Player_Col (a
+    ''' change into his activities). Receive asks the info of each listed player, which adds those not known here.
+    ''' </summary>
     Private Sub Receive_PlayerList(Ids As List(Of Integer))
         For Each P In Sys.DStore.Player_Col
             PlayerActivity_DataAccess.Add_Changes_s(P, Ids.Contains(P.Private_ID), "", "")
