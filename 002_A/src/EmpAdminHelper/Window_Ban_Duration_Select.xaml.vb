@@ -12,7 +12,8 @@ Public Class Window_Ban_Duration_Select
 
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
         Sys.DStore.WindowSize_Col.Save(Me, "")
-        Me.Close()
+        ' Only this button confirms: closed otherwise, the window's ShowDialog returns False.
+        Me.DialogResult = True
     End Sub
 End Class
 End Namespace
