@@ -16,7 +16,7 @@ Public Class BinaryDataTests
             .RepeatConditions = New RepeatData With {.NumRepeats = 3, .NoReminder = True},
             .RewardedChaptersOnSkip = New List(Of String) From {"Next"},
             .PlayfieldTypes = Nothing,
-            .Tasks = New List(Of TaskData) From {task}}
+            .Tasks = New List(Of TaskData) From {task, New TaskData()}}
         chapter.ChapterActivation.Add(New ChapterActivationData With {.Names = New List(Of String) From {"Base"}, .NoSkip = True})
 
         Using ms As New MemoryStream()
@@ -39,7 +39,9 @@ Public Class BinaryDataTests
             Assert.Null(c.PlayfieldTypes)
             Assert.Empty(c.Playfields)
 
-            Dim t = c.Tasks.Single()
+            ' A task saved with no title reads back with an empty one.
+            Assert.Equal("", c.Tasks(1).TaskTitle)
+            Dim t = c.Tasks(0)
             Assert.Equal(GameEventType.InventoryOpened, t.Actions.Single().Check)
             Assert.Equal("Door", t.OnCompleteSignal.Name)
             ' Editing one signal of a new task must not change the other two.

@@ -161,7 +161,7 @@ namespace Eleon.Modding {
 
 	public interface IBlock
 	{
-		void Set(int? type = null, int? shape = null, int? rotation = null, bool? active = false);
+		void Set(int? type = null, int? shape = null, int? rotation = null, bool? active = null);
 		void Get(out int type, out int shape, out int rotation, out bool active);
 		int GetDamage();
 		void SetDamage(int damage);

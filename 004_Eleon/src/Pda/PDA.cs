@@ -307,7 +307,7 @@ namespace Eleon.Pda
         public void Write(BinaryWriter bw)
         {
             bw.Write((byte)3);
-            bw.Write(TaskTitle);
+            bw.Write(TaskTitle ?? "");
             bw.Write(DisplayTitle);
             bw.Write(Headline ?? "");
             bw.Write(PictureFile ?? "");
