@@ -391,10 +391,10 @@ Partial Public Class ChatBot
 
                 ElseIf Trim(LCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(119) & Chr(32)) Then
                     '/cw <name> <mesage>
-                    Dim Info = Split(Replace(Chat.Text, Chr(47) & Chr(99) & Chr(119) & Chr(32), "", , , CompareMethod.Text), Chr(32))
+                    Dim Info = Split(Replace(Chat.Text, Chr(47) & Chr(99) & Chr(119) & Chr(32), "", , , CompareMethod.Text), Chr(32), 2)
 
-                    ' At least a target and one more token are required. Only Info(1) is
-                    ' forwarded, so any words after it are not sent.
+                    ' A target and a message are required; Info(1) is the whole message after
+                    ' the target.
                     If Info.Count < 2 Then
                         Antwort.Text = GetTranslation(eTranslation_Entry.Chatbot_Command_Error)
                         Chatbot_Answer(Player, Antwort, False, False)
@@ -937,16 +937,13 @@ Partial Public Class ChatBot
                             End If
                         End If
 
-                        ' The question is shown before the cooldown check, so a refused request
-                        ' still displays the dialog.
-                        Dim Antwort2 = TMD_Server.Player_ShowDialog_SinglePlayerCB_Yes_No(Player.Private_ID, String.Format(GetTranslation(eTranslation_Entry.Chatbot_CB_Destroy_OkQuestion), GetEnumDescription(AStructure.Typ), AStructure.Name, AStructure.ID))
-
                         ' The cooldown is stamped when the question is queued, not when the player
                         ' confirms it.
                         If Player.LastCbDestroy.AddSeconds(DStore.Config.CbDestroy_DelayInSeconds) > Now Then
                             Antwort.Text = String.Format(GetTranslation(eTranslation_Entry.Chatbot_CB_Destroy_WaitXSeconds), DStore.Config.CbDestroy_DelayInSeconds)
                             Chatbot_Answer(Player, Antwort, False, False)
                         Else
+                            Dim Antwort2 = TMD_Server.Player_ShowDialog_SinglePlayerCB_Yes_No(Player.Private_ID, String.Format(GetTranslation(eTranslation_Entry.Chatbot_CB_Destroy_OkQuestion), GetEnumDescription(AStructure.Typ), AStructure.Name, AStructure.ID))
                             Player.LastCbDestroy = Now
                             Conversations.Add_Comand(Player, eChatBotDoComand.Destroy_Structure, StructID, "")
                         End If

@@ -145,8 +145,8 @@ Public Class ChatBotTests
 
     <Fact>
     Public Sub Whisper_ReachesOtherPlayer_FactionMessageReachesFaction()
-        Say(C & Chr(119) & Chr(32) & "Bob hello")
-        WaitFor(Function() ToPlayer("102").Any(Function(x) x.StartsWith(T(E.Chatbot_CB_W_From)) AndAlso x.EndsWith("hello")))
+        Say(C & Chr(119) & Chr(32) & "Bob hello there")
+        WaitFor(Function() ToPlayer("102").Any(Function(x) x.StartsWith(T(E.Chatbot_CB_W_From)) AndAlso x.EndsWith("hello there")))
         Say(C & Chr(102) & Chr(109) & Chr(32) & "hi all")
         WaitFor(Function() ToPlayer("7", "faction").Contains("hi all"))
     End Sub
