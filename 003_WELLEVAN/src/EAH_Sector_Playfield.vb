@@ -39,13 +39,9 @@ Public Class EAH_Sector_Playfield
             End If
         End Set
         Get
-            ' Zeroing also happens on read, because the name may become "Sun" after the
-            ' coordinates were set.
-            If IsSun Then
-                m_Coordinates.x = 0
-                m_Coordinates.y = 0
-                m_Coordinates.z = 0
-            End If
+            ' A Sun also reads as zero, because the name may become "Sun" after the coordinates
+            ' were set; the stored vector stays for a later name.
+            If IsSun Then Return New EAH_Vector3
             Return m_Coordinates
         End Get
     End Property
@@ -123,9 +119,9 @@ Public Class EAH_Sector_Playfield
                 m_Origin = value & ":" & Origin_Number
             Else
                 m_Origin = ""
-                OnPropertyChanged("Origin_Name")
-                OnPropertyChanged("Origin_Number")
             End If
+            OnPropertyChanged("Origin_Name")
+            OnPropertyChanged("Origin_Number")
             OnPropertyChanged("Origin")
         End Set
         Get
@@ -148,9 +144,9 @@ Public Class EAH_Sector_Playfield
                 m_Origin = Origin_Name & ":" & value
             Else
                 m_Origin = ""
-                OnPropertyChanged("Origin_Name")
-                OnPropertyChanged("Origin_Number")
             End If
+            OnPropertyChanged("Origin_Name")
+            OnPropertyChanged("Origin_Number")
             OnPropertyChanged("Origin")
         End Set
         Get

@@ -23,7 +23,7 @@ Public Class EAHFunktionen
     ''' destination gets Source's value. Reference-typed values such as collections end up shared.
     ''' Read-only properties like IsSun are skipped.
     ''' </summary>
-    Public Shared Sub SetCopy(Of SourceType As {Class, New})(Source As SourceType, DestinationType As SourceType)
+    Public Shared Sub SetCopy(Of SourceType As {Class, New})(Source As SourceType, ByRef DestinationType As SourceType)
         ' Any exception ends the copy without a report; properties already copied keep their new
         ' values.
         Try
@@ -175,11 +175,7 @@ Public Class EAH_Sector
             End If
         End Set
         Get
-            If IsSun Then
-                m_Coordinates.x = 0
-                m_Coordinates.y = 0
-                m_Coordinates.z = 0
-            End If
+            If IsSun Then Return New EAH_Vector3
             Return m_Coordinates
         End Get
     End Property
