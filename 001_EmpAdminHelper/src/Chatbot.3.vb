@@ -442,9 +442,9 @@ Partial Public Class ChatBot
 
                 ElseIf Trim(LCase(Chat.Text)).StartsWith(Chr(47) & Chr(99) & Chr(102) & Chr(119) & Chr(32)) Then
                     '/cfw <faction> <message>
-                    Dim Info = Split(Replace(Chat.Text, Chr(47) & Chr(99) & Chr(102) & Chr(119) & Chr(32), "", , , CompareMethod.Text), Chr(32))
-                    ' The faction abbreviation and at least one more token are required. As with
-                    ' whispers, only Info(1) is passed on.
+                    Dim Info = Split(Replace(Chat.Text, Chr(47) & Chr(99) & Chr(102) & Chr(119) & Chr(32), "", , , CompareMethod.Text), Chr(32), 2)
+                    ' The faction abbreviation and a message are required; as with whispers,
+                    ' Info(1) is the whole message.
                     If Info.Count < 2 Then
                         Antwort.Text = GetTranslation(eTranslation_Entry.Chatbot_Command_Error)
                         Chatbot_Answer(Player, Antwort, False, False)

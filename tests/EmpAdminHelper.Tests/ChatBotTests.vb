@@ -149,6 +149,11 @@ Public Class ChatBotTests
         WaitFor(Function() ToPlayer("102").Any(Function(x) x.StartsWith(T(E.Chatbot_CB_W_From)) AndAlso x.EndsWith("hello there")))
         Say(C & Chr(102) & Chr(109) & Chr(32) & "hi all")
         WaitFor(Function() ToPlayer("7", "faction").Contains("hi all"))
+        Using da As New Faction_DataAccess
+            da.Add(New clsFaction With {.Id = 8, .Abreviation = "XYZ"}, True)
+        End Using
+        Say(C & Chr(102) & Chr(119) & Chr(32) & "XYZ hi there")
+        WaitFor(Function() ToPlayer("8", "faction").Contains("hi there"))
     End Sub
 
     <Fact>
