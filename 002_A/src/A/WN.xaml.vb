@@ -55,7 +55,7 @@ Public Class WN
         PFName = KD.Q(Me, MultiplySlider, PFName)
         txtPlayfield.Text = PFName
 
-        LoadThePlayField()
+        btnRefresh_Click(sender, e)
     End Sub
     Private Sub Window_Closing(sender As Object, e As CancelEventArgs)
         ' Saves the size on closing (it called Load here, which undid any resizing).
@@ -77,8 +77,9 @@ Public Class WN
         ' The flag is set by the slider and wheel handlers, so any number of changes within one
         ' interval lead to a single redraw.
         If TmrNeedToUpdate_ And TStart < Now.AddSeconds(1) Then
-            Update_Data()
+            ' Cleared before the redraw is posted, so a change made after this is drawn by the next tick.
             TmrNeedToUpdate_ = False
+            Update_Data()
         End If
         ' The timer is stopped while the tick runs and restarted afterwards, so a slow tick cannot
         ' overlap the next one.
@@ -449,9 +450,10 @@ Public Class WN
             If grdMap.Children(I) Is Nothing Then Exit For
             If TypeOf grdMap.Children(I) Is Line Then
                 Dim myLine As Line = grdMap.Children(I)
-                ' Lines and TextBlocks whose Name matches one of these resource names are kept.
-                ' Every other child is removed before the map is drawn again.
-                If myLine.Name = NameOf(R.Maps_singleComma_Planet_dot_jpgDoublequote) Or myLine.Name = NameOf(R.Maps_singleComma_Playfield_dot_jpgDoublequote) Then
+                ' Lines and TextBlocks without a Tag (the axes and edge labels from the XAML) or whose
+                ' Name matches one of these resource names are kept. Every other child is removed
+                ' before the map is drawn again.
+                If myLine.Tag Is Nothing Or myLine.Name = NameOf(R.Maps_singleComma_Planet_dot_jpgDoublequote) Or myLine.Name = NameOf(R.Maps_singleComma_Playfield_dot_jpgDoublequote) Then
                     'do nothing
                 Else
                     grdMap.Children.Remove(grdMap.Children(I))
@@ -459,7 +461,7 @@ Public Class WN
                 End If
             ElseIf TypeOf grdMap.Children(I) Is TextBlock Then
                 Dim myTextBlock As TextBlock = grdMap.Children(I)
-                If myTextBlock.Name = NameOf(R.Maps_singleComma_Planet_dot_jpgDoublequote) Or myTextBlock.Name = NameOf(R.Maps_singleComma_Planet_dot_jpgDoublequote) Or myTextBlock.Name = NameOf(R.Maps_singleComma_Planet_dot_jpgDoublequote) Or myTextBlock.Name = NameOf(R.Maps_singleComma_Planet_dot_jpgDoublequote) Then
+                If myTextBlock.Tag Is Nothing Or myTextBlock.Name = NameOf(R.Maps_singleComma_Planet_dot_jpgDoublequote) Or myTextBlock.Name = NameOf(R.Maps_singleComma_Planet_dot_jpgDoublequote) Or myTextBlock.Name = NameOf(R.Maps_singleComma_Planet_dot_jpgDoublequote) Or myTextBlock.Name = NameOf(R.Maps_singleComma_Planet_dot_jpgDoublequote) Then
                     'do nothing
                 Else
                     grdMap.Children.Remove(grdMap.Children(I))
