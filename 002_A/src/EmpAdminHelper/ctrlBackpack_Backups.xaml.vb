@@ -223,7 +223,7 @@ Namespace EmpAdminHelper
                     ' slots with a non-zero ID and amount are kept and renumbered from 1, so slots
                     ' 3 and 7 become Platz 1 and 2.
                     Dim Pos As Integer = 1
-                    For Each tmpitem In CType(dtgDaten.SelectedItem, clsBackpack_Backup).Inventar_Col
+                    For Each tmpitem In CType(dtgDaten.SelectedItem, clsBackpack_Backup).Inventar_Col.CopyInto()
 
                         If AllItems OrElse (tmpitem.Item_ID AndAlso tmpitem.Menge) Then
                             If Not AllItems Then
@@ -236,6 +236,7 @@ Namespace EmpAdminHelper
                     Clipboard.SetText(tmpXElement.ToString)
                 End If
             Catch ex As Exception
+                Log_Exception(ex, NameOf(mnuCopyXmlToClipboard_Click))
             End Try
         End Sub
     End Class
