@@ -24,11 +24,9 @@ Partial Public Class ctlCoordinates_Log_View_old
             Try
                 ' Here the first detail column is index 2, since index 0 holds the Save button
                 ' column.
-                If Value = Visibility.Hidden Then
-                    dtgDaten.Columns(2).Visibility = Visibility.Hidden
-                    dtgDaten.Columns(3).Visibility = Visibility.Hidden
-                    dtgDaten.Columns(4).Visibility = Visibility.Hidden
-                End If
+                dtgDaten.Columns(2).Visibility = Value
+                dtgDaten.Columns(3).Visibility = Value
+                dtgDaten.Columns(4).Visibility = Value
             Catch ex As Exception
 
             End Try
@@ -63,7 +61,7 @@ Partial Public Class ctlCoordinates_Log_View_old
             ' WarpToSelected use the same order.
             Player_Edit.WarpTo(Sys.DStore.Config.Own_Player_ID, coordinatesLogEntity.Playfield, coordinatesLogEntity.Coordinates.NS, coordinatesLogEntity.Coordinates.Height, coordinatesLogEntity.Coordinates.EW, True, "life system admin warp to coordinates from coordinate log")
         Catch ex As Exception
-
+            Log.Log_Exception(ex, NameOf(mnuWarpTo_Click))
         End Try
 
     End Sub
