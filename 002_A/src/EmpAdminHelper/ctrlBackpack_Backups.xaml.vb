@@ -6,8 +6,7 @@ Namespace EmpAdminHelper
     Public Class ctrlBackpack_Backups
 
         ''' <summary>
-        ''' Only Hidden has an effect: it hides the SteamID and Pfad columns. Setting Visible later
-        ''' stores the value but does not show them again.
+        ''' Sets the visibility of the SteamID and Pfad columns.
         ''' </summary>
         Property FullColumnVisible As Visibility
             Get
@@ -17,10 +16,8 @@ Namespace EmpAdminHelper
                 _FullColumnVisible = value
 
                 Try
-                    If value = Visibility.Hidden Then
-                        dtgDaten.Columns(1).Visibility = Visibility.Hidden
-                        dtgDaten.Columns(2).Visibility = Visibility.Hidden
-                    End If
+                    dtgDaten.Columns(1).Visibility = value
+                    dtgDaten.Columns(2).Visibility = value
                 Catch ex As Exception
                 End Try
             End Set
