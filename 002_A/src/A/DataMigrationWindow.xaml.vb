@@ -153,6 +153,7 @@ Public Class DataMigrationWindow
   Private Sub btnConvert_Data_Click(sender As Object, e As RoutedEventArgs)
     Dim res = MsgBox(GB.I(15913), MsgBoxStyle.YesNo, Title)
     If res = MsgBoxResult.No Then Exit Sub
+    errTxt = ""
     ShowOverlay()
   End Sub
 
@@ -207,6 +208,7 @@ Public Class DataMigrationWindow
 
     Catch ex As Exception
       Log.Log_Exception(ex, GB.I(16653), "")
+      errTxt &= ex.ToString & Environment.NewLine
     End Try
 
   End Sub
