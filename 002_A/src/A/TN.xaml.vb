@@ -112,6 +112,7 @@ Public Class TN
     End Sub
     Private Delegate Sub ProgressEndCallback()
     Public Function Create_DevLogs() As Task
+        ErrorMsg = ""
         Mouse.OverrideCursor = Cursors.Wait
         txtOverlay.Visibility = Visibility.Visible
         Panel.SetZIndex(txtOverlay, 1000)
