@@ -72,6 +72,7 @@ Public Class Autominer_Edit
 	End Sub
 
 	Private Sub btnRemoveAll_Click(sender As Object, e As RoutedEventArgs)
+		If dtgEdit.C = False Then Exit Sub
 		If MsgBox("Remove all Entries?", MsgBoxStyle.YesNo, Title) <> MsgBoxResult.Yes Then Exit Sub
 
 		Dim res = acc.RemoveAll()
@@ -84,6 +85,7 @@ Public Class Autominer_Edit
 		If Sys.DStore.Config.Is_Slave_Tool Then
 			Exit Sub 'no need to access data!
 		End If
+		If dtgEdit.C = False Then Exit Sub
 
 		If MsgBox("Gather latest player names from database? This will change entries under certain conditions!", MsgBoxStyle.YesNo, Title) <> MsgBoxResult.Yes Then Exit Sub
 
