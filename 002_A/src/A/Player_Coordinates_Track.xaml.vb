@@ -96,6 +96,8 @@ Public Class LD
         dtgDaten.ItemsSource = IL
 
         Dim Col As CollectionView = CollectionViewSource.GetDefaultView(dtgDaten.ItemsSource)
+        ' With no list (the first load failed) there is no view to group.
+        If Col Is Nothing Then Exit Sub
 
         ' Clearing first stops a reload that returns the same list from adding a second grouping.
         Col.GroupDescriptions.Clear()
@@ -162,7 +164,7 @@ Public Class LD
             End If
 
         Catch ex As Exception
-
+            Log_Exception(ex, NameOf(mnuResetPlayfield_Click))
         End Try
     End Sub
 End Class
