@@ -777,8 +777,8 @@ Public Class LE
 
     ''' <summary>
     ''' Searches from the row after the selection to the end, then wraps to rows 0 through
-    ''' iStartZeile, so the selected row is checked last. Example: 10 rows with row 4 selected gives
-    ''' 5–9, then 0–5. A scan stops at the first item Sys.IsRealItem rejects.
+    ''' iStartZeile (at most the last row), so the selected row is checked last. Example: 10 rows
+    ''' with row 4 selected gives 5–9, then 0–5. A scan stops at the first item Sys.IsRealItem rejects.
     ''' </summary>
     Private Sub FindWhoList()
 
@@ -801,7 +801,7 @@ Public Class LE
                             dtgChat.CurrentCell = New DataGridCellInfo(dtgChat.Items(iRow), dtgChat.Columns(iCell))
                             dtgChat.SelectedCells.Clear()
                             dtgChat.SelectedCells.Add(dtgChat.CurrentCell)
-                            dtgChat.ScrollIntoView(dtgChat.SelectedCells)
+                            dtgChat.ScrollIntoView(dtgChat.Items(iRow))
                             Exit Sub
                         End If
 
@@ -810,7 +810,7 @@ Public Class LE
 
                 If iStartZeile > 0 Then
 
-                    For iRow = 0 To iStartZeile
+                    For iRow = 0 To Math.Min(iStartZeile, dtgChat.Items.Count - 1)
                         Dim Item = dtgChat.ItemsSource(iRow)
                         If Not Sys.IsRealItem(Item) Then
                             Exit For
@@ -819,7 +819,7 @@ Public Class LE
                                 dtgChat.CurrentCell = New DataGridCellInfo(dtgChat.Items(iRow), dtgChat.Columns(iCell))
                                 dtgChat.SelectedCells.Clear()
                                 dtgChat.SelectedCells.Add(dtgChat.CurrentCell)
-                                dtgChat.ScrollIntoView(dtgChat.SelectedCells)
+                                dtgChat.ScrollIntoView(dtgChat.Items(iRow))
                                 Exit Sub
                             End If
 
