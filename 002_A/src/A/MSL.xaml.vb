@@ -26,7 +26,7 @@ Public Class SL
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         ' This runs before the title gets the player-name suffix, so it sees only the base title.
-        Sys.DStore.WindowSize_Col.Load(Me, "")
+        Sys.DStore.WindowSize_Col.Load(Me, Title)
         ' With no Player, the overlay never appears and Show_Data never runs, so every panel stays
         ' empty.
         If Player IsNot Nothing Then
@@ -154,7 +154,7 @@ Public Class SL
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
         ' The player suffix added in Window_Loaded is stripped, so the saved size does not depend
         ' on which player was shown.
-        Sys.DStore.WindowSize_Col.Save(Me, Replace(Title, GB.I(29256) & Player.Name, ""))
+        Sys.DStore.WindowSize_Col.Save(Me, Replace(Title, GB.I(29256) & Player?.Name, ""))
         Close()
     End Sub
 End Class
