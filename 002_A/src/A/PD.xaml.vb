@@ -14,9 +14,9 @@ Public Class PD
   End Sub
 
   Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
-    ' Text that is not numeric, or evaluates to zero, is rejected; otherwise Val then CInt convert
-    ' it, so "2.6" becomes 3.
-    If Not IsNumeric(Me.txtValue.Text) OrElse Val(Me.txtValue.Text) = 0 Then
+    ' Text that is not numeric, evaluates to zero or lies outside the Integer range is rejected;
+    ' otherwise Val then CInt convert it, so "2.6" becomes 3.
+    If Not IsNumeric(Me.txtValue.Text) OrElse Val(Me.txtValue.Text) = 0 OrElse Math.Abs(Val(Me.txtValue.Text)) > Integer.MaxValue Then
       Dim DR As MsgBoxResult = MsgBox(GB.I(14600), MsgBoxStyle.Exclamation, Me.Title)
       Exit Sub
     End If
