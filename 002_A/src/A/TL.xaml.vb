@@ -47,7 +47,7 @@ Public Class TL
             Next
             BackupList = True
         Catch ex As Exception
-
+            Log.Log_Exception(ex, NameOf(BackupList))
         End Try
     End Function
 
