@@ -96,7 +96,7 @@ Public Class Intruder_Log_Viewer
 
 			End If
 		Catch ex As Exception
-
+			Log_Exception(ex, NameOf(MnuWarpTo_OnClick))
 		End Try
 	End Sub
 
