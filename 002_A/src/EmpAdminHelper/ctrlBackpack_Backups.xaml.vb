@@ -6,8 +6,7 @@ Namespace EmpAdminHelper
     Public Class ctrlBackpack_Backups
 
         ''' <summary>
-        ''' Only Hidden has an effect: it hides the SteamID and Pfad columns. Setting Visible later
-        ''' stores the value but does not show them again.
+        ''' Sets the visibility of the SteamID and Pfad columns.
         ''' </summary>
         Property FullColumnVisible As Visibility
             Get
@@ -17,10 +16,8 @@ Namespace EmpAdminHelper
                 _FullColumnVisible = value
 
                 Try
-                    If value = Visibility.Hidden Then
-                        dtgDaten.Columns(1).Visibility = Visibility.Hidden
-                        dtgDaten.Columns(2).Visibility = Visibility.Hidden
-                    End If
+                    dtgDaten.Columns(1).Visibility = value
+                    dtgDaten.Columns(2).Visibility = value
                 Catch ex As Exception
                 End Try
             End Set
@@ -223,7 +220,7 @@ Namespace EmpAdminHelper
                     ' slots with a non-zero ID and amount are kept and renumbered from 1, so slots
                     ' 3 and 7 become Platz 1 and 2.
                     Dim Pos As Integer = 1
-                    For Each tmpitem In CType(dtgDaten.SelectedItem, clsBackpack_Backup).Inventar_Col
+                    For Each tmpitem In CType(dtgDaten.SelectedItem, clsBackpack_Backup).Inventar_Col.CopyInto()
 
                         If AllItems OrElse (tmpitem.Item_ID AndAlso tmpitem.Menge) Then
                             If Not AllItems Then
@@ -236,6 +233,7 @@ Namespace EmpAdminHelper
                     Clipboard.SetText(tmpXElement.ToString)
                 End If
             Catch ex As Exception
+                Log_Exception(ex, NameOf(mnuCopyXmlToClipboard_Click))
             End Try
         End Sub
     End Class
