@@ -4,8 +4,7 @@ Namespace A
 Partial Public Class WinPlaytimePlayerInGameLog
 
     ''' <summary>
-    ''' Hidden hides columns 1 to 3, keeping column 0; Visible never shows them again, and a missing
-    ''' column is silently ignored.
+    ''' Columns 1 to 3 take the value, column 0 stays; a missing column is silently ignored.
     ''' </summary>
     Public Property FullColumnVisible As Windows.Visibility
         Get
@@ -14,11 +13,9 @@ Partial Public Class WinPlaytimePlayerInGameLog
         Set(value As Windows.Visibility)
             _FullColumnVisible = value
             Try
-                If value = Visibility.Hidden Then
-                    dtgPlayfieldLog.Columns.Item(1).Visibility = Visibility.Hidden
-                    dtgPlayfieldLog.Columns.Item(2).Visibility = Visibility.Hidden
-                    dtgPlayfieldLog.Columns.Item(3).Visibility = Visibility.Hidden
-                End If
+                dtgPlayfieldLog.Columns.Item(1).Visibility = value
+                dtgPlayfieldLog.Columns.Item(2).Visibility = value
+                dtgPlayfieldLog.Columns.Item(3).Visibility = value
             Catch ex As Exception
 
             End Try

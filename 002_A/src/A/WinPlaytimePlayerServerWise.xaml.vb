@@ -4,8 +4,7 @@ Namespace A
 Partial Public Class WinPlaytimePlayerServerWise
 
     ''' <summary>
-    ''' Hidden hides columns 1 and 2, keeping column 0; Visible never shows them again, and index
-    ''' errors are ignored.
+    ''' Columns 1 and 2 take the value, column 0 stays; index errors are ignored.
     ''' </summary>
     Public Property FullColumnVisible As Windows.Visibility
         Get
@@ -14,10 +13,8 @@ Partial Public Class WinPlaytimePlayerServerWise
         Set(value As Windows.Visibility)
             _FullColumnVisible = value
             Try
-                If value = Visibility.Hidden Then
-                    dtgDaten.Columns.Item(1).Visibility = Visibility.Hidden
-                    dtgDaten.Columns.Item(2).Visibility = Visibility.Hidden
-                End If
+                dtgDaten.Columns.Item(1).Visibility = value
+                dtgDaten.Columns.Item(2).Visibility = value
             Catch ex As Exception
 
             End Try

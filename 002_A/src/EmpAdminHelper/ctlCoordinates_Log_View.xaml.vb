@@ -16,14 +16,11 @@ Partial Public Class ctlCoordinates_Log_View
         End Get
         Set
             mFullColumnVisible = Value
-            ' Only Hidden changes the grid, and it hides the second and third columns. Other
-            ' values are stored but never show columns again. If the grid has too few columns, the
+            ' The second and third columns take the value. If the grid has too few columns, the
             ' error is swallowed.
             Try
-                If Value = Visibility.Hidden Then
-                    dtgDaten.Columns(1).Visibility = Visibility.Hidden
-                    dtgDaten.Columns(2).Visibility = Visibility.Hidden
-                End If
+                dtgDaten.Columns(1).Visibility = Value
+                dtgDaten.Columns(2).Visibility = Value
             Catch ex As Exception
 
             End Try

@@ -16,12 +16,9 @@ Partial Public Class ctlPlayer_View
         End Get
         Set
             mFullColumnVisible = Value
-            ' Only Hidden hides the fourth column (index 3). Other values never show it again, and
-            ' a missing column is ignored.
+            ' The fourth column (index 3) takes the value; a missing column is ignored.
             Try
-                If Value = Visibility.Hidden Then
-                    dtgPlayer.Columns(3).Visibility = Visibility.Hidden
-                End If
+                dtgPlayer.Columns(3).Visibility = Value
             Catch ex As Exception
 
             End Try

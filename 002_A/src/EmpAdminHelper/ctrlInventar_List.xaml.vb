@@ -5,8 +5,8 @@ Namespace EmpAdminHelper
     Public Class ctrlInventar_List
 
         ''' <summary>
-        ''' Only Hidden has an effect. The grid generates its columns itself, so before they exist
-        ''' the index fails and nothing is hidden.
+        ''' Sets the visibility of the second and third columns. The grid generates its columns
+        ''' itself, so before they exist the index fails and nothing changes.
         ''' </summary>
         Property FullColumnVisible As Visibility
             Get
@@ -16,10 +16,8 @@ Namespace EmpAdminHelper
                 _FullColumnVisible = value
 
                 Try
-                    If value = Visibility.Hidden Then
-                        dtgDaten.Columns(1).Visibility = Visibility.Hidden
-                        dtgDaten.Columns(2).Visibility = Visibility.Hidden
-                    End If
+                    dtgDaten.Columns(1).Visibility = value
+                    dtgDaten.Columns(2).Visibility = value
                 Catch ex As Exception
                 End Try
             End Set

@@ -27,8 +27,7 @@ Public Class ctrlInventar_Show
         End Sub
 
         ''' <summary>
-        ''' Only Hidden has an effect: it hides the Typ and Stufe columns. Setting Visible later
-        ''' does not show them again.
+        ''' Sets the visibility of the Typ and Stufe columns.
         ''' </summary>
         Property FullColumnVisible As Visibility
             Get
@@ -38,10 +37,8 @@ Public Class ctrlInventar_Show
                 _FullColumnVisible = value
 
                 Try
-                    If value = Visibility.Hidden Then
-                        dtgDaten.Columns(1).Visibility = Visibility.Hidden
-                        dtgDaten.Columns(2).Visibility = Visibility.Hidden
-                    End If
+                    dtgDaten.Columns(1).Visibility = value
+                    dtgDaten.Columns(2).Visibility = value
                 Catch ex As Exception
                 End Try
             End Set
