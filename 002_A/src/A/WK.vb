@@ -135,11 +135,12 @@ Public Class WK
                     If Not Q Then Exit Sub
                     If MyDataGrid.SelectedItems IsNot Nothing Then
                         If Not MyDataGrid.SelectedCellEditFocus() AndAlso C Then
-                            For iIndex As Integer = 0 To MyDataGrid.SelectedItems.Count - 1
-                                ' Count is checked on every pass because removing an item from P
-                                ' can shrink SelectedItems during the loop.
-                                If iIndex >= MyDataGrid.SelectedItems.Count Then Exit For
-                                Dim iItem As Object = MyDataGrid.SelectedItems.Item(iIndex)
+                            ' The rows are read from a copy, because removing an item from P
+                            ' can shrink SelectedItems during the loop.
+                            Dim Selected = MyDataGrid.SelectedItems.Cast(Of Object).ToList()
+                            For iIndex As Integer = 0 To Selected.Count - 1
+                                If iIndex >= Selected.Count Then Exit For
+                                Dim iItem As Object = Selected.Item(iIndex)
                                 If Sys.Sys.IsRealItem(iItem) Then
                                     ' Items with Id 0 are only dropped from P, never passed to
                                     ' DataAccess.Remove.
