@@ -102,15 +102,18 @@ Public Class FactionSelect
 
     Private Sub mnuRemoveFromlist_Click(sender As Object, e As RoutedEventArgs)
         Try
+            ' A read-only window (C False) saves nothing in N, so it removes nothing either.
+            If dtgEdit.C = False Then Exit Sub
             If dtgFaction.SelectedItems IsNot Nothing Then
                 If MsgBox(GB.I(34323), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                    ' The upper bound is evaluated only once. The check below stops the loop if
-                    ' the selection shrinks while rows are being deleted.
-                    For index As Integer = 0 To dtgFaction.SelectedItems.Count - 1
-                        If index >= dtgFaction.SelectedItems.Count Then
+                    ' The rows are read from a copy of the selection, because the selection can
+                    ' shrink while rows are being deleted.
+                    Dim Selected = dtgFaction.SelectedItems.Cast(Of Object).ToList()
+                    For index As Integer = 0 To Selected.Count - 1
+                        If index >= Selected.Count Then
                             Exit For
                         End If
-                        DataAccess.WriteToDB_Delete(dtgFaction.SelectedItems(index).ID, False)
+                        DataAccess.WriteToDB_Delete(Selected(index).ID, False)
                     Next
                     MsgBox(GB.I(8280), MsgBoxStyle.Information)
                 End If
