@@ -82,9 +82,11 @@ Public Class PH
                 If dtgEdit.C = True Then
                     If dtgDaten.SelectedItems IsNot Nothing Then
                         If MsgBox("Wollen Sie die gewählten Aufträge löschen?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                            For i = 0 To dtgDaten.SelectedItems.Count - 1
-                                If i >= dtgDaten.SelectedItems.Count Then Exit For ' Weil manchmal doch exit kurz vorher passiert sein kann
-                                Me.Offline_Job_DataAccess.Remove(dtgDaten.SelectedItems(i), False)
+                            ' The jobs are read from a copy, because removing them can shrink the selection.
+                            Dim Selected = dtgDaten.SelectedItems.Cast(Of Object).ToList()
+                            For i = 0 To Selected.Count - 1
+                                If i >= Selected.Count Then Exit For ' Weil manchmal doch exit kurz vorher passiert sein kann
+                                Me.Offline_Job_DataAccess.Remove(Selected(i), False)
                             Next
 
                             ' Every selected row is removed first, then written in one SaveChanges
@@ -98,7 +100,7 @@ Public Class PH
             End If
 
         Catch ex As Exception
-
+            Log.Log_Exception(ex, NameOf(mnuRemoveFromlist_Click))
         End Try
     End Sub
 
