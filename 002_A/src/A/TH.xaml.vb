@@ -55,7 +55,7 @@ Partial Public Class TH
                 Statistic_Players.Add(Statistic_Player)
             Next
         Catch ex As Exception
-
+            Log.Log_Exception(ex, NameOf(Fill_StatisticsCollection))
         End Try
 
     End Sub
