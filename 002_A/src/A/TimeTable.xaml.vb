@@ -101,15 +101,15 @@ Public Class TimeTableWindow
                 For i = 0 To Items.Count - 1 Step 1
                     tempEntry = Items(i)
                     tempTimetableEntry = New clsTimetable
-                    If UBound(tempEntry) > 0 Then tempTimetableEntry.Active = Sys.blnFromString(tempEntry(0))
+                    If UBound(tempEntry) >= 0 Then tempTimetableEntry.Active = Sys.blnFromString(tempEntry(0))
                     ' Descriptions that match no enum value fall back to Undefined, and at the
                     ' next step to Täglich.
-                    If UBound(tempEntry) > 1 Then tempTimetableEntry.VisibleAction = EnumTypeConverter.GetEnumFromDescription(tempEntry(1), eVisibleMainTimetableAction.Undefined)
-                    If UBound(tempEntry) > 2 Then tempTimetableEntry.Wiederholung = EnumTypeConverter.GetEnumFromDescription(tempEntry(2), eTimetable_Wiederholung.Täglich)
-                    If UBound(tempEntry) > 3 Then tempTimetableEntry.DurchführungsZeit = tempEntry(3)
-                    If UBound(tempEntry) > 4 Then tempTimetableEntry.Parameter = tempEntry(4)
-                    If UBound(tempEntry) > 5 Then tempTimetableEntry.Chat_Color = tempEntry(5)
-                    If UBound(tempEntry) > 6 Then tempTimetableEntry.Parameter2 = tempEntry(6)
+                    If UBound(tempEntry) >= 1 Then tempTimetableEntry.VisibleAction = EnumTypeConverter.GetEnumFromDescription(tempEntry(1), eVisibleMainTimetableAction.Undefined)
+                    If UBound(tempEntry) >= 2 Then tempTimetableEntry.Wiederholung = EnumTypeConverter.GetEnumFromDescription(tempEntry(2), eTimetable_Wiederholung.Täglich)
+                    If UBound(tempEntry) >= 3 Then tempTimetableEntry.DurchführungsZeit = tempEntry(3)
+                    If UBound(tempEntry) >= 4 Then tempTimetableEntry.Parameter = tempEntry(4)
+                    If UBound(tempEntry) >= 5 Then tempTimetableEntry.Chat_Color = tempEntry(5)
+                    If UBound(tempEntry) >= 6 Then tempTimetableEntry.Parameter2 = tempEntry(6)
                     ' New rows go into the same collection the grid shows.
                     If Me.blnTempShow Then
                         tempTimeTable.Add(tempTimetableEntry)
@@ -149,10 +149,10 @@ Public Class TimeTableWindow
                 For i = 0 To Items.Count - 1 Step 1
                     tempEntry = Items(i)
                     tempTimetableSubEntry = New clsTimetable_SubAction
-                    If UBound(tempEntry) > 0 Then tempTimetableSubEntry.Active = Sys.blnFromString(tempEntry(0))
-                    If UBound(tempEntry) > 1 Then tempTimetableSubEntry.VisibleAction = EnumTypeConverter.GetEnumFromDescription(tempEntry(1), eVisibleSubTimetableAction.AutoChat)
-                    If UBound(tempEntry) > 2 Then tempTimetableSubEntry.Parameter = tempEntry(2)
-                    If UBound(tempEntry) > 3 Then tempTimetableSubEntry.Parameter2 = tempEntry(3)
+                    If UBound(tempEntry) >= 0 Then tempTimetableSubEntry.Active = Sys.blnFromString(tempEntry(0))
+                    If UBound(tempEntry) >= 1 Then tempTimetableSubEntry.VisibleAction = EnumTypeConverter.GetEnumFromDescription(tempEntry(1), eVisibleSubTimetableAction.AutoChat)
+                    If UBound(tempEntry) >= 2 Then tempTimetableSubEntry.Parameter = tempEntry(2)
+                    If UBound(tempEntry) >= 3 Then tempTimetableSubEntry.Parameter2 = tempEntry(3)
 
                     DirectCast(dtgTimetab.SelectedItem, clsTimetable).SubActions.Add(tempTimetableSubEntry)
                 Next
