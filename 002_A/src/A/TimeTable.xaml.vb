@@ -75,7 +75,7 @@ Public Class TimeTableWindow
             newStartManualJob.Owner = Me
             newStartManualJob.ShowDialog()
         Catch ex As Exception
-
+            Log.Log_Exception(ex, NameOf(btnStartManualJob_Click))
         End Try
     End Sub
 
