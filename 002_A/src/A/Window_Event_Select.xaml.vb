@@ -245,7 +245,7 @@ Namespace A
 
         Private Sub mnuAddEvent_Click(sender As Object, e As RoutedEventArgs)
             Dim fnc As New VD With {.P = New clsEvent}
-            fnc.ShowDialog()
+            If fnc.ShowDialog() <> True Then Exit Sub
 
             Event_DA.Write(fnc.P, True)
 
