@@ -294,7 +294,8 @@ Namespace A
                 If dtgEvents.SelectedItems IsNot Nothing Then
                     If MsgBox(GetL(LangKey.Do_U_really_want_delete_the_data), MsgBoxStyle.YesNo, Title) = MsgBoxResult.No Then Exit Sub
 
-                    For Each row In dtgEvents.SelectedItems
+                    ' The loop walks a copy, because the reload below can change the selection.
+                    For Each row In dtgEvents.SelectedItems.Cast(Of Object).ToList()
                         Dim obj As clsEvent = CType(row, clsEvent)
                         Event_DA.Remove(obj.Key, True)
                         Event_Hist_DA.Remove_Event(obj.Key)
@@ -304,7 +305,7 @@ Namespace A
 
                 End If
             Catch ex As Exception
-
+                Log_Exception(ex, NameOf(mnuDeleteEvents_Click))
             End Try
         End Sub
 
