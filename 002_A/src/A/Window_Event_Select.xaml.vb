@@ -319,12 +319,15 @@ Namespace A
                     ' access first; either way the application row is removed.
                     Dim bmkl_Leave As Boolean = MsgBox(GetL(LangKey.Do_u_want_leave_the_current_team), MsgBoxStyle.YesNo, Title) = MsgBoxResult.Yes
                     Using et As New Event_Historie_DataAccess
-                        For Each row In dtgEdit_Applications.MyDataGrid.SelectedItems
+                        For Each row In dtgEdit_Applications.MyDataGrid.SelectedItems.Cast(Of Object).ToList()
                             Dim obj As clsEvent_ApplicationData = CType(row, clsEvent_ApplicationData)
                             Dim player = Sys.DStore.Player_Col.Find_SteamID(obj.Player_ID)
                             If bmkl_Leave Then
 
                                 Events_EAH.Player_ExitRequest(et, player, True, False)
+                                ' That request removed the player's applications through its own data access; they
+                                ' leave this window's list too, else other events still show him.
+                                Event_PlayerData_List.Where(Function(x) x.Player_ID = player.Id).ToList().ForEach(Sub(x) Event_PlayerData.Remove(x, False))
 
                             End If
                             ' The row leaves the store and the grid's rows, else the next save (N) adds it again.
@@ -342,7 +345,7 @@ Namespace A
 
                 End If
             Catch ex As Exception
-
+                Log_Exception(ex, NameOf(mnuRemoveFromEvent_Click))
             End Try
         End Sub
 
