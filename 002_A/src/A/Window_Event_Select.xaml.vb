@@ -453,6 +453,8 @@ Namespace A
 
             Catch ex As Exception
                 Log_Exception(ex)
+                dtgEdit_Events.H()
+                Exit Sub
             End Try
             dtgEdit_Events.H()
 
