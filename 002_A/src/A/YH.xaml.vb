@@ -19,7 +19,7 @@ Public Class wdItem_Edit
         InitializeComponent()
         ' Show_All controls two things: GetAll versus GetAll_Aktiv in the load handler, and
         ' whether the grid is left read-only after loading.
-        Show_All = False
+        Show_All = OptionParam
         If (DStore.Config.Is_Remote_Slave_Tool = True) Then
             Show_All = False
             dtgItem.IsReadOnly = True
@@ -38,15 +38,14 @@ Public Class wdItem_Edit
         Item_DA = New Item_DataAccess
 
         dtgEdit = New WK(Me, Item_DA, S, dtgItem, txtOverlay)
-        ' If CheckLock returns False, Show_All stays False, so the grid ends up read-only below.
+        ' If CheckLock returns False, Show_All becomes False, so the grid ends up read-only below.
         Dim lo As Boolean = dtgEdit.CheckLock()
 
         If lo = False Then
             Show_All = False
         End If
 
-        dtgEdit.C = Not Show_All 'Sperre, wenn schreibgeschützt
-        dtgEdit.C = False
+        dtgEdit.C = Show_All 'Sperre, wenn schreibgeschützt
         Dim lf = dtgEdit.H
 
 
@@ -81,6 +80,7 @@ Public Class wdItem_Edit
 
         End Try
 
+        dtgEdit.N()
         dtgEdit.Unlock_just_TableLock()
 
         DStore.ReloadItems()
