@@ -130,14 +130,15 @@ Public Class wdItem_Edit
         Try
             If Not dtgItem.SelectedItems Is Nothing Then
                 If MsgBox(GB.I(42839), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                    For i As Integer = 0 To dtgItem.SelectedItems.Count - 1
-                        ' The For bound is evaluated once, but removing rows can shrink
-                        ' SelectedItems, so this guard stops the index running past its end.
-                        If i >= dtgItem.SelectedItems.Count Then
+                    ' The rows are read from a copy, because removing rows can shrink
+                    ' SelectedItems.
+                    Dim Selected = dtgItem.SelectedItems.Cast(Of Object).ToList()
+                    For i As Integer = 0 To Selected.Count - 1
+                        If i >= Selected.Count Then
                             Exit For
                         End If
-                        Dim ob As Boolean = Item_DA.Remove(DirectCast(dtgItem.SelectedItems(i), clsItem).ID)
-                        dtgEdit.P.Remove(dtgItem.SelectedItems(i))
+                        Dim ob As Boolean = Item_DA.Remove(DirectCast(Selected(i), clsItem).ID)
+                        dtgEdit.P.Remove(Selected(i))
                     Next
                     ' Changes are saved once after all removals, then the grid is rebound to show
                     ' the shortened list.
@@ -147,7 +148,7 @@ Public Class wdItem_Edit
                 End If
             End If
         Catch ex As Exception
-
+            Log.Log_Exception(ex, NameOf(mnuDelete_Click))
         End Try
     End Sub
 
