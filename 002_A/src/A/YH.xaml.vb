@@ -217,8 +217,9 @@ Public Class wdItem_Edit
 
             End If
 
-            If IsNumeric(Text) Then
-                If Item.ID = Long.Parse(Text) Then
+            Dim Number As Long
+            If Long.TryParse(Text, Number) Then
+                If Item.ID = Number Then
                     def = True
 
                 End If
