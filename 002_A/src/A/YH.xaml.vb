@@ -113,6 +113,7 @@ Public Class wdItem_Edit
 
                 Dim wd As New wdTextEingabe
                 Dim erg = wd.ShowDialog
+                If erg <> True Then Exit Sub
                 Search_Text = wd.Text_Feld
                 wd = Nothing
 
