@@ -165,15 +165,15 @@ Public Class wdItem_Edit
             Try
                 If dtgItem.SelectedIndex >= 0 Then
                     ' The search starts after the selected row and wraps around. With 10 rows and
-                    ' index 3 selected, it scans 4..9 and then 0..4.
+                    ' index 3 selected, it scans 4..9 and then 0..3.
                     i0 = dtgItem.SelectedIndex + 1
                 End If
                 For i_Max = i0 To dtgItem.Items.Count - 1
                     ' The first row that IsRealItem rejects ends the scan.
-                    If (IsRealItem(CType(dtgItem.ItemsSource(i_Max), Object))) = False Then
+                    If (IsRealItem(CType(dtgItem.Items(i_Max), Object))) = False Then
                         Exit For
                     End If
-                    Found = Der_I_ist((dtgItem.ItemsSource(i_Max)), Search_Text)
+                    Found = Der_I_ist((dtgItem.Items(i_Max)), Search_Text)
                     If Found = True Then
                         dtgItem.SelectedIndex = i_Max
                         dtgItem.ScrollIntoView(dtgItem.SelectedItem)
@@ -182,11 +182,11 @@ Public Class wdItem_Edit
                     End If
                 Next
                 If i0 > 0 Then
-                    For i_Max = 0 To i0
-                        If (IsRealItem(CType(dtgItem.ItemsSource(i_Max), Object))) = False Then
+                    For i_Max = 0 To i0 - 1
+                        If (IsRealItem(CType(dtgItem.Items(i_Max), Object))) = False Then
                             Exit For
                         End If
-                        Found = Der_I_ist((dtgItem.ItemsSource(i_Max)), Search_Text)
+                        Found = Der_I_ist((dtgItem.Items(i_Max)), Search_Text)
                         If Found = True Then
                             dtgItem.SelectedIndex = i_Max
                             dtgItem.ScrollIntoView(dtgItem.SelectedItem)
