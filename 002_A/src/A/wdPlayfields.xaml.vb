@@ -375,23 +375,25 @@ Namespace A
         End Sub
 
         ''' <summary>
-        ''' The For upper bound is evaluated once. Raus can shrink SelectedItems as rows leave the
-        ''' list, so the guard below stops an index past the end.
+        ''' Raus can shrink SelectedItems as rows leave the list, so the names are read from a copy
+        ''' of the selection. Nothing happens without the lock, because C is False then.
         ''' </summary>
         Private Sub mnuRemoveFromlist_Click(sender As Object, e As RoutedEventArgs)
 
             Try
 
                 If dtgDaten.SelectedItems Is Nothing Then Exit Sub
+                If dtgEdit.C = False Then Exit Sub
 
                 If MsgBox(GB.I(36593), vbYesNo) = MsgBoxResult.Yes Then
 
-                    For D = 0 To dtgDaten.SelectedItems.Count - 1
+                    Dim Selected = dtgDaten.SelectedItems.Cast(Of Object).ToList()
+                    For D = 0 To Selected.Count - 1
 
-                        If D >= dtgDaten.SelectedItems.Count Then Exit For
+                        If D >= Selected.Count Then Exit For
 
                         ' Name is late-bound on the selected item.
-                        PlayfieldDataAccess.Raus(dtgDaten.SelectedItems(D).Name, False)
+                        PlayfieldDataAccess.Raus(Selected(D).Name, False)
 
                     Next
 
