@@ -460,19 +460,20 @@ Namespace A
         End Sub
 
         ''' <summary>
-        ''' Unlike the copy menus, there is no C check, and the loop walks ItemsSource rather than
-        ''' dtgEdit.P.
+        ''' Like the copy menus, nothing happens while C is False; the loop walks ItemsSource rather
+        ''' than dtgEdit.P.
         ''' </summary>
         Private Sub btnSetAllMaxStructures_Click(sender As Object, e As RoutedEventArgs)
 
+            If dtgEdit.C = False Then Exit Sub
             Dim Fnstr As New wdTextEingabe With {
                 .Title = GB.I(36945),
                 .Owner = Me
             }
-            Fnstr.ShowDialog()
+            If Fnstr.ShowDialog() <> True OrElse Fnstr.Text_Feld = "" Then Exit Sub
 
-            ' Val reads leading digits and gives 0 for empty or non-numeric text. So a cancelled
-            ' or empty dialog sets every playfield to 0, and "12abc" gives 12. The Double result
+            ' Val reads leading digits and gives 0 for non-numeric text. So "abc" sets every
+            ' playfield to 0, and "12abc" gives 12. The Double result
             ' is rounded to even: 12.5 gives 12, 13.5 gives 14.
             Dim MaxStructures As Integer = Val(Fnstr.Text_Feld)
 
