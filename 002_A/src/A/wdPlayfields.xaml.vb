@@ -160,7 +160,7 @@ Namespace A
                 End If
 
             Catch ex As Exception
-
+                Log.Log_Exception(ex, NameOf(MnuBackup_OnClick))
             End Try
 
 
