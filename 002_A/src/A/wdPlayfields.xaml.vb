@@ -116,7 +116,7 @@ Namespace A
 
         ''' <summary>
         ''' A remote slave tool is refused before the selection is even checked. Exceptions are
-        ''' swallowed, so the confirmation box appears only if Playfield_Wipe returns normally.
+        ''' logged, so the confirmation box appears only if Playfield_Wipe returns normally.
         ''' </summary>
         Private Sub MnuWipe_OnClick(sender As Object, e As RoutedEventArgs)
 
@@ -138,7 +138,7 @@ Namespace A
                 End If
 
             Catch ex As Exception
-
+                Log.Log_Exception(ex, NameOf(MnuWipe_OnClick))
             End Try
 
 
@@ -185,7 +185,7 @@ Namespace A
                 End If
 
             Catch ex As Exception
-
+                Log.Log_Exception(ex, NameOf(mnuWipeDeposits_Click))
             End Try
 
         End Sub
@@ -210,7 +210,7 @@ Namespace A
                 End If
 
             Catch ex As Exception
-
+                Log.Log_Exception(ex, NameOf(mnuWipeGround_Click))
             End Try
 
         End Sub
@@ -234,7 +234,7 @@ Namespace A
                 End If
 
             Catch ex As Exception
-
+                Log.Log_Exception(ex, NameOf(mnuWipePOIs_Click))
             End Try
 
         End Sub
@@ -259,7 +259,7 @@ Namespace A
                 End If
 
             Catch ex As Exception
-
+                Log.Log_Exception(ex, NameOf(mnuWipePlayer_Click))
             End Try
         End Sub
         ''' <summary>
