@@ -245,7 +245,7 @@ Namespace A
 
         Private Sub mnuAddEvent_Click(sender As Object, e As RoutedEventArgs)
             Dim fnc As New VD With {.P = New clsEvent}
-            fnc.ShowDialog()
+            If fnc.ShowDialog() <> True Then Exit Sub
 
             Event_DA.Write(fnc.P, True)
 
@@ -294,7 +294,8 @@ Namespace A
                 If dtgEvents.SelectedItems IsNot Nothing Then
                     If MsgBox(GetL(LangKey.Do_U_really_want_delete_the_data), MsgBoxStyle.YesNo, Title) = MsgBoxResult.No Then Exit Sub
 
-                    For Each row In dtgEvents.SelectedItems
+                    ' The loop walks a copy, because the reload below can change the selection.
+                    For Each row In dtgEvents.SelectedItems.Cast(Of Object).ToList()
                         Dim obj As clsEvent = CType(row, clsEvent)
                         Event_DA.Remove(obj.Key, True)
                         Event_Hist_DA.Remove_Event(obj.Key)
@@ -304,7 +305,7 @@ Namespace A
 
                 End If
             Catch ex As Exception
-
+                Log_Exception(ex, NameOf(mnuDeleteEvents_Click))
             End Try
         End Sub
 
@@ -318,12 +319,15 @@ Namespace A
                     ' access first; either way the application row is removed.
                     Dim bmkl_Leave As Boolean = MsgBox(GetL(LangKey.Do_u_want_leave_the_current_team), MsgBoxStyle.YesNo, Title) = MsgBoxResult.Yes
                     Using et As New Event_Historie_DataAccess
-                        For Each row In dtgEdit_Applications.MyDataGrid.SelectedItems
+                        For Each row In dtgEdit_Applications.MyDataGrid.SelectedItems.Cast(Of Object).ToList()
                             Dim obj As clsEvent_ApplicationData = CType(row, clsEvent_ApplicationData)
                             Dim player = Sys.DStore.Player_Col.Find_SteamID(obj.Player_ID)
                             If bmkl_Leave Then
 
                                 Events_EAH.Player_ExitRequest(et, player, True, False)
+                                ' That request removed the player's applications through its own data access; they
+                                ' leave this window's list too, else other events still show him.
+                                Event_PlayerData_List.Where(Function(x) x.Player_ID = player.Id).ToList().ForEach(Sub(x) Event_PlayerData.Remove(x, False))
 
                             End If
                             ' The row leaves the store and the grid's rows, else the next save (N) adds it again.
@@ -341,7 +345,7 @@ Namespace A
 
                 End If
             Catch ex As Exception
-
+                Log_Exception(ex, NameOf(mnuRemoveFromEvent_Click))
             End Try
         End Sub
 
@@ -449,6 +453,8 @@ Namespace A
 
             Catch ex As Exception
                 Log_Exception(ex)
+                dtgEdit_Events.H()
+                Exit Sub
             End Try
             dtgEdit_Events.H()
 

@@ -19,7 +19,7 @@ Public Class wdItem_Edit
         InitializeComponent()
         ' Show_All controls two things: GetAll versus GetAll_Aktiv in the load handler, and
         ' whether the grid is left read-only after loading.
-        Show_All = False
+        Show_All = OptionParam
         If (DStore.Config.Is_Remote_Slave_Tool = True) Then
             Show_All = False
             dtgItem.IsReadOnly = True
@@ -38,15 +38,14 @@ Public Class wdItem_Edit
         Item_DA = New Item_DataAccess
 
         dtgEdit = New WK(Me, Item_DA, S, dtgItem, txtOverlay)
-        ' If CheckLock returns False, Show_All stays False, so the grid ends up read-only below.
+        ' If CheckLock returns False, Show_All becomes False, so the grid ends up read-only below.
         Dim lo As Boolean = dtgEdit.CheckLock()
 
         If lo = False Then
             Show_All = False
         End If
 
-        dtgEdit.C = Not Show_All 'Sperre, wenn schreibgeschützt
-        dtgEdit.C = False
+        dtgEdit.C = Show_All 'Sperre, wenn schreibgeschützt
         Dim lf = dtgEdit.H
 
 
@@ -81,6 +80,7 @@ Public Class wdItem_Edit
 
         End Try
 
+        dtgEdit.N()
         dtgEdit.Unlock_just_TableLock()
 
         DStore.ReloadItems()
@@ -113,6 +113,7 @@ Public Class wdItem_Edit
 
                 Dim wd As New wdTextEingabe
                 Dim erg = wd.ShowDialog
+                If erg <> True Then Exit Sub
                 Search_Text = wd.Text_Feld
                 wd = Nothing
 
@@ -130,14 +131,15 @@ Public Class wdItem_Edit
         Try
             If Not dtgItem.SelectedItems Is Nothing Then
                 If MsgBox(GB.I(42839), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                    For i As Integer = 0 To dtgItem.SelectedItems.Count - 1
-                        ' The For bound is evaluated once, but removing rows can shrink
-                        ' SelectedItems, so this guard stops the index running past its end.
-                        If i >= dtgItem.SelectedItems.Count Then
+                    ' The rows are read from a copy, because removing rows can shrink
+                    ' SelectedItems.
+                    Dim Selected = dtgItem.SelectedItems.Cast(Of Object).ToList()
+                    For i As Integer = 0 To Selected.Count - 1
+                        If i >= Selected.Count Then
                             Exit For
                         End If
-                        Dim ob As Boolean = Item_DA.Remove(DirectCast(dtgItem.SelectedItems(i), clsItem).ID)
-                        dtgEdit.P.Remove(dtgItem.SelectedItems(i))
+                        Dim ob As Boolean = Item_DA.Remove(DirectCast(Selected(i), clsItem).ID)
+                        dtgEdit.P.Remove(Selected(i))
                     Next
                     ' Changes are saved once after all removals, then the grid is rebound to show
                     ' the shortened list.
@@ -147,7 +149,7 @@ Public Class wdItem_Edit
                 End If
             End If
         Catch ex As Exception
-
+            Log.Log_Exception(ex, NameOf(mnuDelete_Click))
         End Try
     End Sub
 
@@ -163,15 +165,15 @@ Public Class wdItem_Edit
             Try
                 If dtgItem.SelectedIndex >= 0 Then
                     ' The search starts after the selected row and wraps around. With 10 rows and
-                    ' index 3 selected, it scans 4..9 and then 0..4.
+                    ' index 3 selected, it scans 4..9 and then 0..3.
                     i0 = dtgItem.SelectedIndex + 1
                 End If
                 For i_Max = i0 To dtgItem.Items.Count - 1
                     ' The first row that IsRealItem rejects ends the scan.
-                    If (IsRealItem(CType(dtgItem.ItemsSource(i_Max), Object))) = False Then
+                    If (IsRealItem(CType(dtgItem.Items(i_Max), Object))) = False Then
                         Exit For
                     End If
-                    Found = Der_I_ist((dtgItem.ItemsSource(i_Max)), Search_Text)
+                    Found = Der_I_ist((dtgItem.Items(i_Max)), Search_Text)
                     If Found = True Then
                         dtgItem.SelectedIndex = i_Max
                         dtgItem.ScrollIntoView(dtgItem.SelectedItem)
@@ -180,11 +182,11 @@ Public Class wdItem_Edit
                     End If
                 Next
                 If i0 > 0 Then
-                    For i_Max = 0 To i0
-                        If (IsRealItem(CType(dtgItem.ItemsSource(i_Max), Object))) = False Then
+                    For i_Max = 0 To i0 - 1
+                        If (IsRealItem(CType(dtgItem.Items(i_Max), Object))) = False Then
                             Exit For
                         End If
-                        Found = Der_I_ist((dtgItem.ItemsSource(i_Max)), Search_Text)
+                        Found = Der_I_ist((dtgItem.Items(i_Max)), Search_Text)
                         If Found = True Then
                             dtgItem.SelectedIndex = i_Max
                             dtgItem.ScrollIntoView(dtgItem.SelectedItem)
@@ -216,8 +218,9 @@ Public Class wdItem_Edit
 
             End If
 
-            If IsNumeric(Text) Then
-                If Item.ID = Long.Parse(Text) Then
+            Dim Number As Long
+            If Long.TryParse(Text, Number) Then
+                If Item.ID = Number Then
                     def = True
 
                 End If

@@ -116,7 +116,7 @@ Namespace A
 
         ''' <summary>
         ''' A remote slave tool is refused before the selection is even checked. Exceptions are
-        ''' swallowed, so the confirmation box appears only if Playfield_Wipe returns normally.
+        ''' logged, so the confirmation box appears only if Playfield_Wipe returns normally.
         ''' </summary>
         Private Sub MnuWipe_OnClick(sender As Object, e As RoutedEventArgs)
 
@@ -138,7 +138,7 @@ Namespace A
                 End If
 
             Catch ex As Exception
-
+                Log.Log_Exception(ex, NameOf(MnuWipe_OnClick))
             End Try
 
 
@@ -160,7 +160,7 @@ Namespace A
                 End If
 
             Catch ex As Exception
-
+                Log.Log_Exception(ex, NameOf(MnuBackup_OnClick))
             End Try
 
 
@@ -185,7 +185,7 @@ Namespace A
                 End If
 
             Catch ex As Exception
-
+                Log.Log_Exception(ex, NameOf(mnuWipeDeposits_Click))
             End Try
 
         End Sub
@@ -210,7 +210,7 @@ Namespace A
                 End If
 
             Catch ex As Exception
-
+                Log.Log_Exception(ex, NameOf(mnuWipeGround_Click))
             End Try
 
         End Sub
@@ -234,7 +234,7 @@ Namespace A
                 End If
 
             Catch ex As Exception
-
+                Log.Log_Exception(ex, NameOf(mnuWipePOIs_Click))
             End Try
 
         End Sub
@@ -259,7 +259,7 @@ Namespace A
                 End If
 
             Catch ex As Exception
-
+                Log.Log_Exception(ex, NameOf(mnuWipePlayer_Click))
             End Try
         End Sub
         ''' <summary>
@@ -375,23 +375,25 @@ Namespace A
         End Sub
 
         ''' <summary>
-        ''' The For upper bound is evaluated once. Raus can shrink SelectedItems as rows leave the
-        ''' list, so the guard below stops an index past the end.
+        ''' Raus can shrink SelectedItems as rows leave the list, so the names are read from a copy
+        ''' of the selection. Nothing happens without the lock, because C is False then.
         ''' </summary>
         Private Sub mnuRemoveFromlist_Click(sender As Object, e As RoutedEventArgs)
 
             Try
 
                 If dtgDaten.SelectedItems Is Nothing Then Exit Sub
+                If dtgEdit.C = False Then Exit Sub
 
                 If MsgBox(GB.I(36593), vbYesNo) = MsgBoxResult.Yes Then
 
-                    For D = 0 To dtgDaten.SelectedItems.Count - 1
+                    Dim Selected = dtgDaten.SelectedItems.Cast(Of Object).ToList()
+                    For D = 0 To Selected.Count - 1
 
-                        If D >= dtgDaten.SelectedItems.Count Then Exit For
+                        If D >= Selected.Count Then Exit For
 
                         ' Name is late-bound on the selected item.
-                        PlayfieldDataAccess.Raus(dtgDaten.SelectedItems(D).Name, False)
+                        PlayfieldDataAccess.Raus(Selected(D).Name, False)
 
                     Next
 
@@ -458,19 +460,20 @@ Namespace A
         End Sub
 
         ''' <summary>
-        ''' Unlike the copy menus, there is no C check, and the loop walks ItemsSource rather than
-        ''' dtgEdit.P.
+        ''' Like the copy menus, nothing happens while C is False; the loop walks ItemsSource rather
+        ''' than dtgEdit.P.
         ''' </summary>
         Private Sub btnSetAllMaxStructures_Click(sender As Object, e As RoutedEventArgs)
 
+            If dtgEdit.C = False Then Exit Sub
             Dim Fnstr As New wdTextEingabe With {
                 .Title = GB.I(36945),
                 .Owner = Me
             }
-            Fnstr.ShowDialog()
+            If Fnstr.ShowDialog() <> True OrElse Fnstr.Text_Feld = "" Then Exit Sub
 
-            ' Val reads leading digits and gives 0 for empty or non-numeric text. So a cancelled
-            ' or empty dialog sets every playfield to 0, and "12abc" gives 12. The Double result
+            ' Val reads leading digits and gives 0 for non-numeric text. So "abc" sets every
+            ' playfield to 0, and "12abc" gives 12. The Double result
             ' is rounded to even: 12.5 gives 12, 13.5 gives 14.
             Dim MaxStructures As Integer = Val(Fnstr.Text_Feld)
 
