@@ -311,7 +311,8 @@ Namespace A
 
         Private Sub mnuRemoveFromEvent_Click(sender As Object, e As RoutedEventArgs)
             Try
-
+                ' Read-only (no lock, remote slave) or no event selected: nothing is removed.
+                If dtgEdit_Applications.C = False Then Exit Sub
 
                 If dtgEdit_Applications.MyDataGrid.SelectedItems IsNot Nothing Then
                     If MsgBox(GetL(LangKey.Players_removed_from_team_event), MsgBoxStyle.YesNo, Title) = MsgBoxResult.No Then Exit Sub

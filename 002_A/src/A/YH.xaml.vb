@@ -129,6 +129,8 @@ Public Class wdItem_Edit
 
     Private Sub mnuDelete_Click(sender As Object, e As RoutedEventArgs)
         Try
+            ' A read-only window (no lock, remote slave) deletes nothing.
+            If dtgEdit.C = False Then Exit Sub
             If Not dtgItem.SelectedItems Is Nothing Then
                 If MsgBox(GB.I(42839), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     ' The rows are read from a copy, because removing rows can shrink
