@@ -31,6 +31,7 @@ Public Class wdPlayer_List
                 Dim wd As New Window_Ban_Duration_Select
                 wd.Owner = Me
                 Dim erg = wd.ShowDialog
+                If erg <> True Then Exit Sub
 
                 BanPlayer(CType(dtgPlayer.SelectedItem, clsPlayer).ID, wd.cmbBanDuration.Text)
 
