@@ -256,8 +256,8 @@ Partial Public Class CB
                         End If
 
                         If NewFrom.chbSetStartPlanet.IsChecked Then
-                            P.Playfield_Start = P.Playfield
-                            Dim r = Sys.TMD_Server.Set_PlayerInfos_Playfield_Start(P.Private_ID, P.Playfield)
+                            P.Playfield_Start = Center.Playfield
+                            Dim r = Sys.TMD_Server.Set_PlayerInfos_Playfield_Start(P.Private_ID, Center.Playfield)
                         End If
 
                         ' Staying on the same playfield only needs a position change. Any other
