@@ -213,6 +213,7 @@ Partial Public Class CB
         If dtgPlayer.SelectedItem IsNot Nothing Then
             Dim mom = DirectCast(dtgPlayer.SelectedItem, clsPlayer)
             Dim mepl As clsPlayer = Sys.DStore.Player_Col.Find_SteamID(Sys.DStore.Config.Own_Player_ID)
+            If mepl.IsEmpty Then Exit Sub
             ' The selected player is sent to the own player's current playfield and position.
             Player_Edit.WarpTo(mom.ID, mepl.Playfield, mepl.Coordinates.NS, mepl.Coordinates.Height, mepl.Coordinates.EW, True, GB.I(1165))
         End If
