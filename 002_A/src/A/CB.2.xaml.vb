@@ -401,6 +401,7 @@ Partial Public Class CB
                         wd.Text_Feld = LogNum
                         wd.Title = GB.I(50890)
                         Dim r = wd.ShowDialog()
+                        If r <> True Then Exit Sub
                         ' The text is converted back to Integer. Text that is not a number throws
                         ' here, and then no request is sent.
                         LogNum = wd.Text_Feld
