@@ -40,7 +40,7 @@ Partial Public Class CB
                     End If
                 End If
             Catch ex As Exception
-
+                Log.Log_Exception(ex, NameOf(mnuUsePlayerInCreative_Click))
             End Try
         End If
     End Sub
