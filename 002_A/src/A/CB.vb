@@ -129,10 +129,9 @@ Partial Public Class CB
                         With wd
                             .Title = "Enter your Chapter Nr"
                             .Owner = Me
-                            ' The dialog result is not checked, so whatever Text_Feld holds is
-                            ' used. If it cannot convert to Integer, the exception is caught below
-                            ' and no reset is sent.
-                            .ShowDialog()
+                            ' A cancelled dialog sends no reset. If Text_Feld cannot convert to
+                            ' Integer, the exception is caught below and no reset is sent.
+                            If .ShowDialog() <> True Then Exit Sub
                             chapter = .Text_Feld
                         End With
 
