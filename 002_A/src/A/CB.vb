@@ -102,13 +102,13 @@ Partial Public Class CB
                 Dim role As ePlayerRole = GUI_EditValue(Me, eEditValue.PlayerRole, "desired_Role", "Pleasechooserole", Nr_out)
                 If Nr_out = True Then Exit Sub
 
-                Sys.Telnet_Con.Change_Player_Role(thisplayer.ID, role)
-                ' The local Role is updated only after the telnet call returns without throwing.
-                ' Exceptions are swallowed with no message.
+                If Not Sys.Telnet_Con.Change_Player_Role(thisplayer.ID, role) Then Exit Sub
+                ' The local Role is updated only after the telnet command was sent.
                 thisplayer.Role = role
             End If
 
         Catch ex As Exception
+            Log.Log_Exception(ex, NameOf(MnuSetRole_OnClick))
 
         End Try
     End Sub
