@@ -423,7 +423,8 @@ Partial Public Class CB
         Try
             If dtgPlayer.SelectedItem IsNot Nothing Then
                 If MsgBox(GB.I(51018), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                    Sys.Telnet_Con.Kick_Player(DirectCast(dtgPlayer.SelectedItem, clsPlayer).ID, Get_KickReason())
+                    Dim Reason As String = Get_KickReason()
+                    If Reason IsNot Nothing Then Sys.Telnet_Con.Kick_Player(DirectCast(dtgPlayer.SelectedItem, clsPlayer).ID, Reason)
                 End If
             End If
         Catch ex As Exception
@@ -434,7 +435,8 @@ Partial Public Class CB
     Private Sub MnuKickAll_OnClick(sender As Object, e As RoutedEventArgs)
         Try
             If MsgBox(GB.I(51097), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                Sys.Telnet_Con.Kick_All(Get_KickReason())
+                Dim Reason As String = Get_KickReason()
+                If Reason IsNot Nothing Then Sys.Telnet_Con.Kick_All(Reason)
             End If
         Catch ex As Exception
 

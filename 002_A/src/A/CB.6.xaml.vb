@@ -197,10 +197,10 @@ Partial Public Class CB
         Return Values.GetValue(Index)
     End Function
 
-    ''' <summary>Asks for the reason the kicked players are shown.</summary>
+    ''' <summary>Asks for the reason the kicked players are shown; Nothing when the dialog was cancelled.</summary>
     Private Function Get_KickReason() As String
         Dim Eingabe As New wdTextEingabe With {.Owner = Me, .Title = "Kick reason"}
-        Eingabe.ShowDialog()
+        If Eingabe.ShowDialog() <> True Then Return Nothing
         Return Eingabe.Text_Feld
     End Function
 
