@@ -578,10 +578,9 @@ Partial Public Class CB
             If If(P.Name, "").ToUpper().Contains(Pattern) Then
                 _erg = True
             End If
-            ' A numeric pattern also matches the exact ID; for example "42" matches ID 42 and any
-            ' name containing "42". Text that IsNumeric accepts but Long.Parse rejects throws, and
-            ' PlayerSearch shows the exception message.
-            If IsNumeric(Pattern) AndAlso P.ID = Long.Parse(Pattern) Then
+            ' A whole-number pattern also matches the exact ID; for example "42" matches ID 42 and
+            ' any name containing "42". Other text, such as "1.5", matches no ID.
+            If Long.TryParse(Pattern, Nothing) AndAlso P.ID = Long.Parse(Pattern) Then
                 _erg = True
             End If
             If If(P.Faction_Abrev, "").ToUpper().Contains(Pattern) Then
