@@ -529,8 +529,8 @@ Partial Public Class CB
                 For _i As Integer = If_From To dtgPlayer.Items.Count - 1
                     ' The first item for which IsRealItem is False ends the scan, so nothing after
                     ' it is searched.
-                    If Sys.IsRealItem(dtgPlayer.ItemsSource(_i)) Then
-                        If ContainsPlayerProp(dtgPlayer.ItemsSource(_i), _SearchPlayer) Then
+                    If Sys.IsRealItem(dtgPlayer.Items(_i)) Then
+                        If ContainsPlayerProp(dtgPlayer.Items(_i), _SearchPlayer) Then
                             dtgPlayer.SelectedIndex = _i
                             dtgPlayer.ScrollIntoView(dtgPlayer.SelectedItem)
                             Exit Sub
@@ -541,11 +541,11 @@ Partial Public Class CB
                 Next
 
                 If If_From > 0 Then
-                    ' The wrap pass runs to If_From inclusive, so it also covers the selected row
-                    ' and the one after it; with one match, the same row is found again.
-                    For _i As Integer = 0 To If_From
-                        If Sys.IsRealItem(dtgPlayer.ItemsSource(_i)) Then
-                            If ContainsPlayerProp(dtgPlayer.ItemsSource(_i), _SearchPlayer) Then
+                    ' The wrap pass runs to the selected row inclusive; with one match, the same
+                    ' row is found again.
+                    For _i As Integer = 0 To If_From - 1
+                        If Sys.IsRealItem(dtgPlayer.Items(_i)) Then
+                            If ContainsPlayerProp(dtgPlayer.Items(_i), _SearchPlayer) Then
                                 dtgPlayer.SelectedIndex = _i
                                 dtgPlayer.ScrollIntoView(dtgPlayer.SelectedItem)
                                 Exit Sub
