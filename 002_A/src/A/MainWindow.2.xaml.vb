@@ -441,6 +441,7 @@ Partial Public Class CB
                     MsgBox("File updated successfully!", vbInformation, Me.Title)
                     _erg = True
                 Catch ex As Exception
+                    Log.Log_Exception(ex, NameOf(ReloadSetDedicated))
                 End Try
             End If
             ' Init runs whether the dialog was confirmed or cancelled.
@@ -487,7 +488,8 @@ Partial Public Class CB
                     End If
                     MsgBox("File updated successfully!", vbInformation, Me.Title)
                     _erg = True
-                Catch
+                Catch ex As Exception
+                    Log.Log_Exception(ex, NameOf(ReloadGameOptions))
                 End Try
 
             End If
