@@ -286,13 +286,14 @@ Partial Public Class CB
                 dtgPlayer.ItemsSource = Sys.DStore.Player_Col
             End If
 
-            ' Zero means no player was requested. The ID is never cleared, so every later reload
-            ' selects and scrolls to that player again.
+            ' Zero means no player was requested. The ID is cleared once that player is selected,
+            ' so later reloads keep the user's own selection.
             If _gameSelectedIDAfterCompileFinished <> 0 Then
                 For Each _playerEntry As clsPlayer In dtgPlayer.Items
                     If _playerEntry.ID = _gameSelectedIDAfterCompileFinished Then
                         dtgPlayer.SelectedItem = _playerEntry
                         dtgPlayer.ScrollIntoView(_playerEntry)
+                        _gameSelectedIDAfterCompileFinished = 0
                     End If
                 Next
             End If
