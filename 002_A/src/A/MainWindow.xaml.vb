@@ -629,7 +629,7 @@ Partial Public Class CB
         If MsgBox(GB.I(45296), MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.Yes Then
             Dim DurationDlg As New Window_Ban_Duration_Select
             DurationDlg.Owner = Me
-            DurationDlg.ShowDialog()
+            If DurationDlg.ShowDialog() <> True Then Exit Sub
 
             Dim Spieler As clsPlayer = CType(dtgPlayer.SelectedItem, clsPlayer)
 
