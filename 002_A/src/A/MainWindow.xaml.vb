@@ -537,6 +537,7 @@ Partial Public Class CB
             TextEingabe.Owner = Me
             TextEingabe.Title = GB.I(44778)
             Dim xx As Nullable(Of Boolean) = TextEingabe.ShowDialog()
+            If xx <> True Then Exit Sub
 
             ' Non-numeric input or a number outside the Long range fails, e.g. "1234" gives 1234,
             ' "12a" is refused.
@@ -550,6 +551,7 @@ Partial Public Class CB
                 Dim DurationDlg As New Window_Ban_Duration_Select
                 DurationDlg.Owner = Me
                 Dim x = DurationDlg.ShowDialog
+                If x <> True Then Exit Sub
 
                 Player_Edit.BanPlayer(Angabe, DurationDlg.cmbBanDuration.Text)
 
