@@ -509,6 +509,7 @@ Partial Public Class CB
             Dim DurationDlg As New Window_Ban_Duration_Select
             DurationDlg.Owner = Me
             Dim x = DurationDlg.ShowDialog
+            If x <> True Then Exit Sub
             Dim Erfolg As Boolean
 
             ' Only the first selected player is banned, while unban and unmute go through all
