@@ -118,7 +118,7 @@ Partial Public Class WinPlaytimePlayerOnline
             Dim Win As New Window_Ban_Duration_Select With {.Owner = Me.Fenster}
             ' Modal: the ban duration is read from the dialog's combo box after it closes, and
             ' only the first selected player is banned.
-            Win.ShowDialog()
+            If Win.ShowDialog() <> True Then Exit Sub
             Player_Edit.Player_Edit.BanPlayer(DirectCast(dtgStatistic.SelectedItem, clsStatistic_Player).Player.ID, Win.cmbBanDuration.Text)
             Win = Nothing
         End If
