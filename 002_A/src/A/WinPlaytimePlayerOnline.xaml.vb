@@ -107,6 +107,8 @@ Partial Public Class WinPlaytimePlayerOnline
                 ' Only the first selected player is deleted, even when several are selected.
                 Sys.Sys.DStore.Player_Col.RemoveCompletely(DirectCast(dtgStatistic.SelectedItem, clsStatistic_Player).Player.ID)
             Catch ex As Exception
+                Log.Log_Exception(ex, NameOf(mnuDeleteCompletely_Click))
+                Exit Sub
             End Try
             MsgBox("Successfully deleted.", MsgBoxStyle.Information)
         End If
