@@ -137,9 +137,9 @@ Namespace A
                     End If
                     If NurDateiName = "" Then Exit Sub
 
-                    ' InPath is concatenated as-is and must end with the separator. File.Copy
-                    ' throws if the target already exists, and that is logged below.
-                    IO.File.Copy(DateiName, CSW.InPath & NurDateiName)
+                    ' InPath may end with the separator or not. File.Copy throws if the target
+                    ' already exists, and that is logged below.
+                    IO.File.Copy(DateiName, IO.Path.Combine(CSW.InPath, NurDateiName))
                 End If
 
 
