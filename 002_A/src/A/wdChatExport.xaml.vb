@@ -99,9 +99,8 @@ Namespace A
                 ''*** FTP-Passwort
                 Dim Pass As New wdPassword
                 Pass.Owner = Me
-                Pass.ShowDialog()
-                ' The dialog result is not checked, so whatever Password holds after closing, even
-                ' after a cancel, replaces FTP_PW.
+                ' Only a password confirmed with OK replaces FTP_PW; a cancel keeps it.
+                If Pass.ShowDialog() <> True Then Exit Sub
                 CSW.FTP_PW = Pass.Password
 
             Catch ex As Exception
