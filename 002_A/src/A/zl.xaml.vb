@@ -303,6 +303,7 @@ Partial Public Class ZL
             Dim PWD As New wdPassword
             PWD.Description = GB.I(27351)
             Dim b = PWD.ShowDialog()
+            If b <> True Then Exit Sub
             If Me.IsServerConfig Then
                 tempConfig.Discord_Token = PWD.Password
             Else
