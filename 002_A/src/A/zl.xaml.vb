@@ -272,6 +272,7 @@ Partial Public Class ZL
     Private Sub BtnPW_FTP_OnClick_Click(sender As Object, e As RoutedEventArgs)
         Dim PWD As New wdPassword
         Dim b = PWD.ShowDialog()
+        If b <> True Then Exit Sub
         If Me.IsServerConfig Then
             tempConfig.FTP_PW = PWD.Password
         Else
