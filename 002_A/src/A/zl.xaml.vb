@@ -195,6 +195,7 @@ Partial Public Class ZL
     Private Sub btnSyncPW_Click(sender As Object, e As RoutedEventArgs)
         Dim PWD As New wdPassword
         Dim b = PWD.ShowDialog()
+        If b <> True Then Exit Sub
         If Me.IsServerConfig Then
             tempConfig.Sync_PW = PWD.Password
         Else
