@@ -186,7 +186,7 @@ Partial Public Class ZL
     End Sub
 
     Private Sub TextBox_LostFocus(sender As Object, e As RoutedEventArgs)
-        If IsServerConfig Then
+        If Not IsServerConfig Then
             DStore.Config.RefreshPathCorrectColor()
         End If
 
