@@ -121,6 +121,7 @@ Partial Public Class ZL
     Private Sub btnPW_Telnet_Click(sender As Object, e As RoutedEventArgs)
         Dim PWD As New wdPassword
         Dim b = PWD.ShowDialog()
+        If b <> True Then Exit Sub
         If Me.IsServerConfig Then
             tempConfig.Telnet_PW = PWD.Password
         Else
