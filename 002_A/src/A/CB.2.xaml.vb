@@ -40,7 +40,7 @@ Partial Public Class CB
                     End If
                 End If
             Catch ex As Exception
-
+                Log.Log_Exception(ex, NameOf(mnuUsePlayerInCreative_Click))
             End Try
         End If
     End Sub
@@ -213,6 +213,7 @@ Partial Public Class CB
         If dtgPlayer.SelectedItem IsNot Nothing Then
             Dim mom = DirectCast(dtgPlayer.SelectedItem, clsPlayer)
             Dim mepl As clsPlayer = Sys.DStore.Player_Col.Find_SteamID(Sys.DStore.Config.Own_Player_ID)
+            If mepl.IsEmpty Then Exit Sub
             ' The selected player is sent to the own player's current playfield and position.
             Player_Edit.WarpTo(mom.ID, mepl.Playfield, mepl.Coordinates.NS, mepl.Coordinates.Height, mepl.Coordinates.EW, True, GB.I(1165))
         End If
@@ -256,8 +257,8 @@ Partial Public Class CB
                         End If
 
                         If NewFrom.chbSetStartPlanet.IsChecked Then
-                            P.Playfield_Start = P.Playfield
-                            Dim r = Sys.TMD_Server.Set_PlayerInfos_Playfield_Start(P.Private_ID, P.Playfield)
+                            P.Playfield_Start = Center.Playfield
+                            Dim r = Sys.TMD_Server.Set_PlayerInfos_Playfield_Start(P.Private_ID, Center.Playfield)
                         End If
 
                         ' Staying on the same playfield only needs a position change. Any other
@@ -400,6 +401,7 @@ Partial Public Class CB
                         wd.Text_Feld = LogNum
                         wd.Title = GB.I(50890)
                         Dim r = wd.ShowDialog()
+                        If r <> True Then Exit Sub
                         ' The text is converted back to Integer. Text that is not a number throws
                         ' here, and then no request is sent.
                         LogNum = wd.Text_Feld
@@ -421,7 +423,8 @@ Partial Public Class CB
         Try
             If dtgPlayer.SelectedItem IsNot Nothing Then
                 If MsgBox(GB.I(51018), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                    Sys.Telnet_Con.Kick_Player(DirectCast(dtgPlayer.SelectedItem, clsPlayer).ID, Get_KickReason())
+                    Dim Reason As String = Get_KickReason()
+                    If Reason IsNot Nothing Then Sys.Telnet_Con.Kick_Player(DirectCast(dtgPlayer.SelectedItem, clsPlayer).ID, Reason)
                 End If
             End If
         Catch ex As Exception
@@ -432,7 +435,8 @@ Partial Public Class CB
     Private Sub MnuKickAll_OnClick(sender As Object, e As RoutedEventArgs)
         Try
             If MsgBox(GB.I(51097), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                Sys.Telnet_Con.Kick_All(Get_KickReason())
+                Dim Reason As String = Get_KickReason()
+                If Reason IsNot Nothing Then Sys.Telnet_Con.Kick_All(Reason)
             End If
         Catch ex As Exception
 

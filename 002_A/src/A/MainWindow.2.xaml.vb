@@ -286,13 +286,14 @@ Partial Public Class CB
                 dtgPlayer.ItemsSource = Sys.DStore.Player_Col
             End If
 
-            ' Zero means no player was requested. The ID is never cleared, so every later reload
-            ' selects and scrolls to that player again.
+            ' Zero means no player was requested. The ID is cleared once that player is selected,
+            ' so later reloads keep the user's own selection.
             If _gameSelectedIDAfterCompileFinished <> 0 Then
                 For Each _playerEntry As clsPlayer In dtgPlayer.Items
                     If _playerEntry.ID = _gameSelectedIDAfterCompileFinished Then
                         dtgPlayer.SelectedItem = _playerEntry
                         dtgPlayer.ScrollIntoView(_playerEntry)
+                        _gameSelectedIDAfterCompileFinished = 0
                     End If
                 Next
             End If
@@ -441,6 +442,7 @@ Partial Public Class CB
                     MsgBox("File updated successfully!", vbInformation, Me.Title)
                     _erg = True
                 Catch ex As Exception
+                    Log.Log_Exception(ex, NameOf(ReloadSetDedicated))
                 End Try
             End If
             ' Init runs whether the dialog was confirmed or cancelled.
@@ -487,7 +489,8 @@ Partial Public Class CB
                     End If
                     MsgBox("File updated successfully!", vbInformation, Me.Title)
                     _erg = True
-                Catch
+                Catch ex As Exception
+                    Log.Log_Exception(ex, NameOf(ReloadGameOptions))
                 End Try
 
             End If
@@ -529,8 +532,8 @@ Partial Public Class CB
                 For _i As Integer = If_From To dtgPlayer.Items.Count - 1
                     ' The first item for which IsRealItem is False ends the scan, so nothing after
                     ' it is searched.
-                    If Sys.IsRealItem(dtgPlayer.ItemsSource(_i)) Then
-                        If ContainsPlayerProp(dtgPlayer.ItemsSource(_i), _SearchPlayer) Then
+                    If Sys.IsRealItem(dtgPlayer.Items(_i)) Then
+                        If ContainsPlayerProp(dtgPlayer.Items(_i), _SearchPlayer) Then
                             dtgPlayer.SelectedIndex = _i
                             dtgPlayer.ScrollIntoView(dtgPlayer.SelectedItem)
                             Exit Sub
@@ -541,11 +544,11 @@ Partial Public Class CB
                 Next
 
                 If If_From > 0 Then
-                    ' The wrap pass runs to If_From inclusive, so it also covers the selected row
-                    ' and the one after it; with one match, the same row is found again.
-                    For _i As Integer = 0 To If_From
-                        If Sys.IsRealItem(dtgPlayer.ItemsSource(_i)) Then
-                            If ContainsPlayerProp(dtgPlayer.ItemsSource(_i), _SearchPlayer) Then
+                    ' The wrap pass runs to the selected row inclusive; with one match, the same
+                    ' row is found again.
+                    For _i As Integer = 0 To If_From - 1
+                        If Sys.IsRealItem(dtgPlayer.Items(_i)) Then
+                            If ContainsPlayerProp(dtgPlayer.Items(_i), _SearchPlayer) Then
                                 dtgPlayer.SelectedIndex = _i
                                 dtgPlayer.ScrollIntoView(dtgPlayer.SelectedItem)
                                 Exit Sub
@@ -578,10 +581,9 @@ Partial Public Class CB
             If If(P.Name, "").ToUpper().Contains(Pattern) Then
                 _erg = True
             End If
-            ' A numeric pattern also matches the exact ID; for example "42" matches ID 42 and any
-            ' name containing "42". Text that IsNumeric accepts but Long.Parse rejects throws, and
-            ' PlayerSearch shows the exception message.
-            If IsNumeric(Pattern) AndAlso P.ID = Long.Parse(Pattern) Then
+            ' A whole-number pattern also matches the exact ID; for example "42" matches ID 42 and
+            ' any name containing "42". Other text, such as "1.5", matches no ID.
+            If Long.TryParse(Pattern, Nothing) AndAlso P.ID = Long.Parse(Pattern) Then
                 _erg = True
             End If
             If If(P.Faction_Abrev, "").ToUpper().Contains(Pattern) Then

@@ -509,6 +509,7 @@ Partial Public Class CB
             Dim DurationDlg As New Window_Ban_Duration_Select
             DurationDlg.Owner = Me
             Dim x = DurationDlg.ShowDialog
+            If x <> True Then Exit Sub
             Dim Erfolg As Boolean
 
             ' Only the first selected player is banned, while unban and unmute go through all
@@ -537,6 +538,7 @@ Partial Public Class CB
             TextEingabe.Owner = Me
             TextEingabe.Title = GB.I(44778)
             Dim xx As Nullable(Of Boolean) = TextEingabe.ShowDialog()
+            If xx <> True Then Exit Sub
 
             ' Non-numeric input or a number outside the Long range fails, e.g. "1234" gives 1234,
             ' "12a" is refused.
@@ -550,6 +552,7 @@ Partial Public Class CB
                 Dim DurationDlg As New Window_Ban_Duration_Select
                 DurationDlg.Owner = Me
                 Dim x = DurationDlg.ShowDialog
+                If x <> True Then Exit Sub
 
                 Player_Edit.BanPlayer(Angabe, DurationDlg.cmbBanDuration.Text)
 
@@ -629,7 +632,7 @@ Partial Public Class CB
         If MsgBox(GB.I(45296), MsgBoxStyle.YesNo, Nothing) = MsgBoxResult.Yes Then
             Dim DurationDlg As New Window_Ban_Duration_Select
             DurationDlg.Owner = Me
-            DurationDlg.ShowDialog()
+            If DurationDlg.ShowDialog() <> True Then Exit Sub
 
             Dim Spieler As clsPlayer = CType(dtgPlayer.SelectedItem, clsPlayer)
 

@@ -107,6 +107,8 @@ Partial Public Class WinPlaytimePlayerOnline
                 ' Only the first selected player is deleted, even when several are selected.
                 Sys.Sys.DStore.Player_Col.RemoveCompletely(DirectCast(dtgStatistic.SelectedItem, clsStatistic_Player).Player.ID)
             Catch ex As Exception
+                Log.Log_Exception(ex, NameOf(mnuDeleteCompletely_Click))
+                Exit Sub
             End Try
             MsgBox("Successfully deleted.", MsgBoxStyle.Information)
         End If
@@ -118,7 +120,7 @@ Partial Public Class WinPlaytimePlayerOnline
             Dim Win As New Window_Ban_Duration_Select With {.Owner = Me.Fenster}
             ' Modal: the ban duration is read from the dialog's combo box after it closes, and
             ' only the first selected player is banned.
-            Win.ShowDialog()
+            If Win.ShowDialog() <> True Then Exit Sub
             Player_Edit.Player_Edit.BanPlayer(DirectCast(dtgStatistic.SelectedItem, clsStatistic_Player).Player.ID, Win.cmbBanDuration.Text)
             Win = Nothing
         End If

@@ -99,9 +99,8 @@ Namespace A
                 ''*** FTP-Passwort
                 Dim Pass As New wdPassword
                 Pass.Owner = Me
-                Pass.ShowDialog()
-                ' The dialog result is not checked, so whatever Password holds after closing, even
-                ' after a cancel, replaces FTP_PW.
+                ' Only a password confirmed with OK replaces FTP_PW; a cancel keeps it.
+                If Pass.ShowDialog() <> True Then Exit Sub
                 CSW.FTP_PW = Pass.Password
 
             Catch ex As Exception
@@ -137,9 +136,9 @@ Namespace A
                     End If
                     If NurDateiName = "" Then Exit Sub
 
-                    ' InPath is concatenated as-is and must end with the separator. File.Copy
-                    ' throws if the target already exists, and that is logged below.
-                    IO.File.Copy(DateiName, CSW.InPath & NurDateiName)
+                    ' InPath may end with the separator or not. File.Copy throws if the target
+                    ' already exists, and that is logged below.
+                    IO.File.Copy(DateiName, IO.Path.Combine(CSW.InPath, NurDateiName))
                 End If
 
 

@@ -121,6 +121,7 @@ Partial Public Class ZL
     Private Sub btnPW_Telnet_Click(sender As Object, e As RoutedEventArgs)
         Dim PWD As New wdPassword
         Dim b = PWD.ShowDialog()
+        If b <> True Then Exit Sub
         If Me.IsServerConfig Then
             tempConfig.Telnet_PW = PWD.Password
         Else
@@ -186,7 +187,7 @@ Partial Public Class ZL
     End Sub
 
     Private Sub TextBox_LostFocus(sender As Object, e As RoutedEventArgs)
-        If IsServerConfig Then
+        If Not IsServerConfig Then
             DStore.Config.RefreshPathCorrectColor()
         End If
 
@@ -195,6 +196,7 @@ Partial Public Class ZL
     Private Sub btnSyncPW_Click(sender As Object, e As RoutedEventArgs)
         Dim PWD As New wdPassword
         Dim b = PWD.ShowDialog()
+        If b <> True Then Exit Sub
         If Me.IsServerConfig Then
             tempConfig.Sync_PW = PWD.Password
         Else
@@ -272,6 +274,7 @@ Partial Public Class ZL
     Private Sub BtnPW_FTP_OnClick_Click(sender As Object, e As RoutedEventArgs)
         Dim PWD As New wdPassword
         Dim b = PWD.ShowDialog()
+        If b <> True Then Exit Sub
         If Me.IsServerConfig Then
             tempConfig.FTP_PW = PWD.Password
         Else
@@ -303,6 +306,7 @@ Partial Public Class ZL
             Dim PWD As New wdPassword
             PWD.Description = GB.I(27351)
             Dim b = PWD.ShowDialog()
+            If b <> True Then Exit Sub
             If Me.IsServerConfig Then
                 tempConfig.Discord_Token = PWD.Password
             Else
