@@ -31,12 +31,9 @@ Partial Public Class ucStructures
     Set(Value As Visibility)
       Me.mFullColumnVisible = Value
       Try
-        If Value = Visibility.Hidden Then
-          ' Index 5 is the sixth column, Height in the XAML. Only Hidden is applied to the grid;
-          ' any other value is stored but leaves the column as it is, and the Try covers a grid
-          ' with fewer than six columns.
-          dtgBuilding.Columns(5).Visibility = Visibility.Hidden
-        End If
+        ' Index 5 is the sixth column, Height in the XAML; the Try covers a grid with fewer than
+        ' six columns.
+        dtgBuilding.Columns(5).Visibility = Value
       Catch ex As Exception
       End Try
     End Set

@@ -18,10 +18,8 @@ Public Class ManagingCtrlsAC
             _FullColumnVisible = value
 
             Try
-                If value = Visibility.Hidden Then
-                    dtgBuildingLog.Columns(0).Visibility = Visibility.Hidden
-                    dtgBuildingLog.Columns(2).Visibility = Visibility.Hidden
-                End If
+                dtgBuildingLog.Columns(0).Visibility = value
+                dtgBuildingLog.Columns(2).Visibility = value
             Catch ex As Exception
 
             End Try

@@ -7,8 +7,8 @@ Partial Public Class WinPlaytimePlayerOnline
     Public Fenster As Windows.Window = Nothing
 
     ''' <summary>
-    ''' Only Hidden acts, hiding column 1; setting Visible later does not show it again. With fewer
-    ''' than two columns the index throws and the value is only stored.
+    ''' Column 1 takes the value. With fewer than two columns the index throws and the value is
+    ''' only stored.
     ''' </summary>
     Public Property FullColumnVisible As Windows.Visibility
         Get
@@ -17,9 +17,7 @@ Partial Public Class WinPlaytimePlayerOnline
         Set(value As Windows.Visibility)
             _FullColumnVisible = value
             Try
-                If value = Visibility.Hidden Then
-                    dtgStatistic.Columns.Item(1).Visibility = Visibility.Hidden
-                End If
+                dtgStatistic.Columns.Item(1).Visibility = value
             Catch ex As Exception
 
             End Try
