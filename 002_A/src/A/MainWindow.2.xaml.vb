@@ -583,7 +583,8 @@ Partial Public Class CB
             End If
             ' A whole-number pattern also matches the exact ID; for example "42" matches ID 42 and
             ' any name containing "42". Other text, such as "1.5", matches no ID.
-            If Long.TryParse(Pattern, Nothing) AndAlso P.ID = Long.Parse(Pattern) Then
+            Dim Number As Long
+            If Long.TryParse(Pattern, Number) AndAlso P.ID = Number Then
                 _erg = True
             End If
             If If(P.Faction_Abrev, "").ToUpper().Contains(Pattern) Then
