@@ -11,7 +11,7 @@ Imports System.Threading
 Partial Public Class ChatBot
     Implements IDisposable
 
-    ''' <summary>The cross-server warp's command: its lines go to CheckCSW (ChatBot.2.vb), the others to CheckChatBot.</summary>
+    ''' <summary>The cross-server warp's command: its lines go to CheckCSW (ChatBot.CrossServerWarp.vb), the others to CheckChatBot.</summary>
     Private Const CSW_Comand As String = "/CSW"
 
     ''' <summary>Answers to the bot's yes/no dialogs: the player's entity id and whether he said yes.</summary>

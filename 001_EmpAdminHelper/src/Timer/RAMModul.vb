@@ -1,5 +1,5 @@
 ''' <summary>
-''' The short-named steps the main window's refresh and player-update helpers (CB.5: Refresh_Step1 … 4,
+''' The short-named steps the main window's refresh and player-update helpers (Refresh_Step1 … 4,
 ''' Player_Update1 … 5, Player_UpdateInventar) hand to its dispatcher. Nothing calls those helpers and nothing
 ''' in the code tells what the steps do, so they change nothing; LF leaves Inventar as it was given.
 ''' </summary>
