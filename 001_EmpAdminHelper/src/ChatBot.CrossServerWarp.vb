@@ -1,6 +1,3 @@
-Imports EmpyrionNetAPIAccess
-Imports EmpyrionNetAPITools
-
 Partial Public Class ChatBot
 
 

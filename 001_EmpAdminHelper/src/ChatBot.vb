@@ -1,7 +1,5 @@
 Imports DSharpPlus
 Imports System.Threading
-Imports EmpyrionDataAccess
-
 
 Partial Public Class ChatBot
 	Private EnableChatBot As Boolean = False

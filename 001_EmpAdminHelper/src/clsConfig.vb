@@ -1,6 +1,3 @@
-Imports EAH_Data.EGS.Common
-Imports EmpyrionDataAccess
-
 Partial Public Class clsConfig
     Inherits BaseEntity
 
