@@ -47,10 +47,10 @@ Namespace Sync
         Sub New()
         End Sub
 
-        Sub New(ByVal lastUpdate__1 As DateTime, ByVal iD__2 As String, ByVal check__3 As String, ByVal _Client_Version As String)
-            Me.LastUpdate = lastUpdate__1
-            Me.ID = iD__2
-            Me.Check = check__3
+        Sub New(ByVal _LastUpdate As DateTime, ByVal _ID As String, ByVal _Check As String, ByVal _Client_Version As String)
+            Me.LastUpdate = _LastUpdate
+            Me.ID = _ID
+            Me.Check = _Check
             Me.Client_Version = _Client_Version
         End Sub
     End Class
@@ -96,9 +96,9 @@ Namespace Sync
         Sub New()
         End Sub
 
-        Sub New(ByVal exchangeData__1 As eDataExchange, ByVal fromDate__2 As Date)
-            Me.ExchangeData = exchangeData__1
-            Me.FromDate = fromDate__2
+        Sub New(ByVal _ExchangeData As eDataExchange, ByVal _FromDate As Date)
+            Me.ExchangeData = _ExchangeData
+            Me.FromDate = _FromDate
         End Sub
     End Class
 
@@ -110,8 +110,8 @@ Namespace Sync
         Sub New()
         End Sub
 
-        Sub New(ByVal option__1 As eServerOption)
-            Me.Option = option__1
+        Sub New(ByVal _Option As eServerOption)
+            Me.Option = _Option
         End Sub
     End Class
 
@@ -123,8 +123,8 @@ Namespace Sync
         Sub New()
         End Sub
 
-        Sub New(ByVal state__1 As eServerState)
-            Me.State = state__1
+        Sub New(ByVal _State As eServerState)
+            Me.State = _State
         End Sub
     End Class
 
@@ -159,16 +159,16 @@ Namespace Sync
         ''' Arguments are positional, and Faction, Name, Text, Translation and Color are all String,
         ''' so a swapped argument compiles and sends the wrong field.
         ''' </summary>
-        Sub New(ByVal date__1 As DateTime, ByVal faction__2 As String, ByVal name__3 As String, ByVal text__4 As String, ByVal translation__5 As String, ByVal color__6 As String, ByVal playerID__7 As Int64, ByVal reciever__8 As Int32)
+        Sub New(ByVal _Date As DateTime, ByVal _Faction As String, ByVal _Name As String, ByVal _Text As String, ByVal _Translation As String, ByVal _Color As String, ByVal _PlayerID As Int64, ByVal _Reciever As Int32)
             MyBase.New()
-            Me.Date = date__1
-            Me.Faction = faction__2
-            Me.Name = name__3
-            Me.Text = text__4
-            Me.Translation = translation__5
-            Me.Color = color__6
-            Me.PlayerID = playerID__7
-            Me.Reciever = reciever__8
+            Me.Date = _Date
+            Me.Faction = _Faction
+            Me.Name = _Name
+            Me.Text = _Text
+            Me.Translation = _Translation
+            Me.Color = _Color
+            Me.PlayerID = _PlayerID
+            Me.Reciever = _Reciever
         End Sub
     End Class
 
