@@ -92,8 +92,7 @@ Partial Public Class ChatBot
                         End If
                     Next
 
-                    ' The returned value is not read, so the dialog result has no effect here.
-                    Dim Antword = TMD_Server.Player_ShowDialog_SinglePlayer(Player.Private_ID, clsChatInfoMessage.GetOutputMessagesFromList(Chr(47) & Chr(99) & Chr(122), Meldungen))
+                    TMD_Server.Player_ShowDialog_SinglePlayer(Player.Private_ID, clsChatInfoMessage.GetOutputMessagesFromList(Chr(47) & Chr(99) & Chr(122), Meldungen))
 
                 ElseIf Trim(LCase(Chat.Text)) = Chr(47) & Chr(99) & Chr(97) Then
 
@@ -385,7 +384,7 @@ Partial Public Class ChatBot
 
                         If Meldungen.Count > 0 Then
                             Meldungen.Add(New clsChatInfoMessage(String.Format(GetTranslation(eTranslation_Entry.Chatbot_CB_NextRestarts_Info), Days), "", "", True))
-                            Dim Antwort3 = TMD_Server.Player_ShowDialog_SinglePlayer(Player.Private_ID, clsChatInfoMessage.GetOutputMessagesFromList("", Meldungen), , "", GetTranslation(eTranslation_Entry.Chatbot_CB_NextRestarts_Title))
+                            TMD_Server.Player_ShowDialog_SinglePlayer(Player.Private_ID, clsChatInfoMessage.GetOutputMessagesFromList("", Meldungen), , "", GetTranslation(eTranslation_Entry.Chatbot_CB_NextRestarts_Title))
                         End If
                     End If
 
@@ -479,7 +478,7 @@ Partial Public Class ChatBot
                             If Player.CanRestart Then
                                 ' The yes/no dialog is shown before Add_Comand, so the recorded
                                 ' Reset command is what the player's answer confirms.
-                                Dim Antwort2 = TMD_Server.Player_ShowDialog_SinglePlayerCB_Yes_No(Player.Private_ID, GetTranslation(eTranslation_Entry.Chatbot_CB_Reset_OkQuestion))
+                                TMD_Server.Player_ShowDialog_SinglePlayerCB_Yes_No(Player.Private_ID, GetTranslation(eTranslation_Entry.Chatbot_CB_Reset_OkQuestion))
                                 Conversations.Add_Comand(Player, eChatBotDoComand.Reset, "", "")
                             Else
                                 Antwort.Text = String.Format(GetTranslation(eTranslation_Entry.Chatbot_CB_Reset_YouNeedtoWait), Player.HoursTillNextRestart)
@@ -501,7 +500,7 @@ Partial Public Class ChatBot
                                 ' Coordinates are refreshed before the structure is read, so the
                                 ' distance check uses current positions. CInt throws for IDs above
                                 ' Integer.MaxValue.
-                                Dim Result = TMD_Server.GetCoordinatesAndWait(CInt(Long.Parse(Num)), Log.eTyp.Information)
+                                TMD_Server.GetCoordinatesAndWait(CInt(Long.Parse(Num)), Log.eTyp.Information)
                                 Dim Struct = Structure_DataAccess.GetEntity_s(Long.Parse(Num))
 
                                 ' The ship must be a CV or SV on the player's playfield and belong
@@ -534,7 +533,7 @@ Partial Public Class ChatBot
                             If IsNumeric(Num) Then
                                 ' Event playfields are excluded without a reply.
                                 If Playfield_DataAccess.Find_Name_s(Player.Playfield).IsEventPlayfield = False Then
-                                    Dim Result = TMD_Server.GetCoordinatesAndWait(CInt(Long.Parse(Num)), Log.eTyp.Information)
+                                    TMD_Server.GetCoordinatesAndWait(CInt(Long.Parse(Num)), Log.eTyp.Information)
                                     Dim Struct = Structure_DataAccess.GetEntity_s(Long.Parse(Num))
                                     Dim Playfield = Playfield_DataAccess.Find_Name_s(Struct.Playfield)
 
@@ -591,7 +590,7 @@ Partial Public Class ChatBot
                                     Else
                                         ' Coordinates are refreshed before the home structure is
                                         ' read.
-                                        Dim Result = TMD_Server.GetCoordinatesAndWait(CInt(Player.Home_Structure), Log.eTyp.Information)
+                                        TMD_Server.GetCoordinatesAndWait(CInt(Player.Home_Structure), Log.eTyp.Information)
                                         Dim Struct = Structure_DataAccess.GetEntity_s(Player.Home_Structure)
                                         Dim Playfield = Playfield_DataAccess.Find_Name_s(Struct.Playfield)
 
@@ -631,7 +630,7 @@ Partial Public Class ChatBot
                             If IsNumeric(Num) Then
                                 ' Coordinates are refreshed before reading the structure, so an
                                 ' empty result is answered with a request to wait.
-                                Dim Result = TMD_Server.GetCoordinatesAndWait(CInt(Long.Parse(Num)), Log.eTyp.Information)
+                                TMD_Server.GetCoordinatesAndWait(CInt(Long.Parse(Num)), Log.eTyp.Information)
 
                                 Dim Struct = Structure_DataAccess.GetEntity_s(Long.Parse(Num))
 
@@ -943,7 +942,7 @@ Partial Public Class ChatBot
                             Antwort.Text = String.Format(GetTranslation(eTranslation_Entry.Chatbot_CB_Destroy_WaitXSeconds), DStore.Config.CbDestroy_DelayInSeconds)
                             Chatbot_Answer(Player, Antwort, False, False)
                         Else
-                            Dim Antwort2 = TMD_Server.Player_ShowDialog_SinglePlayerCB_Yes_No(Player.Private_ID, String.Format(GetTranslation(eTranslation_Entry.Chatbot_CB_Destroy_OkQuestion), GetEnumDescription(AStructure.Typ), AStructure.Name, AStructure.ID))
+                            TMD_Server.Player_ShowDialog_SinglePlayerCB_Yes_No(Player.Private_ID, String.Format(GetTranslation(eTranslation_Entry.Chatbot_CB_Destroy_OkQuestion), GetEnumDescription(AStructure.Typ), AStructure.Name, AStructure.ID))
                             Player.LastCbDestroy = Now
                             Conversations.Add_Comand(Player, eChatBotDoComand.Destroy_Structure, StructID, "")
                         End If

@@ -43,7 +43,7 @@ Partial Public Class ChatBot
 
                 Next
 
-                Dim Res = Sys.TMD_Server.Player_ShowDialog_SinglePlayer(Temp_Player.Private_ID, clsChatInfoMessage.GetOutputMessagesFromList("/CSW", ToSendText), "CSW", "", "OK")
+                Sys.TMD_Server.Player_ShowDialog_SinglePlayer(Temp_Player.Private_ID, clsChatInfoMessage.GetOutputMessagesFromList("/CSW", ToSendText), "CSW", "", "OK")
 
             ElseIf Trim(UCase(Chat.Text)).StartsWith("/CSW ") Then
                 'Starts a new CSW
@@ -101,7 +101,7 @@ Partial Public Class ChatBot
 
                         'CSW InProgress
 
-                        Dim Coord_Result As eTCPAntwortResult = Sys.TMD_Server.GetCoordinatesAndWait(Temp_Player.Private_ID, Log.eTyp.Information)
+                        Sys.TMD_Server.GetCoordinatesAndWait(Temp_Player.Private_ID, Log.eTyp.Information)
                         ' Player coordinates and structures are refreshed first so the lists below
                         ' use current positions.
                         Sys.TMD_Server.GetStructureUpdateAndWait(CSW_Config.PF_Out)
