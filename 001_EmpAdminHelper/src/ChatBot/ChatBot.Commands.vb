@@ -142,15 +142,15 @@ Partial Public Class ChatBot
                         Antwort.Text = GetTranslation(eTranslation_Entry.Chatbot_CB_CQUE_Empty)
                         Chatbot_Answer(Player, Antwort, True, False)
                     Else
-                        Dim Text2 As String = ""
+                        Dim Todo_Text As String = ""
 
                         For Each Eintrag In Player.Chatbot_TodoList
                             ' Each queued command's description has its line breaks replaced, so
                             ' every entry stays on one line. Entries are separated by Chr(10).
-                            Text2 = Text2 & Replace(GetEnumDescription(Eintrag.Comand), Chr(10), Chr(58) & Chr(32)) & Chr(10)
+                            Todo_Text = Todo_Text & Replace(GetEnumDescription(Eintrag.Comand), Chr(10), Chr(58) & Chr(32)) & Chr(10)
                         Next
 
-                        Antwort.Text = GetTranslation(eTranslation_Entry.Chatbot_CB_CQUE_YourList) & Text2
+                        Antwort.Text = GetTranslation(eTranslation_Entry.Chatbot_CB_CQUE_YourList) & Todo_Text
                         Chatbot_Answer(Player, Antwort, True, False)
                     End If
 
@@ -179,14 +179,14 @@ Partial Public Class ChatBot
                     If CheckCanPlayerUseIntesiveCbComand(Player, Antwort, 0) Then
                         ' Replace removes every occurrence of the prefix, not only the leading
                         ' one. Whatever remains is read as a day count.
-                        Dim Text1 As String = Trim(Replace(LCase(Chat.Text), Chr(47) & Chr(99) & Chr(110) & Chr(119), ""))
+                        Dim Days_Text As String = Trim(Replace(LCase(Chat.Text), Chr(47) & Chr(99) & Chr(110) & Chr(119), ""))
                         Dim Days As Integer = 0
 
                         ' Empty or non-numeric input falls back to 3 days. A numeric value goes
                         ' through Val and is then converted to Integer.
-                        If Text1 <> "" Then
-                            If IsNumeric(Text1) Then
-                                Days = Val(Text1)
+                        If Days_Text <> "" Then
+                            If IsNumeric(Days_Text) Then
+                                Days = Val(Days_Text)
                             Else
                                 Days = 3
                             End If
@@ -253,15 +253,15 @@ Partial Public Class ChatBot
 
                                     ' Example: a structure created 10 hours ago on a playfield
                                     ' with 24 hours gives 14 hours left, stored in ticks.
-                                    Dim Time1 As Long = [Structure].Created_Date.AddHours(Playfield.WipeStructureAfterHours).Ticks - Zeitpunkt.Ticks
+                                    Dim Ticks_Left As Long = [Structure].Created_Date.AddHours(Playfield.WipeStructureAfterHours).Ticks - Zeitpunkt.Ticks
 
                                     ' An overdue time is clamped to 1 tick rather than 0, so the
                                     ' structure is still reported and sorts first. A value of 0
                                     ' would mean no rule applied.
-                                    If Time1 <= 0 Then Time1 = 1
+                                    If Ticks_Left <= 0 Then Ticks_Left = 1
 
-                                    If Deadline_Ticks_Min <= 0 Or Time1 < Deadline_Ticks_Min Then
-                                        Deadline_Ticks_Min = Time1
+                                    If Deadline_Ticks_Min <= 0 Or Ticks_Left < Deadline_Ticks_Min Then
+                                        Deadline_Ticks_Min = Ticks_Left
                                     End If
                                 End If
 
@@ -270,24 +270,24 @@ Partial Public Class ChatBot
                                     ' Example: last visited 2 hours ago with 8 not-touched hours
                                     ' gives 6 hours. Combined with the 14 hours above, the minimum
                                     ' kept is 6 hours.
-                                    Dim Time1 As Long = [Structure].LastVisited.AddHours(Playfield.WipeStructureAfterNotTouchHours).Ticks - Zeitpunkt.Ticks
+                                    Dim Ticks_Left As Long = [Structure].LastVisited.AddHours(Playfield.WipeStructureAfterNotTouchHours).Ticks - Zeitpunkt.Ticks
 
-                                    If Time1 <= 0 Then Time1 = 1
+                                    If Ticks_Left <= 0 Then Ticks_Left = 1
 
-                                    If Deadline_Ticks_Min <= 0 Or Time1 < Deadline_Ticks_Min Then
-                                        Deadline_Ticks_Min = Time1
+                                    If Deadline_Ticks_Min <= 0 Or Ticks_Left < Deadline_Ticks_Min Then
+                                        Deadline_Ticks_Min = Ticks_Left
                                     End If
                                 End If
 
                                 ' This rule counts from the structure's last warp instead of its
                                 ' creation or last visit.
                                 If Playfield.WipeAfterHoursOnPlayfield > 0 Then
-                                    Dim Time1 As Long = [Structure].Last_Warp.AddHours(Playfield.WipeAfterHoursOnPlayfield).Ticks - Zeitpunkt.Ticks
+                                    Dim Ticks_Left As Long = [Structure].Last_Warp.AddHours(Playfield.WipeAfterHoursOnPlayfield).Ticks - Zeitpunkt.Ticks
 
-                                    If Time1 <= 0 Then Time1 = 1
+                                    If Ticks_Left <= 0 Then Ticks_Left = 1
 
-                                    If Deadline_Ticks_Min <= 0 Or Time1 < Deadline_Ticks_Min Then
-                                        Deadline_Ticks_Min = Time1
+                                    If Deadline_Ticks_Min <= 0 Or Ticks_Left < Deadline_Ticks_Min Then
+                                        Deadline_Ticks_Min = Ticks_Left
                                     End If
                                 End If
                             End If
@@ -295,12 +295,12 @@ Partial Public Class ChatBot
                             ' The global wipe time applies to every structure, whether or not its
                             ' playfield has its own rules, and counts from LastVisited.
                             If DStore.GameOptions.GameConfig.WipeTime > 0 Then
-                                Dim Time1 As Long = [Structure].LastVisited.AddHours(DStore.GameOptions.GameConfig.WipeTime).Ticks - Zeitpunkt.Ticks
+                                Dim Ticks_Left As Long = [Structure].LastVisited.AddHours(DStore.GameOptions.GameConfig.WipeTime).Ticks - Zeitpunkt.Ticks
 
-                                If Time1 <= 0 Then Time1 = 1
+                                If Ticks_Left <= 0 Then Ticks_Left = 1
 
-                                If Deadline_Ticks_Min <= 0 Or Time1 < Deadline_Ticks_Min Then
-                                    Deadline_Ticks_Min = Time1
+                                If Deadline_Ticks_Min <= 0 Or Ticks_Left < Deadline_Ticks_Min Then
+                                    Deadline_Ticks_Min = Ticks_Left
                                 End If
                             End If
 
@@ -316,19 +316,19 @@ Partial Public Class ChatBot
                             ' year 1. Day - 1 is the whole days and Hour and Minute are the rest.
                             ' The day count holds only for spans under 31 days, because the month
                             ' is never read.
-                            Dim Zeit3 As New DateTime(Eintrag.DeadlineTicks)
+                            Dim Time_Left As New DateTime(Eintrag.DeadlineTicks)
 
                             ' Under one hour the reply shows minutes, and under one minute it says
                             ' deletion is imminent. A clamped 1-tick deadline reads as day 1 at
                             ' 0:00 and lands in the imminent case.
-                            If Zeit3.Day - 1 = 0 Then
-                                If Zeit3.Hour = 0 Then
-                                    If Zeit3.Minute = 0 Then
+                            If Time_Left.Day - 1 = 0 Then
+                                If Time_Left.Hour = 0 Then
+                                    If Time_Left.Minute = 0 Then
                                         Antworten.Add(New clsChatInfoMessage("", "", String.Format(GetTranslation(eTranslation_Entry.Chatbot_CB_NextStructureWipes_DeletionImminent), Eintrag.Struct.Playfield, Eintrag.Struct.Name, Eintrag.Struct.ID), False))
                                         Continue For
                                     End If
 
-                                    Antworten.Add(New clsChatInfoMessage("", "", String.Format(GetTranslation(eTranslation_Entry.Chatbot_CB_NextStructureWipes_MinutesLeft), Eintrag.Struct.Playfield, Zeit3.Minute, Eintrag.Struct.Name, Eintrag.Struct.ID), False))
+                                    Antworten.Add(New clsChatInfoMessage("", "", String.Format(GetTranslation(eTranslation_Entry.Chatbot_CB_NextStructureWipes_MinutesLeft), Eintrag.Struct.Playfield, Time_Left.Minute, Eintrag.Struct.Name, Eintrag.Struct.ID), False))
                                     Continue For
                                 End If
 
@@ -336,7 +336,7 @@ Partial Public Class ChatBot
 
                             ' Spans of one hour or more, including those under a day, end here
                             ' with 0 days and the hour count.
-                            Antworten.Add(New clsChatInfoMessage("", "", String.Format(GetTranslation(eTranslation_Entry.Chatbot_CB_NextStructureWipes_DaysLeft), Eintrag.Struct.Playfield, Zeit3.Day - 1, Zeit3.Hour, Eintrag.Struct.Name, Eintrag.Struct.ID), False))
+                            Antworten.Add(New clsChatInfoMessage("", "", String.Format(GetTranslation(eTranslation_Entry.Chatbot_CB_NextStructureWipes_DaysLeft), Eintrag.Struct.Playfield, Time_Left.Day - 1, Time_Left.Hour, Eintrag.Struct.Name, Eintrag.Struct.ID), False))
                         Next
 
                         If Antworten.Count > 0 Then
@@ -355,12 +355,12 @@ Partial Public Class ChatBot
                         ' This follows the same parsing rules as the wipe listing: empty or
                         ' non-numeric input means 3, and above 20 means 0, which shows everything.
                         ' The results come from GetNextRestarts.
-                        Dim Text1 As String = Trim(Replace(LCase(Chat.Text), Chr(47) & Chr(99) & Chr(110) & Chr(114), ""))
+                        Dim Days_Text As String = Trim(Replace(LCase(Chat.Text), Chr(47) & Chr(99) & Chr(110) & Chr(114), ""))
                         Dim Days As Integer = 0
 
-                        If Text1 <> "" Then
-                            If IsNumeric(Text1) Then
-                                Days = Val(Text1)
+                        If Days_Text <> "" Then
+                            If IsNumeric(Days_Text) Then
+                                Days = Val(Days_Text)
                             Else
                                 Days = 3
                             End If
