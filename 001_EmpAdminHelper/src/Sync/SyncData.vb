@@ -15,33 +15,33 @@ Friend NotInheritable Class SyncData
         Public Mark As Action(Of clsConfig, Date)
     End Class
 
-    Private Shared Function K(Of T As BaseEntity)(Access As Func(Of BaseDataAccess), Optional DateOf As Func(Of T, Date) = Nothing,
+    Private Shared Function NewKind(Of T As BaseEntity)(Access As Func(Of BaseDataAccess), Optional DateOf As Func(Of T, Date) = Nothing,
                                                   Optional Mark As Action(Of clsConfig, Date) = Nothing) As Kind
         Return New Kind With {.Access = Access, .EntityType = GetType(T), .Mark = Mark,
                               .DateOf = If(DateOf Is Nothing, Nothing, Function(x As BaseEntity) DateOf(CType(x, T)))}
     End Function
 
     Private Shared ReadOnly Kinds As New Dictionary(Of eDataExchange, Kind) From {
-        {eDataExchange.Playfield, K(Of clsPlayfield)(Function() New Playfield_DataAccess)},
-        {eDataExchange.AddOfflineJob, K(Of clsOffline_Job)(Function() New Offline_Job_DataAccess)},
-        {eDataExchange.Item, K(Of clsItem)(Function() New Item_DataAccess)},
-        {eDataExchange.Autominer, K(Of clsAutoMiner)(Function() New Autominer_DataAccess)},
-        {eDataExchange.PlayfieldLog, K(Of clsPlayfield_Log)(Function() New Playfield_Log_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_Playfield_Log = d)},
-        {eDataExchange.StructureLog, K(Of clsStructure_Log)(Function() New Structure_Log_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_Structure_Log = d)},
-        {eDataExchange.ChatBotLog, K(Of clsChatBot_Log)(Function() New ChatBot_Log_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_ChatBot_Log = d)},
-        {eDataExchange.PlayerActivity, K(Of clsPlayerActivity)(Function() New PlayerActivity_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_PlayerActivity = d)},
-        {eDataExchange.PlayerWarnings, K(Of clsPlayerWarning_Log)(Function() New PlayerWarning_Log_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_PlayerWarning_Log = d)},
-        {eDataExchange.CoordinateLog, K(Of clsEntity_Coordinates_Log)(Function() New Entity_Coordinates_Log_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_Coordinates_Log = d)},
-        {eDataExchange.Chat, K(Of clsChat)(Function() New Chat_DataAccess, Function(x) x.DateT)},
-        {eDataExchange.Statistics_Dedi, K(Of clsStatistics_Dedi)(Function() New Statistics_Dedi_DataAccess, Function(x) x.EventTime, Sub(c, d) c.LastUpdate_Statistics_Dedi = d)},
-        {eDataExchange.Statistics_Playfield, K(Of clsStatistics_Playfield)(Function() New Statistics_Playfield_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_Statistics_Playfield = d)},
-        {eDataExchange.CrossServerWarp_Config, K(Of clsCrossServer_Config)(Function() New CrossServer_Config_DataAccess)},
-        {eDataExchange.Player_Log, K(Of clsPlayer_Log)(Function() New Player_Log_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_Player_Log = d)},
-        {eDataExchange.FactionActivity, K(Of clsFactionActivity)(Function() New FactionActivity_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_FactionActivity = d)},
-        {eDataExchange.Structures, K(Of clsStructure)(Function() New Structure_DataAccess, Mark:=Sub(c, d) c.LastUpdate_Structures = d)},
-        {eDataExchange.Achievements, K(Of clsAchievement)(Function() New Achievement_DataAccess)},
-        {eDataExchange.PlayerAchievements, K(Of clsPlayerAchievement)(Function() New PlayerAchievement_DataAccess)},
-        {eDataExchange.Intruder_Log, K(Of clsIntruder_Log)(Function() New Intruder_Log_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_Intruder_Log = d)}}
+        {eDataExchange.Playfield, NewKind(Of clsPlayfield)(Function() New Playfield_DataAccess)},
+        {eDataExchange.AddOfflineJob, NewKind(Of clsOffline_Job)(Function() New Offline_Job_DataAccess)},
+        {eDataExchange.Item, NewKind(Of clsItem)(Function() New Item_DataAccess)},
+        {eDataExchange.Autominer, NewKind(Of clsAutoMiner)(Function() New Autominer_DataAccess)},
+        {eDataExchange.PlayfieldLog, NewKind(Of clsPlayfield_Log)(Function() New Playfield_Log_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_Playfield_Log = d)},
+        {eDataExchange.StructureLog, NewKind(Of clsStructure_Log)(Function() New Structure_Log_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_Structure_Log = d)},
+        {eDataExchange.ChatBotLog, NewKind(Of clsChatBot_Log)(Function() New ChatBot_Log_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_ChatBot_Log = d)},
+        {eDataExchange.PlayerActivity, NewKind(Of clsPlayerActivity)(Function() New PlayerActivity_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_PlayerActivity = d)},
+        {eDataExchange.PlayerWarnings, NewKind(Of clsPlayerWarning_Log)(Function() New PlayerWarning_Log_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_PlayerWarning_Log = d)},
+        {eDataExchange.CoordinateLog, NewKind(Of clsEntity_Coordinates_Log)(Function() New Entity_Coordinates_Log_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_Coordinates_Log = d)},
+        {eDataExchange.Chat, NewKind(Of clsChat)(Function() New Chat_DataAccess, Function(x) x.DateT)},
+        {eDataExchange.Statistics_Dedi, NewKind(Of clsStatistics_Dedi)(Function() New Statistics_Dedi_DataAccess, Function(x) x.EventTime, Sub(c, d) c.LastUpdate_Statistics_Dedi = d)},
+        {eDataExchange.Statistics_Playfield, NewKind(Of clsStatistics_Playfield)(Function() New Statistics_Playfield_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_Statistics_Playfield = d)},
+        {eDataExchange.CrossServerWarp_Config, NewKind(Of clsCrossServer_Config)(Function() New CrossServer_Config_DataAccess)},
+        {eDataExchange.Player_Log, NewKind(Of clsPlayer_Log)(Function() New Player_Log_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_Player_Log = d)},
+        {eDataExchange.FactionActivity, NewKind(Of clsFactionActivity)(Function() New FactionActivity_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_FactionActivity = d)},
+        {eDataExchange.Structures, NewKind(Of clsStructure)(Function() New Structure_DataAccess, Mark:=Sub(c, d) c.LastUpdate_Structures = d)},
+        {eDataExchange.Achievements, NewKind(Of clsAchievement)(Function() New Achievement_DataAccess)},
+        {eDataExchange.PlayerAchievements, NewKind(Of clsPlayerAchievement)(Function() New PlayerAchievement_DataAccess)},
+        {eDataExchange.Intruder_Log, NewKind(Of clsIntruder_Log)(Function() New Intruder_Log_DataAccess, Function(x) x.DateT, Sub(c, d) c.LastUpdate_Intruder_Log = d)}}
 
     ''' <summary>The kinds kept in the stores, which a slave's ReloadData fetches (the autominers only go to Sys.tempAM).</summary>
     Public Shared ReadOnly Property Stored As IEnumerable(Of eDataExchange)
@@ -93,7 +93,7 @@ Friend NotInheritable Class SyncData
 
     ''' <summary>The factions the master sends (with the players, at login and reload), stored as Store stores a kind's rows.</summary>
     Public Shared Sub Store_Factions(Rows As List(Of clsMasterEntity))
-        Store(K(Of clsFaction)(Function() New Faction_DataAccess), Rows, Nothing)
+        Store(NewKind(Of clsFaction)(Function() New Faction_DataAccess), Rows, Nothing)
     End Sub
 
     Private Shared Sub Store(Kind As Kind, Rows As List(Of clsMasterEntity), Config As clsConfig)

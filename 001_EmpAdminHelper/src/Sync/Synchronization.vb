@@ -85,9 +85,9 @@ Public Class Synchronization
     ''' The proof of the sync password in a login: HMAC-SHA256 keyed with the password over the ID and the time of
     ''' the login (its ticks), Base64. The password itself is never sent.
     ''' </summary>
-    Public Shared Function LogIn_Check(ID As String, LastUpdate As Date, Password As String) As String
+    Public Shared Function LogIn_Check(ID As String, Time As Date, Password As String) As String
         Using Hmac As New HMACSHA256(Encoding.UTF8.GetBytes(If(Password, "")))
-            Dim Text = If(ID, "") & "|" & LastUpdate.Ticks.ToString(CultureInfo.InvariantCulture)
+            Dim Text = If(ID, "") & "|" & Time.Ticks.ToString(CultureInfo.InvariantCulture)
             Return Convert.ToBase64String(Hmac.ComputeHash(Encoding.UTF8.GetBytes(Text)))
         End Using
     End Function
