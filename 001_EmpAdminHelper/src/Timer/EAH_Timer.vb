@@ -22,8 +22,8 @@ Public Class EAH_Timer
 
     ''' <summary>The timetable asks the tool to close (Close_Tool).</summary>
     Public Event CloseTool()
-    ''' <summary>A backup of the save game is due; Backup_Flag: with its content. The window sets Erledigt when it made it.</summary>
-    Public Event DoBackup(ByRef Erledigt As Boolean, Backup_Flag As Boolean)
+    ''' <summary>A backup of the save game is due; WithContent: with its content. The window sets Erledigt when it made it.</summary>
+    Public Event DoBackup(ByRef Erledigt As Boolean, WithContent As Boolean)
     ''' <summary>The data should be loaded from the game again (AutoLoad); SubDirty False: without asking.</summary>
     Public Event Reload_All(SubDirty As Boolean)
     ''' <summary>The timer is about to change Timetable_Col: grids let go of it until TimetableChange_End.</summary>
@@ -37,7 +37,7 @@ Public Class EAH_Timer
 
     Private Const TickMilliseconds As Integer = 1000
     ''' <summary>The warning before a scheduled stop or restart (the chat bot adds these minutes to its time).</summary>
-    Private Const Countdown_Auto_Minutes As Integer = 5
+    Friend Const Countdown_Auto_Minutes As Integer = 5
     ''' <summary>The warning before a stop or restart from the main window's buttons.</summary>
     Private Const Countdown_Internal_Minutes As Integer = 15
     ''' <summary>The minutes left at which the players are warned.</summary>

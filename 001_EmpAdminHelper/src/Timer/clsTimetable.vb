@@ -71,7 +71,7 @@ Public Class clsTimetable
     ''' <summary>NextRun plus 5 minutes as text: a scheduled stop or restart warns the players for 5 minutes first.</summary>
     Public ReadOnly Property Durchführung_Um_Str_Plus5Minutes As String
         Get
-            Return NextRun.AddMinutes(5).ToString("g")
+            Return NextRun.AddMinutes(EAH_Timer.Countdown_Auto_Minutes).ToString("g")
         End Get
     End Property
 
