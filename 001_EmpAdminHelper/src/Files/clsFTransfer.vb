@@ -151,7 +151,7 @@ Public Class clsFTransfer
 
     ''' <summary>Brings GameOptions.yaml in Pfad_GameDat to the game (with FTP to the host).</summary>
     Public Function Upload_GameOptions(ReportNow As Boolean) As Boolean
-        Return Upload_GameFile(Sys.Sys.Pfad_GameDat & "GameOptions.yaml", ReportNow)
+        Return Upload_GameFile(Sys.Sys.Pfad_GameDat & clsDedicated.GameOptionsFile, ReportNow)
     End Function
 
     Private Function Upload_GameFile(FileName As String, ReportNow As Boolean) As Boolean
