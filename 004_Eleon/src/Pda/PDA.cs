@@ -88,9 +88,8 @@ namespace Eleon.Pda
 
         public ChapterActivationData()
         {
-            ListRequirement all = ListRequirement.NeedOne;
             NamesRequired = ListRequirement.NeedOne;
-            Required = all;
+            Required = ListRequirement.NeedOne;
         }
 
         public ChapterActivationData(BinaryReader br) { Read(br); }
