@@ -18,11 +18,11 @@ namespace Eleon
         /// <summary>
         /// Entity ids start at -1 rather than 0 when not set.
         /// </summary>
-        [ProtoMember(3)] public int SenderEntityId = -1;
+        [ProtoMember(3)] public int SenderEntityId = ModConsts.InvalidEntityId;
         [ProtoMember(4)] public FactionData SenderFaction;
         [ProtoMember(5)] public string SenderNameOverride;
 
-        [ProtoMember(6)] public int RecipientEntityId = -1;
+        [ProtoMember(6)] public int RecipientEntityId = ModConsts.InvalidEntityId;
         [ProtoMember(7)] public FactionData RecipientFaction;
 
         [ProtoMember(8)] public string Text;
