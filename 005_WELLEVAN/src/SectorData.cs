@@ -32,8 +32,7 @@ namespace WELLEVAN
             using (var reader = File.OpenText(path))
             {
                var deserializer = new Deserializer();
-               var data = deserializer.Deserialize<SectorYamlData>(reader);
-               return data;
+               return deserializer.Deserialize<SectorYamlData>(reader);
             }
          }
          catch
