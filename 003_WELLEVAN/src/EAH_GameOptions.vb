@@ -1,5 +1,4 @@
 Imports YamlIO
-Imports YamlIO.YamlDatas
 
 ''' <summary>
 ''' Editable form of the game options. It holds one options block at a time, chosen when reading.
