@@ -28,7 +28,7 @@ Public Class DataStore
     ''' <summary>Reads GameOptions.yaml again; False with the reason in Msg when it cannot be read.</summary>
     Public Function Reload_GameOptions(ByRef Msg As String) As Boolean
         Try
-            GameOptions = EAH_GameOptions.FromEAH_GameOptions(GameOptionsYamlData.Deserialize(Sys.Sys.Pfad_GameDat & clsDedicated.GameOptionsFile))
+            GameOptions = EAH_GameOptions.FromGameOptions(GameOptionsYamlData.Deserialize(Sys.Sys.Pfad_GameDat & clsDedicated.GameOptionsFile))
             Return True
         Catch ex As Exception
             Msg = ex.Message

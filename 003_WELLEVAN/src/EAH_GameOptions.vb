@@ -7,18 +7,18 @@ Public Class EAH_GameOptions
     Inherits ObservableClass
 
     ''' <summary>
-    ''' Nothing on a new instance until assigned. FromEAH_GameOptions always assigns it, even for a
+    ''' Nothing on a new instance until assigned. FromGameOptions always assigns it, even for a
     ''' Nothing input.
     ''' </summary>
     Public GameConfig As GameConfig_Options
 
-    ''' <summary>The options read by FromEAH_GameOptions and the block GameConfig was taken from.</summary>
+    ''' <summary>The options read by FromGameOptions and the block GameConfig was taken from.</summary>
     Private m_Read As GameOptionsYamlData
     Private m_Block As GameOptionsYamlData.Options_Data
 
     ''' <summary>
     ''' Each property here has a same-named field in Options_Data and is copied in both directions.
-    ''' A property added here must be mapped in both ToEAH_GameOptions and FromEAH_GameOptions, or
+    ''' A property added here must be mapped in both ToGameOptions and FromGameOptions, or
     ''' it is dropped on save or never loaded.
     ''' </summary>
     Class GameConfig_Options
@@ -85,8 +85,8 @@ Public Class EAH_GameOptions
     ''' other blocks read stay as they were. GameConfig must be assigned first, because every line
     ''' below reads through it.
     ''' </summary>
-    Public Function ToEAH_GameOptions() As GameOptionsYamlData
-        Dim EAH_GameOptions As GameOptionsYamlData = If(m_Read, New GameOptionsYamlData)
+    Public Function ToGameOptions() As GameOptionsYamlData
+        Dim result As GameOptionsYamlData = If(m_Read, New GameOptionsYamlData)
         Dim oGameConfig As GameOptionsYamlData.Options_Data = If(m_Block, New GameOptionsYamlData.Options_Data)
         ' ValidFor is passed through as it was read. A block picked for its "MP" entry keeps that
         ' entry when written back, and a Nothing list stays Nothing.
@@ -150,9 +150,9 @@ Public Class EAH_GameOptions
         oGameConfig.CustomPlayerTab = Me.GameConfig.CustomPlayerTab
 
         ' The blocks that were not picked when reading are carried into the result unchanged.
-        If Not EAH_GameOptions.Options.Contains(oGameConfig) Then EAH_GameOptions.Options.Add(oGameConfig)
+        If Not result.Options.Contains(oGameConfig) Then result.Options.Add(oGameConfig)
 
-        Return EAH_GameOptions
+        Return result
     End Function
 
     ''' <summary>
@@ -168,25 +168,25 @@ Public Class EAH_GameOptions
     ''' Never returns Nothing, and the result always has a GameConfig, so callers need no null check
     ''' on either.
     ''' </summary>
-    Public Shared Function FromEAH_GameOptions(EAH_GameOptions As GameOptionsYamlData) As EAH_GameOptions
+    Public Shared Function FromGameOptions(GameOptions As GameOptionsYamlData) As EAH_GameOptions
         Dim oEAH_GameOptions As New EAH_GameOptions
         oEAH_GameOptions.GameConfig = New GameConfig_Options
 
         ' A Nothing input returns a GameConfig left at type defaults: zero for numbers and enums,
         ' False for flags, and Nothing for strings and ValidFor.
-        If EAH_GameOptions IsNot Nothing Then
+        If GameOptions IsNot Nothing Then
             Dim oGameConfig As GameOptionsYamlData.Options_Data
             ' The block whose ValidFor contains the entry "MP" wins. Blocks with no ValidFor list
             ' are skipped here rather than throwing. If several blocks match, the first in list
             ' order is used.
-            oGameConfig = EAH_GameOptions.Options.Where(Function(x) x.ValidFor IsNot Nothing AndAlso x.ValidFor.Contains("MP")).FirstOrDefault()
+            oGameConfig = GameOptions.Options.Where(Function(x) x.ValidFor IsNot Nothing AndAlso x.ValidFor.Contains("MP")).FirstOrDefault()
             ' With no "MP" block, the first block is taken whatever its ValidFor says. An empty
             ' Options list leaves this Nothing.
-            If oGameConfig Is Nothing Then oGameConfig = EAH_GameOptions.Options.FirstOrDefault()
+            If oGameConfig Is Nothing Then oGameConfig = GameOptions.Options.FirstOrDefault()
             ' An empty Options list still yields a full GameConfig, with every field at the value
             ' of a new Options_Data.
             If oGameConfig Is Nothing Then oGameConfig = New GameOptionsYamlData.Options_Data
-            oEAH_GameOptions.m_Read = EAH_GameOptions
+            oEAH_GameOptions.m_Read = GameOptions
             oEAH_GameOptions.m_Block = oGameConfig
 
             oEAH_GameOptions.GameConfig.ValidFor = oGameConfig.ValidFor

@@ -15,7 +15,7 @@ Public Class GameOptionsYamlTests
     <Fact>
     Public Sub EditedMPBlock_SurvivesWriteAndRead()
         Using f As New TempFile(TwoBlocks)
-            Dim opts = EAH_GameOptions.FromEAH_GameOptions(GameOptionsYamlData.Deserialize(f.FullName))
+            Dim opts = EAH_GameOptions.FromGameOptions(GameOptionsYamlData.Deserialize(f.FullName))
             Assert.Equal(2UI, opts.GameConfig.ProtectTime)
             Assert.Equal(TradingTypes.All, opts.GameConfig.EnableTrading)
             ' Keys missing from the file get the [DefaultValue] of Options_Data.
@@ -27,10 +27,10 @@ Public Class GameOptionsYamlTests
             opts.GameConfig.DSLUnloadSecs = 0
             opts.GameConfig.GroundedStructureSpawn = False
             opts.GameConfig.DiffBpProdTime = DifficultySpeedExt.Instant
-            GameOptionsYamlData.Serialize(f.FullName, opts.ToEAH_GameOptions())
+            GameOptionsYamlData.Serialize(f.FullName, opts.ToGameOptions())
             f.CheckKeysUnique()
 
-            Dim back = EAH_GameOptions.FromEAH_GameOptions(GameOptionsYamlData.Deserialize(f.FullName)).GameConfig
+            Dim back = EAH_GameOptions.FromGameOptions(GameOptionsYamlData.Deserialize(f.FullName)).GameConfig
             Assert.Contains("MP", back.ValidFor)
             Assert.Equal(0UI, back.ProtectTime)
             Assert.Equal(0, back.AntiGriefDistancePvE)
@@ -50,14 +50,14 @@ Public Class GameOptionsYamlTests
         Dim data As New GameOptionsYamlData()
         data.Options.Add(New GameOptionsYamlData.Options_Data With {.ValidFor = Nothing, .DecayTime = 1})
         data.Options.Add(New GameOptionsYamlData.Options_Data With {.ValidFor = New HashSet(Of String) From {"SP", "MP"}, .DecayTime = 2})
-        Assert.Equal(2UI, EAH_GameOptions.FromEAH_GameOptions(data).GameConfig.DecayTime)
+        Assert.Equal(2UI, EAH_GameOptions.FromGameOptions(data).GameConfig.DecayTime)
 
         data.Options(1).ValidFor.Remove("MP")
-        Assert.Equal(1UI, EAH_GameOptions.FromEAH_GameOptions(data).GameConfig.DecayTime)
+        Assert.Equal(1UI, EAH_GameOptions.FromGameOptions(data).GameConfig.DecayTime)
 
         data.Options.Clear()
-        Assert.Equal(24UI, EAH_GameOptions.FromEAH_GameOptions(data).GameConfig.DecayTime)
-        Assert.Equal(0UI, EAH_GameOptions.FromEAH_GameOptions(Nothing).GameConfig.DecayTime)
+        Assert.Equal(24UI, EAH_GameOptions.FromGameOptions(data).GameConfig.DecayTime)
+        Assert.Equal(0UI, EAH_GameOptions.FromGameOptions(Nothing).GameConfig.DecayTime)
     End Sub
 
     <Fact>

@@ -479,7 +479,7 @@ Partial Public Class CB
                     If clsDedicated.GetGameOptionsPath(False) <> "" Then
                         Dim _i = Sys.Copy_File(Sys.Pfad_GameDat, Sys.Pfad_GameDat, "GameOptions.yaml", True, "")
 
-                        Dim _bl = GameOptionsYamlData.Serialize(Sys.Pfad_GameDat & "GameOptions.yaml", _win.GameOptions.ToEAH_GameOptions)
+                        Dim _bl = GameOptionsYamlData.Serialize(Sys.Pfad_GameDat & "GameOptions.yaml", _win.GameOptions.ToGameOptions)
                         Dim _bl3 = Sys.FTransfer.Upload_GameOptions(True)
                     End If
                     If Sys.GameIsRunning Then
