@@ -115,16 +115,16 @@ Public Class EAH_GameConfig
     ''' back.
     ''' </summary>
     Public Shared Function FromGameConfig(ByVal GameConfig As DedicatedYamlData.GameConfigData) As EAH_GameConfig
-        Dim gameConfigData = New EAH_GameConfig()
+        Dim result = New EAH_GameConfig()
         If GameConfig IsNot Nothing Then
-            gameConfigData.GameName = GameConfig.GameName
-            gameConfigData.Seed = GameConfig.Seed
-            gameConfigData.Mode = GameConfig.Mode
-            gameConfigData.CustomScenario = GameConfig.CustomScenario
-            gameConfigData.ScenarioPath = GameConfig.ScenarioPath
-            gameConfigData.InitialGameWorld = GameConfig.InitialGameWorld
+            result.GameName = GameConfig.GameName
+            result.Seed = GameConfig.Seed
+            result.Mode = GameConfig.Mode
+            result.CustomScenario = GameConfig.CustomScenario
+            result.ScenarioPath = GameConfig.ScenarioPath
+            result.InitialGameWorld = GameConfig.InitialGameWorld
         End If
-        Return gameConfigData
+        Return result
     End Function
 
 End Class
