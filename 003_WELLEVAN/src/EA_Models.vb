@@ -23,15 +23,15 @@ Public Class EAHFunktionen
     ''' destination gets Source's value. Reference-typed values such as collections end up shared.
     ''' Read-only properties like IsSun are skipped.
     ''' </summary>
-    Public Shared Sub SetCopy(Of SourceType As {Class, New})(Source As SourceType, ByRef DestinationType As SourceType)
+    Public Shared Sub SetCopy(Of SourceType As {Class, New})(Source As SourceType, ByRef Destination As SourceType)
         ' Any exception ends the copy without a report; properties already copied keep their new
         ' values.
         Try
-            If DestinationType Is Nothing Then DestinationType = New SourceType
+            If Destination Is Nothing Then Destination = New SourceType
             For Each pi As Reflection.PropertyInfo In Source.GetType().GetProperties
 
-                If pi.CanWrite AndAlso DestinationType.GetType().GetProperty(pi.Name) IsNot Nothing Then
-                    DestinationType.GetType().GetProperty(pi.Name).SetValue(DestinationType, pi.GetValue(Source, Nothing), Nothing)
+                If pi.CanWrite AndAlso Destination.GetType().GetProperty(pi.Name) IsNot Nothing Then
+                    Destination.GetType().GetProperty(pi.Name).SetValue(Destination, pi.GetValue(Source, Nothing), Nothing)
                 End If
             Next
         Catch ex As Exception
