@@ -26,14 +26,13 @@ Public Class EnumTypeConverter
         Dim sDescrip As String = ""
 
         Try
-            Dim enumCon As [Enum] = eValue
             ' Looks the field up by the value's name. A combined or undefined value has no
             ' matching field, so the lookup fails and the catch returns an empty string.
-            Dim da As DescriptionAttribute() = DirectCast(enumCon.GetType().GetField(enumCon.ToString()).GetCustomAttributes(GetType(DescriptionAttribute), False), DescriptionAttribute())
+            Dim da As DescriptionAttribute() = DirectCast(eValue.GetType().GetField(eValue.ToString()).GetCustomAttributes(GetType(DescriptionAttribute), False), DescriptionAttribute())
             If da IsNot Nothing AndAlso da.Length > 0 Then
                 sDescrip = da(0).Description
             Else
-                sDescrip = enumCon.ToString()
+                sDescrip = eValue.ToString()
             End If
         Catch ex As Exception
             Return sDescrip
