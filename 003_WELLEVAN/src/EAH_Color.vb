@@ -12,9 +12,9 @@ Public Class EAH_Color
     ''' <summary>
     ''' Missing or non-numeric parts stay 0.
     ''' </summary>
-    Public Shared Function FromString(p1 As String) As EAH_Color
+    Public Shared Function FromString(colorStr As String) As EAH_Color
         Dim ret As New EAH_Color
-        Dim x() As String = Split(p1, ",")
+        Dim x() As String = Split(colorStr, ",")
         If x.Count > 0 Then
             If IsNumeric(x(0)) Then ret.R = Val(x(0))
         End If
@@ -27,11 +27,11 @@ Public Class EAH_Color
         Return ret
     End Function
 
-    Public Shared Widening Operator CType(p1 As EAH_Color) As String
-        Return p1.ToString
+    Public Shared Widening Operator CType(value As EAH_Color) As String
+        Return value.ToString
     End Operator
 
-    Public Shared Widening Operator CType(p1 As String) As EAH_Color
-        Return EAH_Color.FromString(p1)
+    Public Shared Widening Operator CType(value As String) As EAH_Color
+        Return EAH_Color.FromString(value)
     End Operator
 End Class
