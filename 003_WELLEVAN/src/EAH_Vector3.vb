@@ -59,20 +59,20 @@ Public Class EAH_Vector3
     ''' </summary>
     Public Shared Function FromString(v3Str As String) As EAH_Vector3
         Dim ret As New EAH_Vector3
-        Dim x() As String = Split(v3Str, ",")
-        If x.Count > 0 Then
-            If IsNumeric(x(0)) Then
-                ret.x = Val(x(0))
+        Dim parts() As String = Split(v3Str, ",")
+        If parts.Count > 0 Then
+            If IsNumeric(parts(0)) Then
+                ret.x = Val(parts(0))
             End If
         End If
-        If x.Count > 1 Then
-            If IsNumeric(x(1)) Then
-                ret.y = Val(x(1))
+        If parts.Count > 1 Then
+            If IsNumeric(parts(1)) Then
+                ret.y = Val(parts(1))
             End If
         End If
-        If x.Count > 2 Then
-            If IsNumeric(x(2)) Then
-                ret.z = Val(x(2))
+        If parts.Count > 2 Then
+            If IsNumeric(parts(2)) Then
+                ret.z = Val(parts(2))
             End If
         End If
         Return ret
@@ -111,10 +111,10 @@ Public Class EAH_Vector3
         ret.Add(z)
         Return ret
     End Function
-    Public Shared Widening Operator CType(p1 As EAH_Vector3) As String
-        Return p1.ToString
+    Public Shared Widening Operator CType(value As EAH_Vector3) As String
+        Return value.ToString
     End Operator
-    Public Shared Widening Operator CType(p1 As String) As EAH_Vector3
-        Return FromString(p1)
+    Public Shared Widening Operator CType(value As String) As EAH_Vector3
+        Return FromString(value)
     End Operator
 End Class
