@@ -2,7 +2,6 @@ Imports System.Windows
 Imports System.Windows.Input
 Imports Microsoft.Win32
 Imports EmpAdminHelper
-Imports EmpAdminHelper.WELLEVAN_Enums
 
 Namespace A
 Partial Public Class BL

@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Windows
 Imports EmpAdminHelper
-Imports EmpAdminHelper.WELLEVAN_Enums
 
 Namespace A
 Partial Public Class YL

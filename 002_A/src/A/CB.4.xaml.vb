@@ -1,5 +1,4 @@
 Imports Microsoft.Win32
-Imports EAHYaml
 Imports YamlIO
 
 Namespace A

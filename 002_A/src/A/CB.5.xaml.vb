@@ -1,5 +1,4 @@
 Imports System.Windows.Threading
-Imports EAHYaml
 Imports EmpAdminHelper
 Imports EmpAdminHelper.RAMModul
 

@@ -1,6 +1,5 @@
 Imports System.ComponentModel
 Imports System.Data.Common
-Imports System.Data.Entity.Validation
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input

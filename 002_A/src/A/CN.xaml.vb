@@ -2,7 +2,6 @@ Imports System.Resources
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
-Imports Tools
 Imports EmpAdminHelper
 
 Namespace A

@@ -3,7 +3,6 @@ Imports System.Windows.Controls
 Imports System.Windows.Controls.Primitives
 Imports System.Windows.Input
 Imports System.Windows.Media
-Imports Tools
 Imports System.IO
 Imports System.Threading.Tasks
 

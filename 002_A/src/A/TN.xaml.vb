@@ -1,7 +1,6 @@
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
-Imports Tools
 Imports EmpAdminHelper
 
 Namespace A

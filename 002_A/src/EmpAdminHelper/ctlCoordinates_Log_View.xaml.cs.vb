@@ -1,6 +1,5 @@
 Imports System.Windows
 Imports System.Windows.Controls
-Imports EAH.Tools.Data
 Imports System.Threading
 Imports System.Threading.Tasks
 
