@@ -20,7 +20,7 @@ Public Class ZG
     Inherits WG
 End Class
 
-''' <summary>The structure-activity list (GL): a read-only grid of the rows its window gives it as DataContext.</summary>
+''' <summary>The structure-activity list (StructureActivityWindow): a read-only grid of the rows its window gives it as DataContext.</summary>
 Public Class StructureActivityList
     Inherits WG
 End Class
