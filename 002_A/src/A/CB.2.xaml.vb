@@ -170,7 +170,7 @@ Partial Public Class CB
 
     Private Sub btnAllianceDifferences_Click(sender As Object, e As RoutedEventArgs)
         Try
-            Dim newForm As New RE
+            Dim newForm As New AllianceDifferencesWindow
             newForm.Owner = Me
             newForm.Show()
         Catch ex As Exception
@@ -180,7 +180,7 @@ Partial Public Class CB
     Private Sub MnuPlayerStatistics_OnClick(sender As Object, e As RoutedEventArgs)
         Try
             If dtgPlayer.SelectedItem IsNot Nothing Then
-                Dim newForm As New TH
+                Dim newForm As New PlayerStatisticsWindow
                 newForm.Initial_Player_ID = DirectCast(dtgPlayer.SelectedItem, clsPlayer).ID
                 newForm.Owner = Me
                 newForm.Show()

@@ -315,7 +315,7 @@ Partial Public Class CB
     Private Sub btnShowStructLogs_Click(sender As Object, e As RoutedEventArgs)
         Try
 
-            Dim wd As New EN With {.Owner = Me}
+            Dim wd As New wdStructLogAnzeigen With {.Owner = Me}
             wd.Show()
 
         Catch ex As Exception
@@ -326,7 +326,7 @@ Partial Public Class CB
     Private Sub btnEntity_Coordinates_Log_Click(sender As Object, e As RoutedEventArgs)
         Try
 
-            Dim wd As New CN With {.Owner = Me}
+            Dim wd As New wdEntityCordLogAnzeigen With {.Owner = Me}
             wd.Show()
 
         Catch ex As Exception
@@ -800,7 +800,7 @@ Partial Public Class CB
 
 
     Private Sub BtnChatBotLog_OnClick(sender As Object, e As RoutedEventArgs)
-        Dim ns = New AH With {.Owner = Me}
+        Dim ns = New wdChatBotLog With {.Owner = Me}
         ns.Show()
     End Sub
 

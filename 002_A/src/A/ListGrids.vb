@@ -3,7 +3,7 @@ Imports System.Windows.Data
 
 Namespace A
 ''' <summary>
-''' The player-warnings list (LN, and the dossier SL): a read-only grid of the rows its window gives it as
+''' The player-warnings list (PlayerWarningsWindow, and the dossier SL): a read-only grid of the rows its window gives it as
 ''' DataContext.
 ''' </summary>
 Public Class WG
@@ -15,7 +15,7 @@ Public Class WG
     End Sub
 End Class
 
-''' <summary>The faction-activity list (OD): a read-only grid of the rows its window gives it as DataContext.</summary>
+''' <summary>The faction-activity list (FactionActivityWindow): a read-only grid of the rows its window gives it as DataContext.</summary>
 Public Class ZG
     Inherits WG
 End Class

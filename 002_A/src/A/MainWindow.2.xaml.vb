@@ -26,14 +26,14 @@ Partial Public Class CB
 
 #Region "Button - Events"
     Private Sub btnPlayerActivity_Click(sender As Object, e As RoutedEventArgs)
-        Dim _win As New [IN] With {
+        Dim _win As New PlayerActivityWindow With {
             .Owner = Me
         }
         _win.Show()
     End Sub
 
     Private Sub btnFactionActivity_Click(sender As Object, e As RoutedEventArgs)
-        Dim _win As New OD With {
+        Dim _win As New FactionActivityWindow With {
                 .Owner = Me
             }
         _win.Show()
@@ -54,14 +54,14 @@ Partial Public Class CB
     End Sub
 
     Private Sub btnDepositCheck_Click(sender As Object, e As RoutedEventArgs)
-        Dim _win As New LD With {
+        Dim _win As New DepositCheckWindow With {
             .Owner = Me
         }
         _win.Show()
     End Sub
 
     Private Sub btnBackpackBackup_Click(sender As Object, e As RoutedEventArgs)
-        Dim _win As New RD With {
+        Dim _win As New BackpackBackupWindow With {
             .Owner = Me
         }
         _win.Show()
@@ -133,14 +133,14 @@ Partial Public Class CB
     End Sub
 
     Private Sub btnShowStatisticsPlayfield_Click(sender As Object, e As RoutedEventArgs)
-        Dim _win As New GN With {
+        Dim _win As New PlayfieldStatisticsWindow With {
             .Owner = Me
         }
         _win.Show()
     End Sub
 
     Private Sub BtnShowStatisticsPlayer_OnClick(sender As Object, e As RoutedEventArgs)
-        Dim _win As New TH With {
+        Dim _win As New PlayerStatisticsWindow With {
             .Owner = Me
         }
         _win.Show()
@@ -179,7 +179,7 @@ Partial Public Class CB
     End Sub
 
     Private Sub btnChatLog_Click(sender As Object, e As RoutedEventArgs)
-        Dim _win As New BD With {
+        Dim _win As New wdChat With {
             .Owner = Me
         }
         _win.Show()
@@ -193,7 +193,7 @@ Partial Public Class CB
     End Sub
 
     Private Sub BtnPlayFacWarnings_OnClick(sender As Object, e As RoutedEventArgs)
-        Dim _win As New LN With {
+        Dim _win As New PlayerWarningsWindow With {
             .Owner = Me
         }
         _win.Show()
@@ -233,7 +233,7 @@ Partial Public Class CB
 
     Private Sub BtnBoundingBoxCalc_Click(sender As Object, e As RoutedEventArgs)
         Try
-            Dim _win As New ND With {
+            Dim _win As New Player_Coordinates_Track_BoundingBox With {
                 .Owner = Me
             }
             _win.Show()

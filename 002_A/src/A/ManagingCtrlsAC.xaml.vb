@@ -46,8 +46,8 @@ Public Class ManagingCtrlsAC
             ' Only the single SelectedItem is used, even when several rows are selected, and any
             ' failure is swallowed.
             If dtgBuildingLog.SelectedItem IsNot Nothing Then
-                ' The coordinates log around the place (CN): Area_SearchAround is the playfield searched.
-                With New CN With {.Coordinates = DirectCast(dtgBuildingLog.SelectedItem, clsStructure_Log).Coordinates, .Area_SearchAround = DirectCast(dtgBuildingLog.SelectedItem, clsStructure_Log).New_Playfield}
+                ' The coordinates log around the place (wdEntityCordLogAnzeigen): Area_SearchAround is the playfield searched.
+                With New wdEntityCordLogAnzeigen With {.Coordinates = DirectCast(dtgBuildingLog.SelectedItem, clsStructure_Log).Coordinates, .Area_SearchAround = DirectCast(dtgBuildingLog.SelectedItem, clsStructure_Log).New_Playfield}
                     .Show()
                 End With
             End If

@@ -3,7 +3,7 @@ Imports System.Windows.Threading
 Imports EmpAdminHelper
 
 Namespace A
-Public Class ND
+Public Class Player_Coordinates_Track_BoundingBox
   
 
     Private SelectedPlayer As clsPlayer

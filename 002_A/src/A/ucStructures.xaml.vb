@@ -232,8 +232,8 @@ Partial Public Class ucStructures
     Try
       If dtgBuilding.SelectedItem Is Nothing Then Return
 
-      ' The coordinates log around the structure (CN): Area_SearchAround is the playfield searched.
-      Dim win As New CN
+      ' The coordinates log around the structure (wdEntityCordLogAnzeigen): Area_SearchAround is the playfield searched.
+      Dim win As New wdEntityCordLogAnzeigen
       win.Owner = Me.ParentWindow
       win.Coordinates = CType(dtgBuilding.SelectedItem, clsStructure).Coordinates
       win.Area_SearchAround = CType(dtgBuilding.SelectedItem, clsStructure).Playfield

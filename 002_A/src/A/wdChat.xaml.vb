@@ -9,7 +9,7 @@ Imports EmpAdminHelper
 #End Region
 
 Namespace A
-    Partial Public Class BD
+    Partial Public Class wdChat
 
 #Region "Eigenschaften"
 

@@ -43,8 +43,8 @@ Partial Public Class ctlCoordinates_Log_View_old
             Playfield = ActualCoordinatesLogEntry.Playfield
             ' Coordinates, playfield and distance are set before Show, so the window has them from
             ' the start.
-            ' The coordinates log around the entry (CN): Area_SearchAround is the playfield searched.
-            Dim vwThingsAroundModalWindow As New Global.A.CN With {.Coordinates = Coordinates, .Area_SearchAround = Playfield, .SearchAround_MaxDistance = Distance}
+            ' The coordinates log around the entry (wdEntityCordLogAnzeigen): Area_SearchAround is the playfield searched.
+            Dim vwThingsAroundModalWindow As New Global.A.wdEntityCordLogAnzeigen With {.Coordinates = Coordinates, .Area_SearchAround = Playfield, .SearchAround_MaxDistance = Distance}
             vwThingsAroundModalWindow.Show()
         Catch ex As Exception
 

@@ -9,7 +9,7 @@ Imports EmpAdminHelper
 #End Region
 
 Namespace A
-Partial Public Class RE
+Partial Public Class AllianceDifferencesWindow
 
 #Region " Variables "
 

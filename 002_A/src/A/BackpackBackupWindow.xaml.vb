@@ -8,7 +8,7 @@ Namespace A
 ''' <summary>
 ''' Shows backpack backups, loaded on a worker thread behind an overlay.
 ''' </summary>
-Public Class RD
+Public Class BackpackBackupWindow
 	Private Delegate Sub DelDispatcher()
 	Private mBackpack_Backups As IEnumerable(Of BaseEntity)
 

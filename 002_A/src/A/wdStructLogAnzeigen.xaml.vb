@@ -5,26 +5,24 @@ Imports System.Windows.Input
 Imports System.Windows.Threading
 Imports EmpAdminHelper
 Imports EmpAdminHelper.Sys.Sys
-Imports Microsoft.VisualBasic.Interaction
 
 Namespace A
-Public Class GN
+Public Class wdStructLogAnzeigen
 
 #Region "Declarations"
-    Private _playfields As IEnumerable(Of BaseEntity)
-    Private _statPfDic As New Dictionary(Of String, List(Of clsStatistics_Playfield))
+    Private _StructureLogs As IEnumerable(Of BaseEntity)
 
     Private Delegate Sub AfterLoadDelegate()
 
 #End Region
 
 #Region "Form Events"
-
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         DStore.WindowSize_Col.Load(Me, "")
         FillDataAsync()
     End Sub
 #End Region
+
 
 #Region "Load Data"
 
@@ -44,11 +42,12 @@ Public Class GN
     Private Sub LoadData()
         Try
             If DStore.Config.Is_Remote_Slave_Tool Then
-                TMD_Server.Get_Data(Sync.eDataExchange.Statistics_Playfield, DStore.Config.LastUpdate_Statistics_Playfield)
+                TMD_Server.Get_Data(Sync.eDataExchange.Structure_Log, DStore.Config.LastUpdate_Structure_Log)
             End If
-            _playfields = Statistics_Playfield_DataAccess.GetAll_s
+
+            _StructureLogs = Structure_Log_DataAccess.GetAll_s
         Catch ex As Exception
-            Log.Log_Exception(ex, NameOf(GN), "")
+            Log.Log_Exception(ex, NameOf(wdStructLogAnzeigen), "")
         End Try
     End Sub
 
@@ -66,45 +65,13 @@ Public Class GN
     ''' Everything made after the multithreaded part
     ''' </summary>
     Private Sub AfterLoad()
-        txtOverlay.Content = "Erstelle Daten..."
-        dtgStatPf.ItemsSource = _playfields
-
-        Try
-            For Each cpf As clsStatistics_Playfield In _playfields
-                If cpf.Playfield = "" Then Continue For
-
-                Dim pfDateTime As Date = cpf.DateT
-
-                If Not pfDateTime.AddDays(2) > Now Then Continue For
-
-                If _statPfDic.ContainsKey(cpf.Playfield) Then
-                    _statPfDic(cpf.Playfield).Add(cpf)
-                Else
-                    Dim pfList As New List(Of clsStatistics_Playfield)
-                    pfList.Add(cpf)
-                    _statPfDic.Add(cpf.Playfield, pfList)
-                End If
-
-            Next
-
-            Dim monsterKeyList As List(Of String) = _statPfDic.Keys.ToList
-            monsterKeyList.Sort()
-
-            For Each sKey As String In monsterKeyList
-                Dim cExp As New ChartPerformance()
-                cExp.DataContext = _statPfDic(sKey)
-                cExp.ctExpander.Header = sKey
-                ctstPanel.Children.Add(cExp)
-            Next
-        Catch ex As Exception
-            Log.Log_Exception(ex, NameOf(GN), "")
-        End Try
-
         Mouse.OverrideCursor = Nothing
         txtOverlay.Visibility = Visibility.Hidden
         Panel.SetZIndex(txtOverlay, 0)
 
+        cntStructureLog.DataContext = _StructureLogs
     End Sub
+
 #End Region
 
 #Region "Button Events"
@@ -120,7 +87,7 @@ Public Class GN
         Try
             LoadData()
         Catch ex As Exception
-            Log.Log_Exception(ex, NameOf(GN), "")
+            Log.Log_Exception(ex, NameOf(wdStructLogAnzeigen), "")
         Finally
             SetBinding()
         End Try

@@ -8,7 +8,7 @@ Namespace A
 ''' <summary>
 ''' Chat-bot log viewer. Data is loaded on a worker thread and handed to the view on the UI thread.
 ''' </summary>
-Public Class AH
+Public Class wdChatBotLog
     Dim Result As IEnumerable(Of BaseEntity)
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)

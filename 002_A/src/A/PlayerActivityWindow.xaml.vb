@@ -5,7 +5,7 @@ Imports EmpAdminHelper
 Imports EmpAdminHelper.SL_Constant
 
 Namespace A
-Public Class [IN]
+Public Class PlayerActivityWindow
 
     Private sPlayerActivity As IEnumerable(Of BaseEntity)
 

@@ -8,7 +8,7 @@ Imports EmpAdminHelper.Functions.DepositCheck
 Imports EmpAdminHelper.WipePlayfield
 
 Namespace A
-Public Class LD
+Public Class DepositCheckWindow
 
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)

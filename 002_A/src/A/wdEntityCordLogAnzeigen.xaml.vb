@@ -8,7 +8,7 @@ Namespace A
 ''' <summary>
 ''' Shows the coordinates log, either all of it or only entries around Coordinates.
 ''' </summary>
-Public Class CN
+Public Class wdEntityCordLogAnzeigen
 
 	Dim Entities As IEnumerable(Of BaseEntity)
 	Public Coordinates As clsCoordinates = Nothing

@@ -7,7 +7,7 @@ Imports EmpAdminHelper
 Imports EmpAdminHelper.Sys.Sys
 
 Namespace A
-Public Class LN
+Public Class PlayerWarningsWindow
 
 #Region "Declarations"
     Private _playerWarnings As IEnumerable(Of BaseEntity)
@@ -47,7 +47,7 @@ Public Class LN
 
             _playerWarnings = PlayerWarning_Log_DataAccess.GetAll_s
         Catch ex As Exception
-            Log.Log_Exception(ex, NameOf(LN), "")
+            Log.Log_Exception(ex, NameOf(PlayerWarningsWindow), "")
         End Try
     End Sub
 
@@ -87,7 +87,7 @@ Public Class LN
         Try
             LoadData()
         Catch ex As Exception
-            Log.Log_Exception(ex, NameOf(LN), "")
+            Log.Log_Exception(ex, NameOf(PlayerWarningsWindow), "")
         Finally
             SetBinding()
         End Try

@@ -6,7 +6,7 @@ Imports EmpAdminHelper
 Imports EmpAdminHelper.Sys
 
 Namespace A
-Partial Public Class TH
+Partial Public Class PlayerStatisticsWindow
     Private Statistic_Players As New clsStatistic_Player_Col
     Public Initial_Player_ID As Long
 

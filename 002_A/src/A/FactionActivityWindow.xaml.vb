@@ -10,7 +10,7 @@ Namespace A
 ''' <summary>
 ''' Shows faction activity, read on a worker thread while an overlay covers the window.
 ''' </summary>
-Public Class OD
+Public Class FactionActivityWindow
 	Private Delegate Sub DelDispatcher()
 	Private mFactionActivities As IEnumerable(Of BaseEntity)
 
