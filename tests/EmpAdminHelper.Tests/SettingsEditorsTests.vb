@@ -6,8 +6,8 @@ Imports Xunit
 
 ''' <summary>
 ''' The 001 rules that the settings and editor windows of 002 rest on and no other test covers: the settings
-''' window's lists of dedicated files (ZL), the grid save of one player's achievement rows (YE), and a remote slave's
-''' achievement edits (ZE, YE) and "run this entry now" (RL) reaching the master.
+''' window's lists of dedicated files (Win_Eah_Settings), the grid save of one player's achievement rows (wdPlayerAchievements_Auswahl), and a remote slave's
+''' achievement edits (wdAchievements_Auswahl, wdPlayerAchievements_Auswahl) and "run this entry now" (StartManualJobWindow) reaching the master.
 ''' </summary>
 <Collection("Store")>
 Public Class SettingsEditorsTests
@@ -95,7 +95,7 @@ Public Class SettingsEditorsTests
                 Assert.Equal({"Ann 12 True"}, da.GetAll.Cast(Of clsPlayerAchievement)().Select(Function(x) x.Player_Name & " " & x.Achievement & " " & x.Achieved))
             End Using
 
-            ' RL with Use_Synchronization: the master carries the entry out (here: close the tool).
+            ' StartManualJobWindow with Use_Synchronization: the master carries the entry out (here: close the tool).
             Synchronization.Run_TimeTable(New clsTimetable With {.Action = eTimetableAction.Close_Tool})
             WaitFor(Function() Closed = 1)
         Finally

@@ -161,7 +161,7 @@ Partial Public Class CB
                 If Sys.DStore.Config.Direct_Connect Then
                     If thisplayer.Online Then
 
-                        Dim WD_Rep As New PD
+                        Dim WD_Rep As New wdSetPlayerFactionRep
                         ' The player must be assigned before ShowDialog, because the dialog blocks
                         ' until it closes.
                         WD_Rep.P = thisplayer
@@ -206,7 +206,7 @@ Partial Public Class CB
     End Sub
 
     Private Sub mnuDevLogCreate_Click(sender As Object, e As RoutedEventArgs)
-        Dim wd As New TN With {.Owner = Me}
+        Dim wd As New DevLogCreateWindow With {.Owner = Me}
         wd.Show()
     End Sub
 
@@ -338,7 +338,7 @@ Partial Public Class CB
     Private Sub btnAchievements_Click(sender As Object, e As RoutedEventArgs)
         Try
 
-            Dim wd As New ZE With {.Owner = Me}
+            Dim wd As New wdAchievements_Auswahl With {.Owner = Me}
             wd.Show()
 
         Catch ex As Exception
@@ -350,7 +350,7 @@ Partial Public Class CB
     Private Sub btnPlayerAchievements_Click(sender As Object, e As RoutedEventArgs)
         Try
 
-            Dim wd As New YE With {.Owner = Me}
+            Dim wd As New wdPlayerAchievements_Auswahl With {.Owner = Me}
             wd.Show()
 
         Catch ex As Exception
@@ -379,14 +379,14 @@ Partial Public Class CB
     End Sub
 
     Private Sub btnOrigin_Click(sender As Object, e As RoutedEventArgs)
-        Dim wd As New JE
+        Dim wd As New wdOrigin_Mode
         wd.Owner = Me
         wd.Show()
     End Sub
 
     Private Sub btnIntegrityCheck_Click(sender As Object, e As RoutedEventArgs)
         ' No Owner is set, so this window stays independent of the main window.
-        Dim ui = New OE
+        Dim ui = New Win_IntegrityCheck
         ui.Show()
     End Sub
 
@@ -405,7 +405,7 @@ Partial Public Class CB
     Private Sub btnPlayerFamShareStats_Click(sender As Object, e As RoutedEventArgs)
         Try
 
-            Dim wd As New WL With {.Owner = Me}
+            Dim wd As New wdFamShare_Stats With {.Owner = Me}
             wd.Show()
 
         Catch ex As Exception
@@ -417,7 +417,7 @@ Partial Public Class CB
         Try
 
 
-            Dim wd As New VL With {.Owner = Me}
+            Dim wd As New wdSuspicious_Accounts With {.Owner = Me}
             wd.Show()
         Catch ex As Exception
 
@@ -428,7 +428,7 @@ Partial Public Class CB
     Private Sub btnPlayerExploitCheck_Click(sender As Object, e As RoutedEventArgs)
         Try
 
-            Dim wd As New PL With {.Owner = Me}
+            Dim wd As New wdExploit_Detection With {.Owner = Me}
             wd.Show()
         Catch ex As Exception
 
@@ -442,7 +442,7 @@ Partial Public Class CB
 
     Private Sub BtnOfflineJobs_OnClick(sender As Object, e As RoutedEventArgs)
         Try
-            Dim wd As New PH
+            Dim wd As New wdOffline_Jobs
             wd.Owner = Me
             wd.Show()
 
@@ -670,7 +670,7 @@ Partial Public Class CB
     Private Sub btnEvents_Click(sender As Object, e As RoutedEventArgs)
         Try
 
-            Dim wd As New WE With {.Owner = Me}
+            Dim wd As New wdEventeditor With {.Owner = Me}
             wd.Show()
 
         Catch ex As Exception
@@ -684,7 +684,7 @@ Partial Public Class CB
 
     Private Sub btnEinstellungen_Click(sender As Object, e As RoutedEventArgs)
         Try
-            Dim wd As New ZL With {.Owner = Me}
+            Dim wd As New Win_Eah_Settings With {.Owner = Me}
             With wd
                 .ShowDialog()
             End With
@@ -705,7 +705,7 @@ Partial Public Class CB
             Exit Sub
         End If
 
-        With New ZL With {.Owner = Me, .IsServerConfig = True}
+        With New Win_Eah_Settings With {.Owner = Me, .IsServerConfig = True}
             .ShowDialog()
         End With
 
@@ -743,7 +743,7 @@ Partial Public Class CB
             End If
         End If
 
-        With New YD With {.Owner = Me}
+        With New wdCrossServerEAH With {.Owner = Me}
             .ShowDialog()
         End With
 
@@ -751,7 +751,7 @@ Partial Public Class CB
 
     Private Sub btnAdminProfile_Click(sender As Object, e As RoutedEventArgs)
         Try
-            Dim ui = New NE() With {.Owner = Me}
+            Dim ui = New NewAdminProfile() With {.Owner = Me}
             ui.ShowDialog()
             ' This replaces the XAML binding to AdminProfile_Col with the collection from DStore.
             cmbAdminProfile.ItemsSource = Sys.DStore.AdminProfile_Col
@@ -786,7 +786,7 @@ Partial Public Class CB
                 Exit Sub
             End If
 
-            With New YN With {.Owner = Me}
+            With New wdPlayfields With {.Owner = Me}
                 .Show()
             End With
 

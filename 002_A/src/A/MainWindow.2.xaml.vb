@@ -410,7 +410,7 @@ Partial Public Class CB
                 Exit Function
             End If
 
-            Dim _win As New YL
+            Dim _win As New wdEditDedicated
             Dim _Msg As String = ""
 
             ' If the reload fails, the function returns False and skips the Init below.
@@ -460,7 +460,7 @@ Partial Public Class CB
         Try
 
 
-            Dim _win As New HE
+            Dim _win As New wdEditGameOptions
             Dim _Msg As String = ""
 
             If Not Sys.DStore.Reload_GameOptions(_Msg) Then

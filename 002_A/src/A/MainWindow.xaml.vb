@@ -687,7 +687,7 @@ Partial Public Class CB
     Private Sub mnuEditPlayerAchievements_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
         Try
             If dtgPlayer.SelectedItem Is Nothing Then Exit Sub
-            Dim Win As New YE
+            Dim Win As New wdPlayerAchievements_Auswahl
             Win.Owner = Me
             Win.Player = CType(dtgPlayer.SelectedItem, clsPlayer)
             ' Opened without blocking, so the main window stays usable.

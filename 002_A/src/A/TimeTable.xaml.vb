@@ -69,7 +69,7 @@ Public Class TimeTableWindow
                 End With
             End If
 
-            Dim newStartManualJob As New RL
+            Dim newStartManualJob As New StartManualJobWindow
             newStartManualJob.Use_Synchronization = Me.blnTempShow
             newStartManualJob.Timetable = TempJob
             newStartManualJob.Owner = Me

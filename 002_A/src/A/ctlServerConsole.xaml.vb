@@ -151,7 +151,7 @@ Public Class LE
     Private Sub BtnAlerts_OnClick(sender As Object, e As RoutedEventArgs)
         ' The alert window is only offered while the server chat list is shown.
         If Sys.ListUpdatesEnabled Then
-            Dim wd As New VH With {
+            Dim wd As New wdChatallarme With {
                 .delegate_AddChat = AddressOf Passe_an
             }
             wd.Update_ChatList(dtgChat.ItemsSource)

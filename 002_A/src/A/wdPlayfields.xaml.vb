@@ -14,7 +14,7 @@ Namespace A
     ''' Playfield admin window. Grid editing goes through dtgEdit, which is built on the lock key
     ''' GB.I(34654), and the same key is checked for the edit lock.
     ''' </summary>
-    Public Class YN
+    Public Class wdPlayfields
         Private Const LockTableName As String = "wdPlayfield"
 
         Private PlayfieldDataAccess As Playfield_DataAccess
@@ -432,7 +432,7 @@ Namespace A
         ''' </summary>
         Private Sub btnImport_Click(sender As Object, e As RoutedEventArgs)
             ' The import goes into this window's playfield access, so the grid shows it when H loads again.
-            Dim Fnstr As New MD() With {
+            Dim Fnstr As New PlayfieldImportWindow() With {
                 .Owner = Me,
                 .DataAccess = PlayfieldDataAccess
             }

@@ -1,5 +1,5 @@
 Namespace A
-    Public Class ZD
+    Public Class wdSR_Letzten_Bericht_Infos
 
         ''' <summary>
         ''' P is read only in Window_Loaded, so set it before the window is shown.
