@@ -8,7 +8,7 @@ Namespace A
 ''' <summary>
 ''' Spawns a structure again from one of the structure backups (Backup: Path_Backup\Structures\&lt;time&gt;\&lt;id&gt;,
 ''' with the structure's values in Entity.xml). The backups are listed newest first; with ID set only those that hold
-''' that structure, and only it is offered. The chosen structure gets its position in the warp dialog (XN) and is
+''' that structure, and only it is offered. The chosen structure gets its position in the warp dialog (WarpWindow) and is
 ''' spawned from its backup folder, as "Restore last version" does with the newest one.
 ''' </summary>
 Public Class BackupWindow
@@ -108,7 +108,7 @@ Public Class BackupWindow
             Dim MsgTitle As String = If(ParentWindow IsNot Nothing, ParentWindow.Title, Title)
 
             ' The position is entered in the warp dialog, as for the other spawns.
-            Dim wert As Boolean? = New XN With {.Item = Entry.Struct, .Owner = Me}.ShowDialog()
+            Dim wert As Boolean? = New WarpWindow With {.Item = Entry.Struct, .Owner = Me}.ShowDialog()
             If wert <> True Then Return
 
             ' A load failure aborts only on a slave tool. Otherwise the spawn request is sent anyway.

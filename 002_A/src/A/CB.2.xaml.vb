@@ -193,7 +193,7 @@ Partial Public Class CB
     Private Sub mnuLogs_Click(sender As Object, e As RoutedEventArgs)
         Try
             If dtgPlayer.SelectedItem Is Nothing Then Exit Sub
-            Dim newForm As New SL()
+            Dim newForm As New PlayerDossierWindow()
             newForm.Owner = Me
             newForm.Player = DirectCast(dtgPlayer.SelectedItem, clsPlayer)
             newForm.Show()
@@ -223,7 +223,7 @@ Partial Public Class CB
         Dim NewP As New clsPlayer
         Dim Bin As clsBinary_File
         Dim FI As String = ""
-        Dim NewFrom As CH
+        Dim NewFrom As PlayerWarpWindow
         Dim Center As New clsPlayer
 
         Try
@@ -237,7 +237,7 @@ Partial Public Class CB
                     End With
 
                 End If
-                NewFrom = New CH
+                NewFrom = New PlayerWarpWindow
                 NewFrom.Player = Center
                 NewFrom.Owner = Me
                 Dim b = NewFrom.ShowDialog
@@ -495,7 +495,7 @@ Partial Public Class CB
                 Exit Sub
             End If
 
-            Dim newForm As New WN()
+            Dim newForm As New PlayfieldMapWindow()
             newForm.PFName = DirectCast(dtgPlayfield.SelectedItem, clsOnlinePlayer).Playfield
             newForm.Owner = Me
             newForm.Show()

@@ -189,7 +189,7 @@ Partial Public Class CB
         For Each Value In Values
             Names.Add(Value.ToString())
         Next
-        Dim Index As Integer = IH.Request(Owner, Names, 0, Title & " - " & Text, "", Cancel)
+        Dim Index As Integer = wdEingabe_Combo.Request(Owner, Names, 0, Title & " - " & Text, "", Cancel)
         If Cancel OrElse Index < 0 Then
             Cancel = True
             Return Nothing

@@ -3,7 +3,7 @@ Imports System.Windows.Data
 
 Namespace A
 ''' <summary>
-''' The player-warnings list (PlayerWarningsWindow, and the dossier SL): a read-only grid of the rows its window gives it as
+''' The player-warnings list (PlayerWarningsWindow, and the dossier PlayerDossierWindow): a read-only grid of the rows its window gives it as
 ''' DataContext.
 ''' </summary>
 Public Class WG

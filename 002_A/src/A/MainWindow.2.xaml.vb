@@ -164,7 +164,7 @@ Partial Public Class CB
     End Sub
 
     Private Sub BtnPlayfieldMap_OnClick(sender As Object, e As RoutedEventArgs)
-        Dim _win As New WN With {
+        Dim _win As New PlayfieldMapWindow With {
             .Owner = Me
         }
         _win.Show()
@@ -225,7 +225,7 @@ Partial Public Class CB
     End Sub
 
     Private Sub btnCalculateAreaFile_Click(sender As Object, e As RoutedEventArgs)
-        Dim _win As New VN With {
+        Dim _win As New AreaFileWindow With {
             .Owner = Me
         }
         _win.Show()

@@ -3,7 +3,7 @@ Imports System.Windows.Media.Imaging
 
 Namespace A
 ''' <summary>
-''' The map images of the playfield map (WN). WN names them through NameOf(R.xxx); the images are not shipped, so
+''' The map images of the playfield map (PlayfieldMapWindow). PlayfieldMapWindow names them through NameOf(R.xxx); the images are not shipped, so
 ''' each one is the same blank (one transparent pixel) image.
 ''' </summary>
 Public Class R

@@ -90,7 +90,7 @@ Public Class Window_Event_Manager
   End Sub
 
   Private Sub btnSelectPlayfield_Click(sender As Object, e As RoutedEventArgs)
-    Me.P.Playfield = KD.Q(Me, Me.M_Playfields, Me.P.Playfield)
+    Me.P.Playfield = PlayfieldSelectWindow.Select(Me, Me.M_Playfields, Me.P.Playfield)
   End Sub
 
   Private Sub Fill_cmb_InventoryTemplates()

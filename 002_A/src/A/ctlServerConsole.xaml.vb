@@ -14,7 +14,7 @@ Namespace A
 ''' Sys.AppDispatcher.Invoke at Render priority. Invoke is synchronous, so the raising thread waits
 ''' until the UI update has finished.
 ''' </summary>
-Public Class LE
+Public Class ctlServerConsole
 
     Public Delegate Sub AddChatDelegate(Chat As clsChat)
 

@@ -14,7 +14,7 @@ Partial Public Class ucStructures
   Public ParentWindow As Window
 
   ''' <summary>
-  ''' What the hosting player window opens with selected (SL hands on its own StartItem).
+  ''' What the hosting player window opens with selected (PlayerDossierWindow hands on its own StartItem).
   ''' </summary>
   Public StartItem As clsStart_Item
 
@@ -179,7 +179,7 @@ Partial Public Class ucStructures
       xSt.Rotation.y = oSt.Rotation.y
       xSt.Rotation.z = oSt.Rotation.z
       ' A True result from ShowDialog continues with the edited copy.
-      Dim wert As Boolean? = New XN With {.Item = xSt, .Owner = Me.ParentWindow}.ShowDialog()
+      Dim wert As Boolean? = New WarpWindow With {.Item = xSt, .Owner = Me.ParentWindow}.ShowDialog()
       If wert = False Then Return
       If Not Sys.Sys.TMD_Server.LoadPlayfieldAndWait(oSt.Playfield) OrElse
          Not Sys.Sys.TMD_Server.LoadPlayfieldAndWait(xSt.Playfield) Then
@@ -380,7 +380,7 @@ Partial Public Class ucStructures
     Dim struct As New clsStructure
     struct.Typ = eStruct_Type.Hand_Add
 
-    Dim wd As New BL With {.P = struct, .Owner = Me.ParentWindow}
+    Dim wd As New BeliebigerStruktur With {.P = struct, .Owner = Me.ParentWindow}
 
     If wd.ShowDialog() = True Then
       ' A load failure aborts only on a slave tool. Otherwise the spawn request is sent anyway.
@@ -419,7 +419,7 @@ Partial Public Class ucStructures
 
           ' Here the grid item itself is passed as Entity. Whatever the dialog changes on it lands
           ' on the listed structure and is then used by EntitySpawn.
-          Dim wert As Boolean? = New XN With {.Item = oSt, .Owner = Me.ParentWindow}.ShowDialog()
+          Dim wert As Boolean? = New WarpWindow With {.Item = oSt, .Owner = Me.ParentWindow}.ShowDialog()
           If wert = False Then Return
 
           If Sys.Sys.TMD_Server.EntitySpawn(oSt, src) Then
@@ -466,7 +466,7 @@ Partial Public Class ucStructures
 
           If MsgBox("Restore the last saved information of this structure? Existing structures will stay just where they are. No changes will be done on them.", MsgBoxStyle.YesNo, "Restore previous Version") = MsgBoxResult.No Then Return
 
-          Dim wert As Boolean? = New XN With {.Item = oSt, .Owner = Me.ParentWindow}.ShowDialog()
+          Dim wert As Boolean? = New WarpWindow With {.Item = oSt, .Owner = Me.ParentWindow}.ShowDialog()
           If wert = False Then Return
 
           Synchronization.Request_RestoreLastStructure(oSt.ID, oSt.Playfield, oSt.Coordinates)
@@ -496,7 +496,7 @@ Partial Public Class ucStructures
                      MsgBoxStyle.OkOnly, "Select XML file with structure configuration")
     Dim struct As New clsStructure
     struct.Typ = eStruct_Type.Hand_Add
-    Dim wd As New UL() With {.P = struct, .Owner = Me.ParentWindow}
+    Dim wd As New InputWindow_StructureFile() With {.P = struct, .Owner = Me.ParentWindow}
 
     If wd.ShowDialog() = True Then
       If wd.Blueprint <> "" Then
@@ -777,7 +777,7 @@ Partial Public Class ucStructures
     Try
       If dtgBuilding.SelectedItem Is Nothing Then Return
 
-      Dim Plr = AL.F()
+      Dim Plr = ChoosePrivateWindow.ChoosePlayer()
       ' A player with a default ID ends here, with nothing changed.
       If Plr.ID = Nothing Then Return
 

@@ -11,7 +11,7 @@ Public Class wdChatallarme
         Sys.DStore.WindowSize_Col.Load(Me)
     End Sub
 
-    Public Property delegate_AddChat As LE.AddChatDelegate
+    Public Property delegate_AddChat As ctlServerConsole.AddChatDelegate
 
     Public Sub Update_ChatList(ChatClass As clsChat_Col)
 

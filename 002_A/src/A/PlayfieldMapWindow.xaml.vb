@@ -9,7 +9,7 @@ Imports System.Windows.Shapes
 Imports EmpAdminHelper
 
 Namespace A
-Public Class WN
+Public Class PlayfieldMapWindow
 
     Private Delegate Sub Update_Map()
     Public PFName As String = ""
@@ -52,7 +52,7 @@ Public Class WN
     End Sub
 
     Private Sub btnSelectPlayfield_Click(sender As Object, e As RoutedEventArgs)
-        PFName = KD.Q(Me, MultiplySlider, PFName)
+        PFName = PlayfieldSelectWindow.Select(Me, MultiplySlider, PFName)
         txtPlayfield.Text = PFName
 
         btnRefresh_Click(sender, e)

@@ -3,7 +3,7 @@ Imports EmpAdminHelper
 Imports EmpAdminHelper.SL_Constant
 
 Namespace A
-Public Class VN
+Public Class AreaFileWindow
     Inherits System.Windows.Window
 
     Public Coordinates As New clsCoordinates

@@ -6,7 +6,7 @@ Namespace A
 ''' resource name, the result is the selected item. The caller reads Combo_Neue_Auswahl after
 ''' ShowDialog.
 ''' </summary>
-Public Class IH
+Public Class wdEingabe_Combo
     Dim _Titel As String
     Dim _Combo_Aktuelle_Auswahl As Integer
 
@@ -43,7 +43,7 @@ Public Class IH
     ''' </summary>
     Public Shared Function Request(owner As Windows.Window, AktuelleAuswahl As Integer, Titel As String, Ressource As String, Optional ByRef Cancel As Boolean = False) As Integer
         Dim res As Integer = 0
-        Dim cDialog As New IH(AktuelleAuswahl, Titel, Ressource)
+        Dim cDialog As New wdEingabe_Combo(AktuelleAuswahl, Titel, Ressource)
         cDialog.Owner = owner
 
         If cDialog.ShowDialog() = True Then
@@ -62,7 +62,7 @@ Public Class IH
     ''' </summary>
     Public Shared Function Request(owner As Windows.Window, ListItem As List(Of String), AktuelleAuswahl As Integer, Titel As String, Ressource As String, Optional ByRef Cancel As Boolean = False) As Integer
         Dim res As Integer = 0
-        Dim cDialog As New IH(ListItem, AktuelleAuswahl, Titel)
+        Dim cDialog As New wdEingabe_Combo(ListItem, AktuelleAuswahl, Titel)
         cDialog.Owner = owner
 
         If cDialog.ShowDialog() = True Then

@@ -9,7 +9,7 @@ Namespace A
 ''' Shows one player's logs in eight panels. Player must be set before the window loads, or nothing
 ''' is fetched or shown.
 ''' </summary>
-Public Class SL
+Public Class PlayerDossierWindow
     Public StartItem As clsStart_Item
     Public Player As clsPlayer = Nothing
     Private Property PlayerActivity_Col As IEnumerable(Of clsPlayerActivity)

@@ -3,7 +3,7 @@ Imports EmpAdminHelper
 Imports EmpAdminHelper.SL_Constant
 
 Namespace A
-Public Class XN
+Public Class WarpWindow
     Inherits System.Windows.Window
 
     Public Item As clsStructure
@@ -78,7 +78,7 @@ Public Class XN
 #End Region
 
     Private Sub btnSelectPlayfield_Click(sender As Object, e As RoutedEventArgs)
-        Item.Playfield = KD.Q(Me, aPlayfields, Item.Playfield)
+        Item.Playfield = PlayfieldSelectWindow.Select(Me, aPlayfields, Item.Playfield)
     End Sub
 End Class
 End Namespace

@@ -2,7 +2,7 @@ Imports System.Windows
 Imports EmpAdminHelper
 
 Namespace A
-Public Class XL
+Public Class ForcedPlayfieldWindow
 	Public Parent As Window
 	Public Item As clsPlayer
 
@@ -25,7 +25,7 @@ Public Class XL
 
 	Private Sub btnSelectPlayfield_Click(sender As Object, e As RoutedEventArgs)
 		' Item must be set before this click.
-		Item.Forced_Playfield = KD.Q(Me, mPlayfields, Item.Forced_Playfield)
+		Item.Forced_Playfield = PlayfieldSelectWindow.Select(Me, mPlayfields, Item.Forced_Playfield)
 	End Sub
 End Class
 End Namespace

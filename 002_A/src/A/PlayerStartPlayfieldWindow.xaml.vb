@@ -5,7 +5,7 @@ Imports EmpAdminHelper
 Imports EmpAdminHelper.Sys
 
 Namespace A
-Partial Public Class QH
+Partial Public Class PlayerStartPlayfieldWindow
     Public Player As clsPlayer
     Private Playfields As List(Of String) = Playfield_DataAccess.GetPlayfields_s
 
@@ -31,7 +31,7 @@ Partial Public Class QH
     Private Sub btnSelectPlayfield_Click(sender As Object, e As RoutedEventArgs)
         ' The passed player is changed directly, so the new start playfield stays set whatever
         ' DialogResult becomes.
-        Player.Playfield_Start = KD.Select(Me, Playfields, Player.Playfield_Start)
+        Player.Playfield_Start = PlayfieldSelectWindow.Select(Me, Playfields, Player.Playfield_Start)
     End Sub
 End Class
 End Namespace

@@ -2,7 +2,7 @@ Imports System.Windows
 Imports EmpAdminHelper
 
 Namespace A
-Public Class UL
+Public Class InputWindow_StructureFile
     Public P As clsStructure
     Private PList As List(Of String) = Playfield_DataAccess.GetPlayfields_s
 
@@ -80,7 +80,7 @@ Public Class UL
     End Sub
 
     Private Sub btnSelectPlayfield_Click(sender As Object, e As RoutedEventArgs)
-        P.Playfield = KD.Q(Me, PList, P.Playfield)
+        P.Playfield = PlayfieldSelectWindow.Select(Me, PList, P.Playfield)
     End Sub
 End Class
 End Namespace

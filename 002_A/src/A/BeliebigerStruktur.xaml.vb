@@ -4,7 +4,7 @@ Imports Microsoft.Win32
 Imports EmpAdminHelper
 
 Namespace A
-Partial Public Class BL
+Partial Public Class BeliebigerStruktur
     ''' <summary>
     ''' Must be set before the dialog is shown; it is used without a null check and becomes the
     ''' DataContext.
@@ -59,7 +59,7 @@ Partial Public Class BL
         End If
     End Sub
     Private Sub btnSelectPlayfield_Click(sender As Object, e As RoutedEventArgs)
-        P.Playfield = KD.Q(Me, Playfields, P.Playfield)
+        P.Playfield = PlayfieldSelectWindow.Select(Me, Playfields, P.Playfield)
     End Sub
 End Class
 End Namespace

@@ -8,11 +8,11 @@ Namespace A
 ''' Time-of-day box in overwrite mode on the text "hh:mm:ss": digits sit at positions 0-1, 3-4 and
 ''' 6-7, colons at 2 and 5. Every change raises Date_Changed.
 ''' </summary>
-Public Class ZK
+Public Class ctlTimePicker
     Public Delegate Sub YK()
     Public Event Date_Changed As YK
-    Public Shared ReadOnly SelectedDateProperty As DependencyProperty = DependencyProperty.Register(GB.I(10171), GetType(Date), GetType(ZK))
-    Public Shared ReadOnly Date_Visibility As DependencyProperty = DependencyProperty.Register(GB.I(10196), GetType(Visibility), GetType(ZK))
+    Public Shared ReadOnly SelectedDateProperty As DependencyProperty = DependencyProperty.Register(GB.I(10171), GetType(Date), GetType(ctlTimePicker))
+    Public Shared ReadOnly Date_Visibility As DependencyProperty = DependencyProperty.Register(GB.I(10196), GetType(Visibility), GetType(ctlTimePicker))
 
     Public Property SelectedDate As Date
         Get

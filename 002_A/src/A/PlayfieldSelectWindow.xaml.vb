@@ -3,13 +3,13 @@ Imports System.Windows.Input
 
 Namespace A
 ''' <summary>
-''' Picks one entry (a playfield) from a list: KD.Q and KD.Select open it over the calling window and give the
+''' Picks one entry (a playfield) from a list: PlayfieldSelectWindow.Select opens it over the calling window and gives the
 ''' chosen entry, or the current one when nothing was chosen.
 ''' </summary>
-Public Class KD
+Public Class PlayfieldSelectWindow
 
-    Public Shared Function Q(Owner As Window, Entries As List(Of String), Current As String) As String
-        Dim Picker As New KD With {.Owner = Owner}
+    Public Shared Function [Select](Owner As Window, Entries As List(Of String), Current As String) As String
+        Dim Picker As New PlayfieldSelectWindow With {.Owner = Owner}
         Picker.lstEntries.ItemsSource = Entries
         Picker.lstEntries.SelectedItem = Current
         If Picker.lstEntries.SelectedItem IsNot Nothing Then Picker.lstEntries.ScrollIntoView(Picker.lstEntries.SelectedItem)
@@ -18,10 +18,6 @@ Public Class KD
             Return CStr(Picker.lstEntries.SelectedItem)
         End If
         Return Current
-    End Function
-
-    Public Shared Function [Select](Owner As Window, Entries As List(Of String), Current As String) As String
-        Return Q(Owner, Entries, Current)
     End Function
 
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)

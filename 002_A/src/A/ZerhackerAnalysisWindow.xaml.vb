@@ -5,7 +5,7 @@ Imports System.Windows.Threading
 Imports EmpAdminHelper
 
 Namespace A
-Public Class QL
+Public Class ZerhackerAnalysisWindow
     Public P As Window
     Private Delegate Sub UpTDelegate()
     Private StructureList As List(Of clsStructure)

@@ -2,7 +2,7 @@ Imports System.Windows
 Imports EmpAdminHelper
 
 Namespace A
-Public Class AL
+Public Class ChoosePrivateWindow
     Public P As New clsPlayer
 
     Sub New()
@@ -17,8 +17,8 @@ Public Class AL
     ''' Returns the selected player when the dialog is confirmed, otherwise a new empty clsPlayer,
     ''' so callers never get Nothing.
     ''' </summary>
-    Public Shared Function F() As clsPlayer
-        Dim ddFeld As New AL
+    Public Shared Function ChoosePlayer() As clsPlayer
+        Dim ddFeld As New ChoosePrivateWindow
         If ddFeld.ShowDialog Then
             Return ddFeld.P
         Else

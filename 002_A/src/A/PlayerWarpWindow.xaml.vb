@@ -10,7 +10,7 @@ Imports EmpAdminHelper.Sys
 
 
 Namespace A
-Partial Public Class CH
+Partial Public Class PlayerWarpWindow
     Public Player As clsPlayer
     Private PlayfieldString As List(Of String) = Playfield_DataAccess.GetPlayfields_s
     Private Property Structure_Col As IEnumerable(Of clsStructure)
@@ -124,7 +124,7 @@ Partial Public Class CH
     End Sub
 
     Private Sub btnSelectPlayfield_Click(sender As Object, e As RoutedEventArgs)
-        Player.Playfield = KD.Select(Me, PlayfieldString, Player.Playfield)
+        Player.Playfield = PlayfieldSelectWindow.Select(Me, PlayfieldString, Player.Playfield)
     End Sub
 
     ''' <summary>

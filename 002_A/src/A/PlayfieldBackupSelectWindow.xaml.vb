@@ -3,7 +3,7 @@ Imports System.Windows
 Imports EmpAdminHelper
 
 Namespace A
-Public Class TL
+Public Class PlayfieldBackupSelectWindow
     Public P As Window
     Public OrgPlayfield As String = ""
     Public NewPlayfield As String = ""
