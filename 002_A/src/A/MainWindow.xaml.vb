@@ -11,7 +11,7 @@ Imports EmpAdminHelper.GameFile
 Imports EmpAdminHelper.Player_Edit
 
 Namespace A
-Partial Public Class CB
+Partial Public Class MainWindow
     Inherits Window
 
     Private V As String

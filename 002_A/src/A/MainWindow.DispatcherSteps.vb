@@ -3,7 +3,7 @@ Imports EmpAdminHelper
 Imports EmpAdminHelper.RAMModul
 
 Namespace A
-Partial Public Class CB
+Partial Public Class MainWindow
     Inherits System.Windows.Window
 
 #Region "Fields"

@@ -2,7 +2,7 @@ Imports Microsoft.Win32
 Imports YamlIO
 
 Namespace A
-Partial Public Class CB
+Partial Public Class MainWindow
     Inherits System.Windows.Window
 
     ''' <summary>

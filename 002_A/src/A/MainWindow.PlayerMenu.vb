@@ -3,7 +3,7 @@ Imports System.Windows.Controls
 Imports EmpAdminHelper
 
 Namespace A
-Partial Public Class CB
+Partial Public Class MainWindow
     Inherits Window
 
     ''' <summary>

@@ -3,7 +3,7 @@ Imports System.Windows
 
 Namespace A
 '### various control buttons -> central class.
-Partial Public Class CB
+Partial Public Class MainWindow
 	Inherits System.Windows.Window
 
 End Class

@@ -5,7 +5,7 @@ Imports EmpAdminHelper
 Namespace A
 
 
-Partial Public Class CB
+Partial Public Class MainWindow
     Inherits Window
 
 

@@ -7,7 +7,7 @@ Imports EmpAdminHelper
 Imports WELLEVAN
 
 Namespace A
-Partial Public Class CB
+Partial Public Class MainWindow
     Inherits Window
 
 #Region "Fields"

@@ -9,7 +9,7 @@ Namespace A
 ''' selection, the value and text prompts, the list refreshes after a pause or a reload, the language and the
 ''' inventory edit of the top menu.
 ''' </summary>
-Partial Public Class CB
+Partial Public Class MainWindow
     Inherits Window
 
     ''' <summary>The work Automation hands to the window's dispatcher (Automation_Execute).</summary>

@@ -2,7 +2,7 @@ Imports System.Windows.Controls
 Imports EmpAdminHelper
 
 Namespace A
-Partial Public Class CB
+Partial Public Class MainWindow
     Inherits System.Windows.Window
 
 #Region "Vars"
@@ -32,7 +32,7 @@ Partial Public Class CB
 
 
     ''' <summary>
-    ''' InitializeComponent loads the XAML (Wnd_MainWindow.xaml) and connects the named elements, so
+    ''' InitializeComponent loads the XAML (MainWindow.xaml) and connects the named elements, so
     ''' every control field, which the compiled XAML declares, stays Nothing until it returns. Any code
     ''' that touches a control must run after this call.
     ''' </summary>
