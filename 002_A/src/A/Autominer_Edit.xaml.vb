@@ -7,20 +7,20 @@ Public Class Autominer_Edit
 	Private acc As Autominer_DataAccess
 	Private Const LockTableName As String = "wdAutoMiner"
 
-	Private WithEvents dtgEdit As WK
+	Private WithEvents dtgEdit As DataGridEditor
 	Public ShowOnlyPlayer As Long = 0
 
 	Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
 		Sys.DStore.WindowSize_Col.Load(Me, "")
 
 		acc = New Autominer_DataAccess
-		dtgEdit = New WK(Me, acc, LockTableName, dtgAutoMiner, txtOverlay)
+		dtgEdit = New DataGridEditor(Me, acc, LockTableName, dtgAutoMiner, txtOverlay)
 
 		' Without the table lock, or in remote slave mode, both the grid and the editor are made
 		' read-only so neither can write.
 		If Not dtgEdit.CheckLock() OrElse Sys.DStore.Config.Is_Remote_Slave_Tool Then
 			dtgAutoMiner.IsReadOnly = True
-			dtgEdit.C = False
+			dtgEdit.CanEdit = False
 		End If
 
 		' The title is changed only when filtering by a player; otherwise the XAML title stays.
@@ -28,7 +28,7 @@ Public Class Autominer_Edit
 			Set_Title()
 		End If
 
-		Dim res = dtgEdit.H()
+		Dim res = dtgEdit.LoadData()
 	End Sub
 
 	Private Sub Set_Title(Optional Extra As String = "")
@@ -39,20 +39,20 @@ Public Class Autominer_Edit
 	End Sub
 
 #Region "Load / Save  / Refresh Data"
-	Private Sub Col_OnReload(ByRef Success As Boolean) Handles dtgEdit.K
+	Private Sub Col_OnReload(ByRef Success As Boolean) Handles dtgEdit.LoadValues
 		If Sys.DStore.Config.Is_Remote_Slave_Tool Then
 			' In remote mode the grid is filled from Sys.tempAM after the fetch, and the local
 			' access object is never queried.
 			Dim res = CType(Sys.TMD_Server, SyncClientHandler).Get_Data(Sync.eDataExchange.Autominer, Nothing)
-			dtgEdit.P = Sys.tempAM
+			dtgEdit.Data = Sys.tempAM
 			Success = True
 			Exit Sub
 		End If
 		' ShowOnlyPlayer 0 means all entries.
 		If ShowOnlyPlayer <> 0 Then
-			dtgEdit.P = acc.GetPlayer(ShowOnlyPlayer)
+			dtgEdit.Data = acc.GetPlayer(ShowOnlyPlayer)
 		Else
-			dtgEdit.P = acc.GetAll
+			dtgEdit.Data = acc.GetAll
 		End If
 		Success = True
 	End Sub
@@ -60,24 +60,24 @@ Public Class Autominer_Edit
 
 	Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
 		Sys.DStore.WindowSize_Col.Save(Me, "")
-		dtgEdit.N()
+		dtgEdit.SaveChanges()
 		Close()
 	End Sub
 
 	Private Sub Window_Closed(sender As Object, e As EventArgs)
-		dtgEdit.L()
+		dtgEdit.Unload()
 
-		' Setting a WithEvents field to Nothing detaches its K handler.
+		' Setting a WithEvents field to Nothing detaches its LoadValues handler.
 		dtgEdit = Nothing
 	End Sub
 
 	Private Sub btnRemoveAll_Click(sender As Object, e As RoutedEventArgs)
-		If dtgEdit.C = False Then Exit Sub
+		If dtgEdit.CanEdit = False Then Exit Sub
 		If MsgBox("Remove all Entries?", MsgBoxStyle.YesNo, Title) <> MsgBoxResult.Yes Then Exit Sub
 
 		Dim res = acc.RemoveAll()
 
-		Dim t = dtgEdit.H
+		Dim t = dtgEdit.LoadData
 	End Sub
 
 	Private Sub btnCheckNames_Click(sender As Object, e As RoutedEventArgs)
@@ -85,7 +85,7 @@ Public Class Autominer_Edit
 		If Sys.DStore.Config.Is_Slave_Tool Then
 			Exit Sub 'no need to access data!
 		End If
-		If dtgEdit.C = False Then Exit Sub
+		If dtgEdit.CanEdit = False Then Exit Sub
 
 		If MsgBox("Gather latest player names from database? This will change entries under certain conditions!", MsgBoxStyle.YesNo, Title) <> MsgBoxResult.Yes Then Exit Sub
 
@@ -103,7 +103,7 @@ Public Class Autominer_Edit
 		' data.
 		acc.SaveChanges()
 
-		dtgEdit.H()
+		dtgEdit.LoadData()
 	End Sub
 End Class
 End Namespace

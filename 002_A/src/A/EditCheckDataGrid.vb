@@ -3,7 +3,7 @@ Imports System.Windows.Controls
 
 Namespace A
 ''' <summary>
-''' A data grid that can tell whether one of its rows is being edited (the grid editor WK asks before it deletes
+''' A data grid that can tell whether one of its rows is being edited (the grid editor DataGridEditor asks before it deletes
 ''' rows with the Delete key). Moved here from ManagingCtrlsAC.xaml.vb so it builds on its own.
 ''' </summary>
 Public Class EditCheckDataGrid

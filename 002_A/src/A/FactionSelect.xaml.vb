@@ -10,7 +10,7 @@ Public Class FactionSelect
     Public [Single] As Boolean = False
     Private DataAccess As Faction_DataAccess
     Private Const LockTableName As String = "wdFactions"
-    Private WithEvents dtgEdit As WK
+    Private WithEvents dtgEdit As DataGridEditor
     Private Statistic_Player_Col As clsStatistic_Player_Col
 
     ''' <summary>
@@ -33,14 +33,14 @@ Public Class FactionSelect
     Private Sub Window_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         DStore.WindowSize_Col.Load(Me, "")
         DataAccess = New Faction_DataAccess
-        dtgEdit = New WK(Me, DataAccess, LockTableName, dtgFaction, txtOverlay)
+        dtgEdit = New DataGridEditor(Me, DataAccess, LockTableName, dtgFaction, txtOverlay)
         ' A lock held elsewhere, or a remote slave tool, makes the grid read-only (the test read the other way
         ' round: CheckLock is True when this window took the lock).
         If dtgEdit.CheckLock() = False OrElse DStore.Config.Is_Remote_Slave_Tool Then
             dtgFaction.IsReadOnly = True
-            dtgEdit.C = False
+            dtgEdit.CanEdit = False
         End If
-        Dim r = dtgEdit.H
+        Dim r = dtgEdit.LoadData
         cntPlayer.Fenster = Me
         cntPlayer.FullColumnVisible = Visibility.Hidden
     End Sub
@@ -59,7 +59,7 @@ Public Class FactionSelect
             End If
         Catch ex As Exception
         End Try
-        dtgEdit.N()
+        dtgEdit.SaveChanges()
         ' WPF only allows DialogResult on a window opened with ShowDialog, so Single mode has to
         ' close the window instead.
         If [Single] = True Then
@@ -102,8 +102,8 @@ Public Class FactionSelect
 
     Private Sub mnuRemoveFromlist_Click(sender As Object, e As RoutedEventArgs)
         Try
-            ' A read-only window (C False) saves nothing in N, so it removes nothing either.
-            If dtgEdit.C = False Then Exit Sub
+            ' A read-only window (CanEdit False) saves nothing in SaveChanges, so it removes nothing either.
+            If dtgEdit.CanEdit = False Then Exit Sub
             If dtgFaction.SelectedItems IsNot Nothing Then
                 If MsgBox(GB.I(34323), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     ' The rows are read from a copy of the selection, because the selection can

@@ -10,7 +10,7 @@ Public Class Window_Event_Manager
   Public P As clsEvent
 
   Private M_Dao As Event_Position_DataAccess                    ' Unique instance for each event detail.
-  Private WithEvents dtgEdit_Positions As WK
+  Private WithEvents dtgEdit_Positions As DataGridEditor
   Private Const LockTableName As String = "wdEvent_Edit"
 
   Private M_Playfields As List(Of String) = Playfield_DataAccess.GetPlayfields_s
@@ -25,9 +25,9 @@ Public Class Window_Event_Manager
     ' stays disabled.
     If Me.P.Key <> 0 Then
       Me.M_Dao = New Event_Position_DataAccess()
-      Me.dtgEdit_Positions = New WK(Me, Me.M_Dao, LockTableName, Me.dtgEvents_Positions, Me.txtOverlay)
+      Me.dtgEdit_Positions = New DataGridEditor(Me, Me.M_Dao, LockTableName, Me.dtgEvents_Positions, Me.txtOverlay)
 
-      Dim T As System.Threading.Tasks.Task = Me.dtgEdit_Positions.H()
+      Dim T As System.Threading.Tasks.Task = Me.dtgEdit_Positions.LoadData()
     Else ' No event yet.
       Me.dtgEvents_Positions.IsEnabled = False
       Me.dtgEvents_Positions.IsReadOnly = True
@@ -39,8 +39,8 @@ Public Class Window_Event_Manager
 
   Private Sub Window_Closed(sender As Object, e As EventArgs)
     If Not Me.dtgEdit_Positions Is Nothing Then
-      Me.dtgEdit_Positions.N()
-      Me.dtgEdit_Positions.L()
+      Me.dtgEdit_Positions.SaveChanges()
+      Me.dtgEdit_Positions.Unload()
       Me.dtgEdit_Positions = Nothing
     End If
   End Sub
@@ -49,20 +49,20 @@ Public Class Window_Event_Manager
     DStore.WindowSize_Col.Save(Me)
 
     If Not Me.dtgEdit_Positions Is Nothing Then
-      Me.dtgEdit_Positions.N()
+      Me.dtgEdit_Positions.SaveChanges()
     End If
     Me.DialogResult = True
   End Sub
 
   ' The dtgEvents_Positions will not yet have an object to work with as the event yet does not exist. 
-  Private Sub Preload_Target(ByRef Handled As Boolean) Handles dtgEdit_Positions.K
-    Me.dtgEdit_Positions.P = Me.M_Dao.Get_Event(Me.P.Key)
+  Private Sub Preload_Target(ByRef Handled As Boolean) Handles dtgEdit_Positions.LoadValues
+    Me.dtgEdit_Positions.Data = Me.M_Dao.Get_Event(Me.P.Key)
     Handled = True
   End Sub
 
-  Private Sub PreSave_Targets() Handles dtgEdit_Positions.D
-    If Not Me.dtgEdit_Positions.P Is Nothing Then
-      For Each Pos As clsEvent_Position In Me.dtgEdit_Positions.P
+  Private Sub PreSave_Targets() Handles dtgEdit_Positions.SaveValues
+    If Not Me.dtgEdit_Positions.Data Is Nothing Then
+      For Each Pos As clsEvent_Position In Me.dtgEdit_Positions.Data
         ' Positions added while editing still have Event_ID 0 and receive this event's key before
         ' saving.
         If Pos.Event_ID = 0 Then

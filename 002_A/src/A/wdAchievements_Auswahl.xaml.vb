@@ -10,29 +10,29 @@ Public Class wdAchievements_Auswahl
 
     Dim Data_DA As Achievement_DataAccess
     Private Const LockTableName As String = "wdAchievements"
-    Private WithEvents dtgEdit As WK 'DataGridController
+    Private WithEvents dtgEdit As DataGridEditor 'DataGridController
 
     Private Sub Window_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         With DStore.WindowSize_Col
             .Load(Me)
 
             Data_DA = New Achievement_DataAccess
-            dtgEdit = New WK(Me, Data_DA, LockTableName, dtgDaten, txtOverlay)
+            dtgEdit = New DataGridEditor(Me, Data_DA, LockTableName, dtgDaten, txtOverlay)
 
             If dtgEdit.CheckLock() = False Then
                 dtgDaten.IsReadOnly = True
-                dtgEdit.C = False
+                dtgEdit.CanEdit = False
             End If
 
-            dtgEdit.H()
+            dtgEdit.LoadData()
         End With
     End Sub
 
     ''' <summary>
-    ''' The grid's data request (K, raised on the loading task before the rows are read): a remote slave first
+    ''' The grid's data request (LoadValues, raised on the loading task before the rows are read): a remote slave first
     ''' fetches the achievements from its master.
     ''' </summary>
-    Public Sub Refresh_dtgEdit(ByRef ret As Boolean) Handles dtgEdit.K
+    Public Sub Refresh_dtgEdit(ByRef ret As Boolean) Handles dtgEdit.LoadValues
         If DStore.Config.Is_Remote_Slave_Tool = True Then
             TMD_Server.Get_Data(Sync.eDataExchange.Achievement, DateTime.MinValue)
         End If
@@ -41,17 +41,17 @@ Public Class wdAchievements_Auswahl
 
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
         DStore.WindowSize_Col.Save(Me, "")
-        dtgEdit.N()
+        dtgEdit.SaveChanges()
 
         If DStore.Config.Is_Remote_Slave_Tool = True Then
-            Synchronization.Exchange_Achievements(dtgEdit.P, 0, 0)
+            Synchronization.Exchange_Achievements(dtgEdit.Data, 0, 0)
         End If
 
         Me.Close()
     End Sub
 
     Private Sub Window_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
-        dtgEdit.L()
+        dtgEdit.Unload()
         dtgEdit = Nothing
     End Sub
 End Class

@@ -13,7 +13,7 @@ Namespace A
 
         Const LockTableName As String = "wdCrossServer_Config"
 
-        Dim WithEvents dtgEdit As WK
+        Dim WithEvents dtgEdit As DataGridEditor
 
 #End Region
 
@@ -27,19 +27,19 @@ Namespace A
             DA = New CrossServer_Config_DataAccess With {
                 .ForeFrom = Me
                 }
-            Me.dtgEdit = New WK(Me, DA, LockTableName, Me.dtgDaten, Me.txtOverlay)
+            Me.dtgEdit = New DataGridEditor(Me, DA, LockTableName, Me.dtgDaten, Me.txtOverlay)
 
             '*** Kann ich die Daten verändern?
             If Me.dtgEdit.CheckLock() = False OrElse Sys.DStore.Config.Is_Remote_Slave_Tool = False Then
                 Me.dtgDaten.IsReadOnly = True ''*** Dann KEINEN Zugriff erlauben
-                Me.dtgEdit.C = False
+                Me.dtgEdit.CanEdit = False
             End If
 
-            ' The Task from H is not awaited, so loading continues after Loaded returns.
-            Dim Ret As System.Threading.Tasks.Task = Me.dtgEdit.H
+            ' The Task from LoadData is not awaited, so loading continues after Loaded returns.
+            Dim Ret As System.Threading.Tasks.Task = Me.dtgEdit.LoadData
         End Sub
 
-        Public Sub G(ByRef Err As Boolean) Handles dtgEdit.K
+        Public Sub dtgEdit_LoadValues(ByRef Err As Boolean) Handles dtgEdit.LoadValues
 
             If Sys.DStore.Config.Is_Remote_Slave_Tool = True Then
                 ' New DateTime is DateTime.MinValue. Err is never set here.
@@ -53,11 +53,11 @@ Namespace A
             ''*** Fenstergröße speichern
             Sys.DStore.WindowSize_Col.Save(Me)
 
-            ' With sync inactive, no folders are created and N is not called before the window
+            ' With sync inactive, no folders are created and SaveChanges is not called before the window
             ' closes.
             If Sys.DStore.Config.Sync_Type <> eSyncType.None_Active Then
 
-                For Each Con As clsCrossServer_Config In Me.dtgEdit.P
+                For Each Con As clsCrossServer_Config In Me.dtgEdit.Data
                     If Con.InPath <> "" And Con.InPath <> GB.I(15440) Then ''***.\Cross_Exports
                         If IO.Directory.Exists(Con.InPath) = False Then
                             Dim Di As IO.DirectoryInfo = IO.Directory.CreateDirectory(Con.InPath)
@@ -65,16 +65,16 @@ Namespace A
                     End If
                 Next
 
-                Me.dtgEdit.N()
+                Me.dtgEdit.SaveChanges()
             End If
 
             Me.Close()
         End Sub
 
         Private Sub Window_Closed(sender As System.Object, e As System.EventArgs)
-            ' Closed also fires when the window is closed from the title bar, so L is reached on
+            ' Closed also fires when the window is closed from the title bar, so Unload is reached on
             ' every close path.
-            Me.dtgEdit.L()
+            Me.dtgEdit.Unload()
             Me.dtgEdit = Nothing
         End Sub
 

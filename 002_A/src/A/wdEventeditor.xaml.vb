@@ -13,10 +13,10 @@ Namespace A
 #Region "Daten"
 
         ''' <summary>
-        ''' WithEvents attaches the K, D and E handlers below.
+        ''' WithEvents attaches the LoadValues, SaveValues and DisplayValues handlers below.
         ''' </summary>
-        Private WithEvents dtgEdit_Events As WK
-        Private WithEvents dtgEdit_Applications As WK
+        Private WithEvents dtgEdit_Events As DataGridEditor
+        Private WithEvents dtgEdit_Applications As DataGridEditor
 
         Private Event_DA As Event_DataAccess
         Private Event_Hist_DA As Event_Historie_DataAccess
@@ -35,7 +35,7 @@ Namespace A
         ''' </summary>
         Private SelecteEventID As Long = 0
         ''' <summary>
-        ''' Gives new application rows their Event_ID in the D handler.
+        ''' Gives new application rows their Event_ID in the SaveValues handler.
         ''' </summary>
         Private LastSelected_ApplicationData_EventID As Long = 0
 
@@ -56,8 +56,8 @@ Namespace A
             Event_Historie = Event_Hist_DA.GetAll()
             Event_PlayerData_List = Event_PlayerData.GetAll()
 
-            dtgEdit_Events = New WK(Me, Event_DA, LockTableName, dtgEvents, txtOverlay)
-            dtgEdit_Applications = New WK(Me, Event_PlayerData, LangKey.Table_Event_ApplicationData, dtgEvents_Applications, txtOverlay)
+            dtgEdit_Events = New DataGridEditor(Me, Event_DA, LockTableName, dtgEvents, txtOverlay)
+            dtgEdit_Applications = New DataGridEditor(Me, Event_PlayerData, LangKey.Table_Event_ApplicationData, dtgEvents_Applications, txtOverlay)
 
             ' If the wdEvents lock is not obtained, or this is a remote slave tool, the window
             ' opens read-only. All three grids become read-only and Delete is disabled.
@@ -66,14 +66,14 @@ Namespace A
                 dtgEvents.IsReadOnly = True
                 dtgEvents_Historie.IsReadOnly = True
                 dtgEvents_Applications.IsReadOnly = True
-                dtgEdit_Events.C = False
-                dtgEdit_Applications.C = False
+                dtgEdit_Events.CanEdit = False
+                dtgEdit_Applications.CanEdit = False
                 Me.mnuDeleteEvents.IsEnabled = False
             End If
 
             Load_Playfields()
 
-            dtgEdit_Events.H()
+            dtgEdit_Events.LoadData()
 
         End Sub
 
@@ -94,28 +94,28 @@ Namespace A
             End Try
         End Sub
 
-        Private Sub dtgEdit_Events_LoadValues(ByRef Retval As Boolean) Handles dtgEdit_Events.K
+        Private Sub dtgEdit_Events_LoadValues(ByRef Retval As Boolean) Handles dtgEdit_Events.LoadValues
         End Sub
 
         Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
             ' The window size is saved only when closing through this button.
             Sys.DStore.WindowSize_Col.Save(Me, "")
-            dtgEdit_Events.N()
-            dtgEdit_Applications.N()
+            dtgEdit_Events.SaveChanges()
+            dtgEdit_Applications.SaveChanges()
             Me.Close()
         End Sub
 
         Private Sub Window_Closed(sender As Object, e As EventArgs)
-            dtgEdit_Events.L()
+            dtgEdit_Events.Unload()
             dtgEdit_Events = Nothing
 
-            dtgEdit_Applications.L()
+            dtgEdit_Applications.Unload()
             dtgEdit_Applications = Nothing
         End Sub
 
         Private Sub btnReload_Click(sender As Object, e As RoutedEventArgs)
-            dtgEdit_Events.N()
-            dtgEdit_Events.H()
+            dtgEdit_Events.SaveChanges()
+            dtgEdit_Events.LoadData()
         End Sub
 
 #End Region
@@ -125,7 +125,7 @@ Namespace A
         ''' <summary>
         ''' Each events reload also reloads the applications of the selected event.
         ''' </summary>
-        Private Sub dtgEdit_Events_DisplayValues(ByRef Retval As Boolean) Handles dtgEdit_Events.E
+        Private Sub dtgEdit_Events_DisplayValues(ByRef Retval As Boolean) Handles dtgEdit_Events.DisplayValues
             Event_PlayerData_Load_SelectedData()
         End Sub
 
@@ -156,12 +156,12 @@ Namespace A
 
 #Region "Event_PlayerData"
 
-        Private Sub dtgEdit_Applications_LoadValues(ByRef Retval As Boolean) Handles dtgEdit_Applications.K
+        Private Sub dtgEdit_Applications_LoadValues(ByRef Retval As Boolean) Handles dtgEdit_Applications.LoadValues
 
-            ' With no event selected, P stays Nothing, so the applications grid stays
+            ' With no event selected, Data stays Nothing, so the applications grid stays
             ' empty.
             If SelecteEventID <> 0 Then
-                dtgEdit_Applications.P = Event_PlayerData_List.Where(Function(x) x.Event_ID = SelecteEventID).ToList
+                dtgEdit_Applications.Data = Event_PlayerData_List.Where(Function(x) x.Event_ID = SelecteEventID).ToList
                 Event_Historie_Selected = Event_Historie.Where(Function(x) x.Event_ID = SelecteEventID).ToList
 
             End If
@@ -170,10 +170,10 @@ Namespace A
 
         End Sub
 
-        Private Sub dtgEdit_Applications_SaveValues() Handles dtgEdit_Applications.D
+        Private Sub dtgEdit_Applications_SaveValues() Handles dtgEdit_Applications.SaveValues
 
-            If dtgEdit_Applications.P IsNot Nothing Then
-                For Each obj As clsEvent_ApplicationData In dtgEdit_Applications.P
+            If dtgEdit_Applications.Data IsNot Nothing Then
+                For Each obj As clsEvent_ApplicationData In dtgEdit_Applications.Data
 
                     ' Rows added in the grid arrive with Event_ID 0. They take the event captured
                     ' when the list was last loaded, not the current selection.
@@ -185,7 +185,7 @@ Namespace A
 
         End Sub
 
-        Private Sub dtgEdit_Applications_DisplayValues(ByRef Retval As Boolean) Handles dtgEdit_Applications.E
+        Private Sub dtgEdit_Applications_DisplayValues(ByRef Retval As Boolean) Handles dtgEdit_Applications.DisplayValues
 
             Try
 
@@ -211,28 +211,28 @@ Namespace A
         End Sub
 
         ''' <summary>
-        ''' Clearing P before H makes the K handler refill it from SelecteEventID.
+        ''' Clearing Data before LoadData makes the LoadValues handler refill it from SelecteEventID.
         ''' Editing is switched back on only in multi-user mode and only with an event selected.
         ''' </summary>
         Private Sub Event_PlayerData_Load_SelectedData()
-            dtgEdit_Applications.N()
+            dtgEdit_Applications.SaveChanges()
 
             LastSelected_ApplicationData_EventID = SelecteEventID
-            dtgEdit_Applications.C = False
+            dtgEdit_Applications.CanEdit = False
 
-            dtgEdit_Applications.P = Nothing
-            dtgEdit_Applications.H()
+            dtgEdit_Applications.Data = Nothing
+            dtgEdit_Applications.LoadData()
 
             If SingleUser = False Then
                 If SelecteEventID <> 0 Then
                     dtgEvents_Applications.IsReadOnly = False
-                    dtgEdit_Applications.C = True
+                    dtgEdit_Applications.CanEdit = True
                 Else
                     If dtgEvents.SelectedItem IsNot Nothing Then
                         ' Reached when the selected row has key 0. The events grid is reloaded.
-                        dtgEdit_Events.N()
+                        dtgEdit_Events.SaveChanges()
 
-                        dtgEdit_Events.H()
+                        dtgEdit_Events.LoadData()
                     End If
                 End If
             End If
@@ -249,7 +249,7 @@ Namespace A
 
             Event_DA.Write(fnc.P, True)
 
-            dtgEdit_Events.H()
+            dtgEdit_Events.LoadData()
         End Sub
 
         Private Sub mnuEditEvent_Click(sender As Object, e As RoutedEventArgs)
@@ -269,7 +269,7 @@ Namespace A
 
                 If dtgEvents.SelectedItem IsNot Nothing Then
 
-                    dtgEdit_Events.N()
+                    dtgEdit_Events.SaveChanges()
 
                     Dim d = CType(dtgEvents.SelectedItem, clsEvent)
                     ' SaveChanges after the dialog stores what the dialog changed on the entity
@@ -278,7 +278,7 @@ Namespace A
                     fnc.ShowDialog()
                     Event_DA.SaveChanges()
 
-                    dtgEdit_Events.H()
+                    dtgEdit_Events.LoadData()
 
 
                 End If
@@ -300,7 +300,7 @@ Namespace A
                         Event_DA.Remove(obj.Key, True)
                         Event_Hist_DA.Remove_Event(obj.Key)
                         Event_PlayerData.Remove_Event(obj.Key)
-                        dtgEdit_Events.H()
+                        dtgEdit_Events.LoadData()
                     Next
 
                 End If
@@ -312,7 +312,7 @@ Namespace A
         Private Sub mnuRemoveFromEvent_Click(sender As Object, e As RoutedEventArgs)
             Try
                 ' Read-only (no lock, remote slave) or no event selected: nothing is removed.
-                If dtgEdit_Applications.C = False Then Exit Sub
+                If dtgEdit_Applications.CanEdit = False Then Exit Sub
 
                 If dtgEdit_Applications.MyDataGrid.SelectedItems IsNot Nothing Then
                     If MsgBox(GetL(LangKey.Players_removed_from_team_event), MsgBoxStyle.YesNo, Title) = MsgBoxResult.No Then Exit Sub
@@ -331,9 +331,9 @@ Namespace A
                                 Event_PlayerData_List.Where(Function(x) x.Player_ID = player.Id).ToList().ForEach(Sub(x) Event_PlayerData.Remove(x, False))
 
                             End If
-                            ' The row leaves the store and the grid's rows, else the next save (N) adds it again.
+                            ' The row leaves the store and the grid's rows, else the next save (SaveChanges) adds it again.
                             Event_PlayerData.Remove(obj, False)
-                            dtgEdit_Applications.P.Remove(obj)
+                            dtgEdit_Applications.Data.Remove(obj)
                         Next
 
                         Event_PlayerData.SaveChanges()
@@ -454,10 +454,10 @@ Namespace A
 
             Catch ex As Exception
                 Log_Exception(ex)
-                dtgEdit_Events.H()
+                dtgEdit_Events.LoadData()
                 Exit Sub
             End Try
-            dtgEdit_Events.H()
+            dtgEdit_Events.LoadData()
 
 
             Dim meldung As MsgBoxResult = MsgBox(GetL(LangKey.Events_Imported), MsgBoxStyle.Information, Title)

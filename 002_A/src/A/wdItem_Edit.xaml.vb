@@ -27,7 +27,7 @@ Public Class wdItem_Edit
         ' Add any initialization after the InitializeComponent() call.
 
     End Sub
-    Private WithEvents dtgEdit As WK
+    Private WithEvents dtgEdit As DataGridEditor
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         Dim D = DStore
@@ -37,7 +37,7 @@ Public Class wdItem_Edit
         Dim S = GB.I(42781)
         Item_DA = New Item_DataAccess
 
-        dtgEdit = New WK(Me, Item_DA, S, dtgItem, txtOverlay)
+        dtgEdit = New DataGridEditor(Me, Item_DA, S, dtgItem, txtOverlay)
         ' If CheckLock returns False, Show_All becomes False, so the grid ends up read-only below.
         Dim lo As Boolean = dtgEdit.CheckLock()
 
@@ -45,8 +45,8 @@ Public Class wdItem_Edit
             Show_All = False
         End If
 
-        dtgEdit.C = Show_All 'Sperre, wenn schreibgeschützt
-        Dim lf = dtgEdit.H
+        dtgEdit.CanEdit = Show_All 'Sperre, wenn schreibgeschützt
+        Dim lf = dtgEdit.LoadData
 
 
         If (Show_All = False) Then 'Bereits editiert zur Sperre des Tabs.
@@ -60,7 +60,7 @@ Public Class wdItem_Edit
     Private Sub Window_Closed(sender As Object, e As EventArgs)
 
         'wird gesperrt, so bremse ich es hier aus
-        dtgEdit.L()
+        dtgEdit.Unload()
         ' After this, any handler touching dtgEdit would throw, so nothing may use it once the
         ' window has closed.
         dtgEdit = Nothing
@@ -80,7 +80,7 @@ Public Class wdItem_Edit
 
         End Try
 
-        dtgEdit.N()
+        dtgEdit.SaveChanges()
         dtgEdit.Unlock_just_TableLock()
 
         DStore.ReloadItems()
@@ -89,16 +89,16 @@ Public Class wdItem_Edit
 
     End Sub
 
-    Private Sub dtgEdit_LoadDataAsync(ByRef breakEvent As Boolean) Handles dtgEdit.K
+    Private Sub dtgEdit_LoadDataAsync(ByRef breakEvent As Boolean) Handles dtgEdit.LoadValues
         Try
             ' breakEvent is set before loading so it stays True even when the load throws and is
             ' only logged.
             breakEvent = True
 
             If (Show_All = True) Then
-                dtgEdit.P = Item_DA.GetAll
+                dtgEdit.Data = Item_DA.GetAll
             Else
-                dtgEdit.P = Item_DA.GetAll_Aktiv
+                dtgEdit.Data = Item_DA.GetAll_Aktiv
             End If
 
         Catch ex As Exception
@@ -130,7 +130,7 @@ Public Class wdItem_Edit
     Private Sub mnuDelete_Click(sender As Object, e As RoutedEventArgs)
         Try
             ' A read-only window (no lock, remote slave) deletes nothing.
-            If dtgEdit.C = False Then Exit Sub
+            If dtgEdit.CanEdit = False Then Exit Sub
             If Not dtgItem.SelectedItems Is Nothing Then
                 If MsgBox(GB.I(42839), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     ' The rows are read from a copy, because removing rows can shrink
@@ -141,13 +141,13 @@ Public Class wdItem_Edit
                             Exit For
                         End If
                         Dim ob As Boolean = Item_DA.Remove(DirectCast(Selected(i), clsItem).ID)
-                        dtgEdit.P.Remove(Selected(i))
+                        dtgEdit.Data.Remove(Selected(i))
                     Next
                     ' Changes are saved once after all removals, then the grid is rebound to show
                     ' the shortened list.
                     Item_DA.SaveChanges()
                     dtgItem.ItemsSource = Nothing
-                    dtgItem.ItemsSource = dtgEdit.P
+                    dtgItem.ItemsSource = dtgEdit.Data
                 End If
             End If
         Catch ex As Exception

@@ -10,7 +10,7 @@ Public Class wdOffline_Jobs
     Private Offline_Job_DataAccess As EmpAdminHelper.Offline_Job_DataAccess
     Const LockTableName = "wdOffline_Job"
 
-    Private WithEvents dtgEdit As WK
+    Private WithEvents dtgEdit As DataGridEditor
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         Sys.DStore.WindowSize_Col.Load(Me)
@@ -21,22 +21,22 @@ Public Class wdOffline_Jobs
 
         Me.Offline_Job_DataAccess = New Offline_Job_DataAccess()
 
-        dtgEdit = New WK(Me, Me.Offline_Job_DataAccess, LockTableName, dtgDaten, txtOverlay)
+        dtgEdit = New DataGridEditor(Me, Me.Offline_Job_DataAccess, LockTableName, dtgDaten, txtOverlay)
 
         If dtgEdit.CheckLock() = False OrElse Sys.DStore.Config.Is_Remote_Slave_Tool = True Then
             dtgDaten.IsReadOnly = True
-            dtgEdit.C = False
+            dtgEdit.CanEdit = False
         End If
 
-        Dim x = dtgEdit.H
+        Dim x = dtgEdit.LoadData
     End Sub
 
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
         Sys.DStore.WindowSize_Col.Save(Me)
 
         If Me.Offline_Job_DataAccess IsNot Nothing Then
-            If dtgEdit.C = True Then
-                For Each i As clsOffline_Job In dtgEdit.P
+            If dtgEdit.CanEdit = True Then
+                For Each i As clsOffline_Job In dtgEdit.Data
                     If i.Entity_Name = "" Then
                         ' An ID above Integer.MaxValue is looked up as a player Steam ID, e.g.
                         ' 2147483648. A smaller ID is looked up as a structure first, then as a
@@ -62,7 +62,7 @@ Public Class wdOffline_Jobs
                 Next
 
                 ' The names filled in above are saved together with the grid edits.
-                dtgEdit.N()
+                dtgEdit.SaveChanges()
             End If
         End If
 
@@ -72,14 +72,14 @@ Public Class wdOffline_Jobs
     Private Sub Window_Closed(sender As Object, e As EventArgs)
         ' Undoes the flag set in Window_Loaded.
         Sys.Timers.CanStartOfflineJobs = True
-        dtgEdit.L()
+        dtgEdit.Unload()
         dtgEdit = Nothing
     End Sub
 
     Private Sub mnuRemoveFromlist_Click(sender As Object, e As RoutedEventArgs)
         Try
             If Me.Offline_Job_DataAccess IsNot Nothing Then
-                If dtgEdit.C = True Then
+                If dtgEdit.CanEdit = True Then
                     If dtgDaten.SelectedItems IsNot Nothing Then
                         If MsgBox("Wollen Sie die gewählten Aufträge löschen?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                             ' The jobs are read from a copy, because removing them can shrink the selection.
@@ -93,7 +93,7 @@ Public Class wdOffline_Jobs
                             ' call. The reload then shows the remaining rows.
                             Me.Offline_Job_DataAccess.SaveChanges()
 
-                            Dim x = dtgEdit.H
+                            Dim x = dtgEdit.LoadData
                         End If
                     End If
                 End If

@@ -12,7 +12,7 @@ Public Class wdOrigin_Mode
 
     Dim Data_DA As Origin_DataAccess
     Private Const LockTableName As String = "wdOrigins"
-    WithEvents dtgEdit As WK
+    WithEvents dtgEdit As DataGridEditor
 
 #Region "WPF Window-Events"
 
@@ -21,19 +21,19 @@ Public Class wdOrigin_Mode
             .Load(Me)
 
             Data_DA = New Origin_DataAccess
-            dtgEdit = New WK(Me, Data_DA, LockTableName, dtgDaten, txtOverlay)
+            dtgEdit = New DataGridEditor(Me, Data_DA, LockTableName, dtgDaten, txtOverlay)
 
             If dtgEdit.CheckLock() = False Then
                 dtgDaten.IsReadOnly = True
-                dtgEdit.C = False
+                dtgEdit.CanEdit = False
             End If
 
-            dtgEdit.H()
+            dtgEdit.LoadData()
         End With
     End Sub
 
     Private Sub Window_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
-        dtgEdit.L()
+        dtgEdit.Unload()
         dtgEdit = Nothing
     End Sub
 
@@ -41,7 +41,7 @@ Public Class wdOrigin_Mode
 
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
         DStore.WindowSize_Col.Save(Me, "")
-        dtgEdit.N()
+        dtgEdit.SaveChanges()
 
         Me.Close()
     End Sub

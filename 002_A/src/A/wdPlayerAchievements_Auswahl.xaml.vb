@@ -10,7 +10,7 @@ Public Class wdPlayerAchievements_Auswahl
 
     Dim PA_DA As PlayerAchievement_DataAccess
     Private Const LockTableName As String = "wdPlayerAchievements"
-    Private WithEvents dtgEdit As WK 'DataGridController
+    Private WithEvents dtgEdit As DataGridEditor 'DataGridController
 
     Public Player As New clsPlayer
 
@@ -19,43 +19,43 @@ Public Class wdPlayerAchievements_Auswahl
             .Load(Me)
 
             PA_DA = New PlayerAchievement_DataAccess
-            dtgEdit = New WK(Me, PA_DA, LockTableName, dtgDaten, txtOverlay)
+            dtgEdit = New DataGridEditor(Me, PA_DA, LockTableName, dtgDaten, txtOverlay)
 
             If dtgEdit.CheckLock() = False Then
                 dtgDaten.IsReadOnly = True
-                dtgEdit.C = False
+                dtgEdit.CanEdit = False
             End If
 
-            dtgEdit.H()
+            dtgEdit.LoadData()
         End With
     End Sub
 
 
     ''' <summary>
-    ''' The grid's data request (K, raised on the loading task before the rows are read): a remote slave first
+    ''' The grid's data request (LoadValues, raised on the loading task before the rows are read): a remote slave first
     ''' fetches the players' achievements from its master; with a player given, the grid gets only that player's rows.
     ''' </summary>
-    Public Sub Refresh_dtgEdit(ByRef ret As Boolean) Handles dtgEdit.K
+    Public Sub Refresh_dtgEdit(ByRef ret As Boolean) Handles dtgEdit.LoadValues
         If DStore.Config.Is_Remote_Slave_Tool = True Then
             TMD_Server.Get_Data(Sync.eDataExchange.PlayerAchievement, DateTime.MinValue)
         End If
         If Player.IsEmpty = False Then
-            dtgEdit.P = PA_DA.GetAll.Cast(Of clsPlayerAchievement)().Where(Function(i) i.SteamID = Player.ID).ToList()
+            dtgEdit.Data = PA_DA.GetAll.Cast(Of clsPlayerAchievement)().Where(Function(i) i.SteamID = Player.ID).ToList()
             ret = True
         End If
     End Sub
 
     ''' <summary>
-    ''' Adds a row for each achievement the player has none for: once the rows were loaded (E, before the grid is
+    ''' Adds a row for each achievement the player has none for: once the rows were loaded (DisplayValues, before the grid is
     ''' bound) and after a row was edited.
     ''' </summary>
-    Public Sub WorldGroup_Changed(ByRef ret As Boolean) Handles dtgEdit.dtgData_RowChange_Finished, dtgEdit.E
+    Public Sub WorldGroup_Changed(ByRef ret As Boolean) Handles dtgEdit.dtgData_RowChange_Finished, dtgEdit.DisplayValues
         If Player.IsEmpty = False Then
-            Dim existAchi As List(Of clsPlayerAchievement) = dtgEdit.P
+            Dim existAchi As List(Of clsPlayerAchievement) = dtgEdit.Data
 
             For Each Achi As clsAchievement In Achievement_DataAccess.GetAll_s()
                 If existAchi.Any(Function(i) i.SteamID = Player.ID AndAlso i.Achievement = Achi.Key) = False Then
-                    dtgEdit.P.Add(New clsPlayerAchievement(Player.ID, Player.Name, Achi.Key, Achi.Name, False))
+                    dtgEdit.Data.Add(New clsPlayerAchievement(Player.ID, Player.Name, Achi.Key, Achi.Name, False))
                 End If
             Next
         End If
@@ -64,17 +64,17 @@ Public Class wdPlayerAchievements_Auswahl
 
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
         DStore.WindowSize_Col.Save(Me, "")
-        dtgEdit.N()
+        dtgEdit.SaveChanges()
 
         If DStore.Config.Is_Remote_Slave_Tool = True Then
-            Synchronization.Exchange_PlayerAchievements(dtgEdit.P, 0, 0)
+            Synchronization.Exchange_PlayerAchievements(dtgEdit.Data, 0, 0)
         End If
 
         Me.Close()
     End Sub
 
     Private Sub Window_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
-        dtgEdit.L()
+        dtgEdit.Unload()
         dtgEdit = Nothing
     End Sub
 End Class

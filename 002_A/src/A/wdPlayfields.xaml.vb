@@ -21,8 +21,8 @@ Namespace A
 
 
         ''' <summary>
-        ''' The order matters. The helper must exist before the lock check can clear dtgEdit.C, and
-        ''' C is cleared before H runs. Without the lock, both the grid and the helper are
+        ''' The order matters. The helper must exist before the lock check can clear dtgEdit.CanEdit, and
+        ''' CanEdit is cleared before LoadData runs. Without the lock, both the grid and the helper are
         ''' read-only.
         ''' </summary>
         Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
@@ -32,38 +32,38 @@ Namespace A
             clsWindowSize_Col.Load(Me, "")
 
             PlayfieldDataAccess = New Playfield_DataAccess
-            dtgEdit = New WK(Me, PlayfieldDataAccess, GB.I(34654), dtgDaten, txtOverlay)
+            dtgEdit = New DataGridEditor(Me, PlayfieldDataAccess, GB.I(34654), dtgDaten, txtOverlay)
 
             Me.DataContext = Sys.DStore.Config
 
             If dtgEdit.CheckLock() = False Then
                 dtgDaten.IsReadOnly = True
-                dtgEdit.C = False
+                dtgEdit.CanEdit = False
             End If
 
-            Call dtgEdit.H()
+            Call dtgEdit.LoadData()
         End Sub
 
         ''' <summary>
-        ''' Assigning Nothing to a WithEvents field also detaches the Handles wiring, so K can no
+        ''' Assigning Nothing to a WithEvents field also detaches the Handles wiring, so LoadValues can no
         ''' longer reach this window after it closes.
         ''' </summary>
         Private Sub Window_Closed(sender As Object, e As EventArgs)
-            Call dtgEdit.L()
+            Call dtgEdit.Unload()
             dtgEdit = Nothing
         End Sub
 
         ''' <summary>
-        ''' There is no Try here. An exception from N or from the exchange leaves the window open.
-        ''' On a remote slave tool the edited list dtgEdit.P is sent only after N has run.
+        ''' There is no Try here. An exception from SaveChanges or from the exchange leaves the window open.
+        ''' On a remote slave tool the edited list dtgEdit.Data is sent only after SaveChanges has run.
         ''' </summary>
         Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
 
             Sys.DStore.WindowSize_Col.Save(Me, "")
-            Call dtgEdit.N()
+            Call dtgEdit.SaveChanges()
 
             If Sys.DStore.Config.Is_Remote_Slave_Tool Then
-                Synchronization.Exchange_Playfield(dtgEdit.P, 0, 0)
+                Synchronization.Exchange_Playfield(dtgEdit.Data, 0, 0)
             End If
 
             Close()
@@ -71,10 +71,10 @@ Namespace A
 
 
         ''' <summary>
-        ''' Handler for the helper's K event. Handled is never set here, so it keeps whatever value
+        ''' Handler for the helper's LoadValues event. Handled is never set here, so it keeps whatever value
         ''' the caller passed in.
         ''' </summary>
-        Private Sub dtgEdit_DataRequested(ByRef Handled As Boolean) Handles dtgEdit.K
+        Private Sub dtgEdit_DataRequested(ByRef Handled As Boolean) Handles dtgEdit.LoadValues
 
             If Sys.DStore.Config.Is_Remote_Slave_Tool Then
                 Dim Result = CType(Sys.TMD_Server, SyncClientHandler).Get_Data(Sync.eDataExchange.Playfield, Date.MinValue)
@@ -84,9 +84,9 @@ Namespace A
 
 
         ''' <summary>
-        ''' WithEvents is required for the Handles dtgEdit.K clause above.
+        ''' WithEvents is required for the Handles dtgEdit.LoadValues clause above.
         ''' </summary>
-        Private WithEvents dtgEdit As WK
+        Private WithEvents dtgEdit As DataGridEditor
 
         ''' <summary>
         ''' sender is Object, so SelectAll is late-bound and fails at runtime on a control without
@@ -264,21 +264,21 @@ Namespace A
         End Sub
         ''' <summary>
         ''' Copies the 22 class and limit fields from the selected row onto every playfield in
-        ''' dtgEdit.P, the selected one included. MaxStructures is not part of this set and has its
-        ''' own menu. Nothing happens without the lock, because C is False then.
+        ''' dtgEdit.Data, the selected one included. MaxStructures is not part of this set and has its
+        ''' own menu. Nothing happens without the lock, because CanEdit is False then.
         ''' </summary>
         Private Sub mnuCopyClassRestriction_Click(sender As Object, e As RoutedEventArgs)
 
             Try
 
                 If dtgDaten.SelectedItem Is Nothing Then Exit Sub
-                If dtgEdit.C = False Then Exit Sub
+                If dtgEdit.CanEdit = False Then Exit Sub
 
                 If MsgBox(GB.I(36271), vbYesNo) = MsgBoxResult.Yes Then
 
                     With CType(dtgDaten.SelectedItem, clsPlayfield)
 
-                        For Each Playfield As clsPlayfield In dtgEdit.P
+                        For Each Playfield As clsPlayfield In dtgEdit.Data
 
                             Playfield.StructureControlCheck_EveryMinutes = .StructureControlCheck_EveryMinutes
                             Playfield.StructureControlCheck_MaxWarnings = .StructureControlCheck_MaxWarnings
@@ -316,20 +316,20 @@ Namespace A
         End Sub
 
         ''' <summary>
-        ''' Only MaxStructures is copied, and only while C is True.
+        ''' Only MaxStructures is copied, and only while CanEdit is True.
         ''' </summary>
         Private Sub MnuCopyMaxStructureLimit_Click(sender As Object, e As RoutedEventArgs)
 
             Try
 
                 If dtgDaten.SelectedItem Is Nothing Then Exit Sub
-                If dtgEdit.C = False Then Exit Sub
+                If dtgEdit.CanEdit = False Then Exit Sub
 
                 If MsgBox(GB.I(36431), vbYesNo) = MsgBoxResult.Yes Then
 
                     With CType(dtgDaten.SelectedItem, clsPlayfield)
 
-                        For Each Playfield As clsPlayfield In dtgEdit.P
+                        For Each Playfield As clsPlayfield In dtgEdit.Data
                             Playfield.MaxStructures = .MaxStructures
                         Next
 
@@ -345,14 +345,14 @@ Namespace A
         End Sub
 
         ''' <summary>
-        ''' Every playfield is set to 999, whatever the selection. There is no confirmation and no C
+        ''' Every playfield is set to 999, whatever the selection. There is no confirmation and no CanEdit
         ''' check.
         ''' </summary>
         Private Sub btnResetBelongsTo_Click(sender As Object, e As RoutedEventArgs)
 
             Dim Data = CType(dtgDaten.SelectedItem, clsPlayfield)
 
-            For Each pf As clsPlayfield In dtgEdit.P
+            For Each pf As clsPlayfield In dtgEdit.Data
                 pf.BelongsToOrigin = 999
             Next
 
@@ -376,14 +376,14 @@ Namespace A
 
         ''' <summary>
         ''' Raus can shrink SelectedItems as rows leave the list, so the names are read from a copy
-        ''' of the selection. Nothing happens without the lock, because C is False then.
+        ''' of the selection. Nothing happens without the lock, because CanEdit is False then.
         ''' </summary>
         Private Sub mnuRemoveFromlist_Click(sender As Object, e As RoutedEventArgs)
 
             Try
 
                 If dtgDaten.SelectedItems Is Nothing Then Exit Sub
-                If dtgEdit.C = False Then Exit Sub
+                If dtgEdit.CanEdit = False Then Exit Sub
 
                 If MsgBox(GB.I(36593), vbYesNo) = MsgBoxResult.Yes Then
 
@@ -428,17 +428,17 @@ Namespace A
         End Sub
 
         ''' <summary>
-        ''' The dialog is modal. H runs again afterwards whatever the dialog returned.
+        ''' The dialog is modal. LoadData runs again afterwards whatever the dialog returned.
         ''' </summary>
         Private Sub btnImport_Click(sender As Object, e As RoutedEventArgs)
-            ' The import goes into this window's playfield access, so the grid shows it when H loads again.
+            ' The import goes into this window's playfield access, so the grid shows it when LoadData loads again.
             Dim Fnstr As New PlayfieldImportWindow() With {
                 .Owner = Me,
                 .DataAccess = PlayfieldDataAccess
             }
             Fnstr.ShowDialog()
 
-            Call dtgEdit.H()
+            Call dtgEdit.LoadData()
 
         End Sub
 
@@ -460,12 +460,12 @@ Namespace A
         End Sub
 
         ''' <summary>
-        ''' Like the copy menus, nothing happens while C is False; the loop walks ItemsSource rather
-        ''' than dtgEdit.P.
+        ''' Like the copy menus, nothing happens while CanEdit is False; the loop walks ItemsSource rather
+        ''' than dtgEdit.Data.
         ''' </summary>
         Private Sub btnSetAllMaxStructures_Click(sender As Object, e As RoutedEventArgs)
 
-            If dtgEdit.C = False Then Exit Sub
+            If dtgEdit.CanEdit = False Then Exit Sub
             Dim Fnstr As New wdTextEingabe With {
                 .Title = GB.I(36945),
                 .Owner = Me

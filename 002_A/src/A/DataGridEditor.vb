@@ -8,10 +8,10 @@ Imports EmpAdminHelper
 Namespace A
 ''' <summary>
 ''' Loads records from DataAccess into a grid on a background task behind a wait label, and deletes
-''' selected rows through DataAccess. H loads, N saves, L releases; C allows editing and P holds the rows.
+''' selected rows through DataAccess. LoadData loads, SaveChanges saves, Unload releases; CanEdit allows editing and Data holds the rows.
 ''' </summary>
-Public Class WK
-    Public P As Object
+Public Class DataGridEditor
+    Public Data As Object
 
     Private DataAccess As BaseDataAccess
     Private LockName As String
@@ -22,23 +22,23 @@ Public Class WK
 
     Private ParentWindow As Window
 
-    Public C As Boolean = True
-    Public Q As Boolean = True
+    Public CanEdit As Boolean = True
+    Public CanDelete As Boolean = True
 
-    Private Delegate Sub JK()
-    Public Delegate Sub OK(ByRef Handled As Boolean)
-    Public Delegate Sub RK()
-    Public Delegate Sub SK(ByRef Handled As Boolean)
+    Private Delegate Sub DispatchedAction()
+    Public Delegate Sub LoadValuesHandler(ByRef Handled As Boolean)
+    Public Delegate Sub SaveValuesHandler()
+    Public Delegate Sub DisplayValuesHandler(ByRef Handled As Boolean)
 
-    Public Event K As OK
-    Public Event E As SK
-    Public Event D As RK
+    Public Event LoadValues As LoadValuesHandler
+    Public Event DisplayValues As DisplayValuesHandler
+    Public Event SaveValues As SaveValuesHandler
 
     ''' <summary>
-    ''' Raised on the window's thread after the edit of a row was committed. A handler may add rows to P;
-    ''' unless it sets Handled, the grid is bound again when P's row count changed.
+    ''' Raised on the window's thread after the edit of a row was committed. A handler may add rows to Data;
+    ''' unless it sets Handled, the grid is bound again when Data's row count changed.
     ''' </summary>
-    Public Event dtgData_RowChange_Finished As SK
+    Public Event dtgData_RowChange_Finished As DisplayValuesHandler
 
     Public Sub New(ByRef oWindow As Window, ByRef oDataAccess As BaseDataAccess, ByVal sName As String, ByRef oGrid As EditCheckDataGrid, ByRef oLabel As Label)
         ParentWindow = oWindow
@@ -56,22 +56,22 @@ Public Class WK
         Return Locked
     End Function
 
-    Public Sub L()
+    Public Sub Unload()
         If DataAccess IsNot Nothing Then DataAccess.Dispose()
         DataAccess = Nothing
         Unlock_just_TableLock()
     End Sub
 
-    Public Sub N()
-        If DataAccess Is Nothing OrElse P Is Nothing Then
+    Public Sub SaveChanges()
+        If DataAccess Is Nothing OrElse Data Is Nothing Then
             Exit Sub
         End If
-        If Not C Then Exit Sub
-        RaiseEvent D()
-        DataAccess.Delete(P)
+        If Not CanEdit Then Exit Sub
+        RaiseEvent SaveValues()
+        DataAccess.Delete(Data)
     End Sub
 
-    Public Function H() As Task
+    Public Function LoadData() As Task
         Mouse.OverrideCursor = Cursors.Wait
         WaitLabel.Visibility = Visibility.Visible
         Panel.SetZIndex(WaitLabel, 1000)
@@ -93,10 +93,10 @@ Public Class WK
         Try
             Dim bHandleBefore As Boolean = False
             ' Raised on the background thread; a handler setting Handled skips loading and leaves
-            ' P unchanged.
-            RaiseEvent K(bHandleBefore)
+            ' Data unchanged.
+            RaiseEvent LoadValues(bHandleBefore)
             If bHandleBefore Then Exit Sub
-            P = DataAccess.GetAll
+            Data = DataAccess.GetAll
         Catch ex As Exception
             Log.Log_Exception(ex, LockName & GB.I(10228))
         End Try
@@ -104,7 +104,7 @@ Public Class WK
 
     Private Sub EndGetData()
         Try
-            Dim jDelegate As New JK(AddressOf SetData)
+            Dim jDelegate As New DispatchedAction(AddressOf SetData)
             ' SetData touches the grid and label, so it is posted to the window's dispatcher
             ' instead of running on the task thread.
             Dim dOp As DispatcherOperation = ParentWindow.Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Render, jDelegate)
@@ -120,38 +120,38 @@ Public Class WK
         Dim bHandleBefore As Boolean = False
         ' The wait indicator is already cleared, so a handler that sets Handled only skips
         ' rebinding.
-        RaiseEvent E(bHandleBefore)
+        RaiseEvent DisplayValues(bHandleBefore)
         If bHandleBefore Then Exit Sub
 
-        ' Clearing first forces a rebind even when P is the same object as before.
+        ' Clearing first forces a rebind even when Data is the same object as before.
         MyDataGrid.ItemsSource = Nothing
-        MyDataGrid.ItemsSource = P
+        MyDataGrid.ItemsSource = Data
     End Sub
 
     Private Sub MyDataGrid_KeyUp(sender As Object, args As KeyEventArgs) Handles MyDataGrid.KeyUp
         Try
             Select Case args.Key
                 Case Key.Delete
-                    If Not Q Then Exit Sub
+                    If Not CanDelete Then Exit Sub
                     If MyDataGrid.SelectedItems IsNot Nothing Then
-                        If Not MyDataGrid.SelectedCellEditFocus() AndAlso C Then
-                            ' The rows are read from a copy, because removing an item from P
+                        If Not MyDataGrid.SelectedCellEditFocus() AndAlso CanEdit Then
+                            ' The rows are read from a copy, because removing an item from Data
                             ' can shrink SelectedItems during the loop.
                             Dim Selected = MyDataGrid.SelectedItems.Cast(Of Object).ToList()
                             For iIndex As Integer = 0 To Selected.Count - 1
                                 If iIndex >= Selected.Count Then Exit For
                                 Dim iItem As Object = Selected.Item(iIndex)
                                 If Sys.Sys.IsRealItem(iItem) Then
-                                    ' Items with Id 0 are only dropped from P, never passed to
+                                    ' Items with Id 0 are only dropped from Data, never passed to
                                     ' DataAccess.Remove.
                                     If iItem.Id <> 0 Then
                                         DataAccess.Remove(iItem, True)
                                     End If
-                                    If P IsNot Nothing Then P.Remove(iItem)
+                                    If Data IsNot Nothing Then Data.Remove(iItem)
                                 End If
                             Next
                             MyDataGrid.ItemsSource = Nothing
-                            MyDataGrid.ItemsSource = Me.P
+                            MyDataGrid.ItemsSource = Me.Data
                         End If
                     End If
             End Select
@@ -162,8 +162,8 @@ Public Class WK
 
     Private Sub MyDataGrid_RowEditEnding(sender As Object, e As DataGridRowEditEndingEventArgs) Handles MyDataGrid.RowEditEnding
         If e.EditAction <> DataGridEditAction.Commit Then Exit Sub
-        ' Posted, so the handlers run after the grid has ended the edit and P may be changed.
-        ParentWindow.Dispatcher.BeginInvoke(DispatcherPriority.Background, New JK(AddressOf RowChanged))
+        ' Posted, so the handlers run after the grid has ended the edit and Data may be changed.
+        ParentWindow.Dispatcher.BeginInvoke(DispatcherPriority.Background, New DispatchedAction(AddressOf RowChanged))
     End Sub
 
     Private Sub RowChanged()
@@ -173,23 +173,23 @@ Public Class WK
             RaiseEvent dtgData_RowChange_Finished(bHandled)
             If bHandled OrElse RowCount() = CountBefore Then Exit Sub
             MyDataGrid.ItemsSource = Nothing
-            MyDataGrid.ItemsSource = P
+            MyDataGrid.ItemsSource = Data
         Catch ex As Exception
             Log.Log_Exception(ex, LockName)
         End Try
     End Sub
 
     Private Function RowCount() As Integer
-        Dim Rows = TryCast(P, ICollection)
+        Dim Rows = TryCast(Data, ICollection)
         If Rows Is Nothing Then Return 0
         Return Rows.Count
     End Function
 
 #Region "Closing"
-    ''' <summary>Saves (N), then closes DataAccess and releases the lock (L).</summary>
+    ''' <summary>Saves (SaveChanges), then closes DataAccess and releases the lock (Unload).</summary>
     Public Sub Save_OnClosing()
-        N()
-        L()
+        SaveChanges()
+        Unload()
     End Sub
 
     ''' <summary>Releases the table lock only, if this editor took it; DataAccess stays open.</summary>
