@@ -649,7 +649,7 @@ Partial Public Class MainWindow
 
     Public Sub Automation()
         Try
-            Dim _delegate As New SH(AddressOf Automation_Execute)
+            Dim _delegate As New AutomationWork(AddressOf Automation_Execute)
             ' BeginInvoke returns at once; Automation_Execute runs later on this window's
             ' dispatcher at Render priority.
             Dim _operation = Dispatcher.BeginInvoke(DispatcherPriority.Render, _delegate)

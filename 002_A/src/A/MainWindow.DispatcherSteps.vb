@@ -62,11 +62,11 @@ Partial Public Class MainWindow
     End Function
 
     Private Sub BugLog_Show(exceptions As List(Of EAH_Exception))
-        Me.Dispatcher.Invoke(Sub() CF(exceptions))
+        Me.Dispatcher.Invoke(Sub() AddErrors(exceptions))
     End Sub
 
     Private Sub State_Show(state As Boolean)
-        Me.Dispatcher.Invoke(Sub() GF(state))
+        Me.Dispatcher.Invoke(Sub() RunBackup(state))
     End Sub
 
 #End Region

@@ -13,7 +13,7 @@ Partial Public Class MainWindow
     Inherits Window
 
     ''' <summary>The work Automation hands to the window's dispatcher (Automation_Execute).</summary>
-    Private Delegate Sub SH()
+    Private Delegate Sub AutomationWork()
 
 #Region "Player grid"
 
@@ -23,10 +23,10 @@ Partial Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' A new player was selected (I holds his ID): his inventory is shown in the inventory list, and with row
+    ''' A new player was selected (Selected_Player_ID holds his ID): his inventory is shown in the inventory list, and with row
     ''' details on his logs are loaded.
     ''' </summary>
-    Private Sub EC()
+    Private Sub ShowSelectedPlayer()
         Dim Spieler As clsPlayer = TryCast(dtgPlayer.SelectedItem, clsPlayer)
         lstInventar.ItemsSource = If(Spieler Is Nothing, Nothing, Spieler.Inventar_Col)
         LoadOnlinePlayer()
@@ -38,24 +38,24 @@ Partial Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' Selects the player with the ID in I (set from the playfield grid) in the player grid and scrolls to him. I is
-    ''' already his ID, so the selection change does not show his details: EC runs here.
+    ''' Selects the player with the ID in Selected_Player_ID (set from the playfield grid) in the player grid and scrolls to him. Selected_Player_ID is
+    ''' already his ID, so the selection change does not show his details: ShowSelectedPlayer runs here.
     ''' </summary>
     Private Sub Select_Player_ID()
         For Each Item In dtgPlayer.Items
             Dim Spieler As clsPlayer = TryCast(Item, clsPlayer)
-            If Spieler IsNot Nothing AndAlso Spieler.ID = I Then
+            If Spieler IsNot Nothing AndAlso Spieler.ID = Selected_Player_ID Then
                 dtgPlayer.SelectedItem = Spieler
                 dtgPlayer.ScrollIntoView(Spieler)
-                EC()
+                ShowSelectedPlayer()
                 Exit For
             End If
         Next
     End Sub
 
-    ''' <summary>Searches the player grid for the text entered with Ctrl+F (kept in V, so F3 searches on).</summary>
-    Private Sub HC()
-        _SearchPlayer = V
+    ''' <summary>Searches the player grid for the text entered with Ctrl+F (kept in LastSearchText, so F3 searches on).</summary>
+    Private Sub FindPlayer()
+        _SearchPlayer = LastSearchText
         PlayerSearch()
     End Sub
 
@@ -63,7 +63,7 @@ Partial Public Class MainWindow
     ''' After a ban or a player refresh without Direct_Connect the admin config (bans) is read again and the player
     ''' list refreshed.
     ''' </summary>
-    Private Sub NC(Refresh_Players As Boolean)
+    Private Sub ReloadAdminConfig(Refresh_Players As Boolean)
         Read_Admin_Config(Refresh_Players)
     End Sub
 
@@ -71,7 +71,7 @@ Partial Public Class MainWindow
     ''' Edits the selected player's inventory in his file: he is kicked (he waits on the loading screen), his file is
     ''' fetched and read, the items are edited in the item list window, and on OK the file is written back and sent.
     ''' </summary>
-    Private Sub KF()
+    Private Sub EditPlayerInventory()
         Try
             If dtgPlayer.SelectedItem Is Nothing Then Exit Sub
             Dim Spieler As clsPlayer = CType(dtgPlayer.SelectedItem, clsPlayer)
@@ -105,9 +105,9 @@ Partial Public Class MainWindow
 
             ' The list shows what the file holds now.
             GameFile.LoadPlayer_Binary(Spieler.ID)
-            EC()
+            ShowSelectedPlayer()
         Catch ex As Exception
-            Log.Log_Exception(ex, "KF", "")
+            Log.Log_Exception(ex, "EditPlayerInventory", "")
         End Try
     End Sub
 
@@ -207,7 +207,7 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' Another instance holds the stores: this one loads no player files and saves nothing. The admin is told so.
     ''' </summary>
-    Private Function DC() As Boolean
+    Private Function WarnAnotherInstance() As Boolean
         MsgBox("Another instance of the tool is running: this one saves no data.", MsgBoxStyle.Exclamation, Me.Title)
         Return True
     End Function

@@ -11,7 +11,7 @@ Partial Public Class MainWindow
     ''' nothing when no row is selected.
     ''' </summary>
     Private P As Boolean
-    Private I As Long
+    Private Selected_Player_ID As Long
 
     Private Sub mnuUsePlayerInCreative_Click(sender As Object, e As RoutedEventArgs)
         ' Both tests are always evaluated, because Or does not short-circuit. Either an unset own
@@ -137,12 +137,12 @@ Partial Public Class MainWindow
     End Sub
     Private Sub MnuImpersonate_OnClick(sender As Object, e As RoutedEventArgs)
         If dtgPlayer.SelectedItem IsNot Nothing Then
-            WF(DirectCast(dtgPlayer.SelectedItem, clsPlayer))
+            Impersonate_Player(DirectCast(dtgPlayer.SelectedItem, clsPlayer))
         End If
     End Sub
     Private Sub MnuImpersonateOverwrite_OnClick(sender As Object, e As RoutedEventArgs)
         If dtgPlayer.SelectedItem IsNot Nothing Then
-            WF(DirectCast(dtgPlayer.SelectedItem, clsPlayer), True)
+            Impersonate_Player(DirectCast(dtgPlayer.SelectedItem, clsPlayer), True)
         End If
     End Sub
 
@@ -150,18 +150,18 @@ Partial Public Class MainWindow
         If dtgPlayfield.SelectedItem IsNot Nothing Then
             ' Playfield rows hold online entries, so the matching full player is looked up by its
             ' ID.
-            WF(Sys.DStore.Player_Col.Find_SteamID(DirectCast(dtgPlayfield.SelectedItem, clsOnlinePlayer).ID))
+            Impersonate_Player(Sys.DStore.Player_Col.Find_SteamID(DirectCast(dtgPlayfield.SelectedItem, clsOnlinePlayer).ID))
         End If
     End Sub
 
-    Sub WF(P As clsPlayer, Optional I As Boolean = False)
+    Sub Impersonate_Player(Player As clsPlayer, Optional [Single] As Boolean = False)
         If MsgBox(GB.I(49721) & Environment.NewLine & GB.I(49814), MsgBoxStyle.YesNo) = MsgBoxResult.No Then
             Exit Sub
         End If
         Dim newForm As New NewName
         With newForm
-            .player = P
-            .[Single] = I
+            .player = Player
+            .[Single] = [Single]
             ' Owner keeps the new window above this one and closes it together with this one.
             .Owner = Me
             .Show()
@@ -319,15 +319,15 @@ Partial Public Class MainWindow
         End Try
     End Sub
     Private Sub mnuSaveCoordinates_Click(sender As Object, e As RoutedEventArgs)
-        SetC()
+        SavePlayerCoordinates()
 
     End Sub
 
     Private Sub btnSaveCoordinatePlayer_Click(sender As Object, e As RoutedEventArgs)
-        SetC()
+        SavePlayerCoordinates()
     End Sub
 
-    Private Sub SetC()
+    Private Sub SavePlayerCoordinates()
         Try
             If dtgPlayer.SelectedItem IsNot Nothing Then
                 With DirectCast(dtgPlayer.SelectedItem, clsPlayer)
@@ -481,7 +481,7 @@ Partial Public Class MainWindow
             If dtgPlayfield.SelectedItem Is Nothing Then
                 Exit Sub
             Else
-                I = DirectCast(dtgPlayfield.SelectedItem, clsOnlinePlayer).ID
+                Selected_Player_ID = DirectCast(dtgPlayfield.SelectedItem, clsOnlinePlayer).ID
             End If
             Select_Player_ID()
         Catch ex As Exception

@@ -14,12 +14,12 @@ Namespace A
 Partial Public Class MainWindow
     Inherits Window
 
-    Private V As String
-    Private F As Boolean
+    Private LastSearchText As String
+    Private LoadFinished As Boolean
 
     Private Sub Window_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs)
 
-        ' Must be set before Init_Tool, because the error callback TF and the backup handler MF go
+        ' Must be set before Init_Tool, because the error callback ReportErrors and the backup handler Global_Timer_DoBackup go
         ' through Sys.AppDispatcher.
         Sys.AppDispatcher = Application.Current.Dispatcher
 
@@ -27,8 +27,8 @@ Partial Public Class MainWindow
 
         Log.Log(GB.I(43938))
 
-        ' On failure the window closes with F still False, so OnClosing skips the cleanup.
-        If Sys.Init_Tool(Another_Tool_Instance_Is_Running_Flag, AddressOf TF) = False Then
+        ' On failure the window closes with LoadFinished still False, so OnClosing skips the cleanup.
+        If Sys.Init_Tool(Another_Tool_Instance_Is_Running_Flag, AddressOf ReportErrors) = False Then
             Me.Close() : Exit Sub
         End If
 
@@ -56,10 +56,10 @@ Partial Public Class MainWindow
             End If
 
         End If
-        ' DC runs only when another instance is running; backup cleanup and player loading are
+        ' WarnAnotherInstance runs only when another instance is running; backup cleanup and player loading are
         ' skipped then.
         If Another_Tool_Instance_Is_Running_Flag Then
-            Dim Erfolg As Boolean = DC()
+            Dim Erfolg As Boolean = WarnAnotherInstance()
         End If
 
 
@@ -97,7 +97,7 @@ Partial Public Class MainWindow
 
         Log.Log(GB.I(44260))
         ' Fehlerfeld initialisieren
-        FF()
+        MarkLatestErrors()
 
         Log.Log(GB.I(44299))
         ' Not awaited either, so Telnet startup overlaps the rest of the load.
@@ -119,11 +119,11 @@ Partial Public Class MainWindow
 
         Log.Log(GB.I(44394))
         ' Set last, so closing only cleans up after the whole load has finished.
-        F = True
+        LoadFinished = True
 
     End Sub
 
-    Private Sub AF() Handles Global_Timer.CloseTool
+    Private Sub Global_Timer_CloseTool() Handles Global_Timer.CloseTool
         Me.Close()
 
     End Sub
@@ -140,15 +140,15 @@ Partial Public Class MainWindow
         Sys.DStore.WindowSize_Col.Save(Me, GB.I(44355))
         Log.Log(GB.I(44465))
 
-        ' F is False if loading stopped early (Init_Tool failed) or cleanup already ran, so Telnet
+        ' LoadFinished is False if loading stopped early (Init_Tool failed) or cleanup already ran, so Telnet
         ' and Sys.DeInit run at most once. The window position above is saved in either case.
-        If F = False Then
+        If LoadFinished = False Then
             'Bereits augeräumt
             Log.Log(GB.I(44484))
             Exit Sub
         End If
 
-        F = False
+        LoadFinished = False
 
 
         Try
@@ -195,15 +195,15 @@ Partial Public Class MainWindow
 
 
     ''' <summary>
-    ''' Error callback handed to Init_Tool. CF touches controls, so it runs through the dispatcher;
+    ''' Error callback handed to Init_Tool. AddErrors touches controls, so it runs through the dispatcher;
     ''' Invoke waits for it before the errors are passed on to Synchronization. Any exception is
     ''' swallowed so the caller is not affected.
     ''' </summary>
-    Private Sub TF(Fehlerliste As List(Of EAH_Exception))
+    Private Sub ReportErrors(Fehlerliste As List(Of EAH_Exception))
 
         Try
             Sys.AppDispatcher.Invoke(Sub()
-                                         Me.CF(Fehlerliste)
+                                         Me.AddErrors(Fehlerliste)
                                      End Sub
                                      )
 
@@ -214,7 +214,7 @@ Partial Public Class MainWindow
     End Sub
 
 
-    Private Sub FF()
+    Private Sub MarkLatestErrors()
         Try
 
             ' Only ever turns the expander red; it goes back to white only when the error list is
@@ -230,7 +230,7 @@ Partial Public Class MainWindow
         End Try
     End Sub
 
-    Private Sub CF(Fehlerliste As List(Of EAH_Exception))
+    Private Sub AddErrors(Fehlerliste As List(Of EAH_Exception))
         Try
 
             ' Every entry is kept in LastException_Col, but only warnings and errors are also
@@ -245,7 +245,7 @@ Partial Public Class MainWindow
 
             Next
 
-            FF()
+            MarkLatestErrors()
 
 
         Catch ex As Exception
@@ -333,21 +333,21 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub expInformation_Expanded(sender As Object, e As RoutedEventArgs)
-        UF()
+        Global_Timer_TimetableChange_End()
     End Sub
 
     Private Sub expInformation_Collapsed(sender As Object, e As RoutedEventArgs)
-        QF()
+        Global_Timer_TimetableChange_Start()
     End Sub
     ''' <summary>
     ''' While a timetable change runs, the grid holds no reference to Timetable_Col.
     ''' </summary>
-    Private Sub QF() Handles Global_Timer.TimetableChange_Start
+    Private Sub Global_Timer_TimetableChange_Start() Handles Global_Timer.TimetableChange_Start
         Me.dtgTimeTable.ItemsSource = Nothing
     End Sub
 
-    Private Sub UF() Handles Global_Timer.TimetableChange_End
-        ' Reattached only if the expander is open; collapsing uses QF to detach it.
+    Private Sub Global_Timer_TimetableChange_End() Handles Global_Timer.TimetableChange_End
+        ' Reattached only if the expander is open; collapsing uses Global_Timer_TimetableChange_Start to detach it.
         If Me.expInformation.IsExpanded Then
             Me.dtgTimeTable.ItemsSource = Sys.DStore.Timetable_Col
         End If
@@ -362,16 +362,16 @@ Partial Public Class MainWindow
                 Dim Dia As New wdTextEingabe
                 Dia.Owner = Me
                 Dia.ShowDialog()
-                ' V is overwritten whatever the dialog returned, and stays set for F3.
-                V = Dia.Text_Feld
+                ' LastSearchText is overwritten whatever the dialog returned, and stays set for F3.
+                LastSearchText = Dia.Text_Feld
                 Dia = Nothing
-                Me.HC()
+                Me.FindPlayer()
             End If
         End If
 
-        ' F3 calls HC again without asking for new text.
+        ' F3 calls FindPlayer again without asking for new text.
         If e.Key = Key.F3 Then
-            Me.HC()
+            Me.FindPlayer()
 
         End If
 
@@ -383,11 +383,11 @@ Partial Public Class MainWindow
         Try
             If dtgPlayer.SelectedItem Is Nothing Then Exit Sub
 
-            If Not Me.I = CType(dtgPlayer.SelectedItem, clsPlayer).ID Then
+            If Not Me.Selected_Player_ID = CType(dtgPlayer.SelectedItem, clsPlayer).ID Then
                 Dim Spieler As clsPlayer = CType(dtgPlayer.SelectedItem, clsPlayer)
-                Me.I = Spieler.ID
+                Me.Selected_Player_ID = Spieler.ID
 
-                Me.EC()
+                Me.ShowSelectedPlayer()
 
                 If Spieler.Inventory_Defekt Then
                     txtFileFormatWrong.Visibility = Visibility.Visible
@@ -406,18 +406,18 @@ Partial Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' Invoke blocks until GF has finished on the UI thread, so Erledigt is True only after the
+    ''' Invoke blocks until RunBackup has finished on the UI thread, so Erledigt is True only after the
     ''' backup call returned.
     ''' </summary>
-    Private Sub MF(ByRef Erledigt As Boolean, Backup_Flag As Boolean) Handles Global_Timer.DoBackup
+    Private Sub Global_Timer_DoBackup(ByRef Erledigt As Boolean, Backup_Flag As Boolean) Handles Global_Timer.DoBackup
         Sys.AppDispatcher.Invoke(Sub()
-                                     Me.GF(Backup_Flag)
+                                     Me.RunBackup(Backup_Flag)
                                  End Sub
                                  )
         Erledigt = True
     End Sub
 
-    Private Sub GF(Backup_Flag As Boolean)
+    Private Sub RunBackup(Backup_Flag As Boolean)
         Dim R As String = ""
 
         Dim Erfolg As Boolean = VE.P(R, True, Backup_Flag, Me.labOverlay)
@@ -456,7 +456,7 @@ Partial Public Class MainWindow
 
             Dim Erfolg As Task = GameFile.Refresh_Player_Async(CType(dtgPlayer.SelectedItem, clsPlayer).ID)
             If Not Sys.DStore.Config.Direct_Connect Then
-                NC(True)
+                ReloadAdminConfig(True)
             End If
 
         Catch ex As Exception
@@ -493,7 +493,7 @@ Partial Public Class MainWindow
             Next
 
             If Not Sys.DStore.Config.Direct_Connect Then
-                NC(True)
+                ReloadAdminConfig(True)
             End If
         End If
     End Sub
@@ -520,7 +520,7 @@ Partial Public Class MainWindow
             ' The player list is refreshed here only without Direct_Connect. Mute and unmute do
             ' not refresh it.
             If Not Sys.DStore.Config.Direct_Connect Then
-                NC(True)
+                ReloadAdminConfig(True)
             End If
 
         End If
@@ -559,7 +559,7 @@ Partial Public Class MainWindow
                 DurationDlg = Nothing
 
                 If Not Sys.DStore.Config.Direct_Connect Then
-                    NC(True)
+                    ReloadAdminConfig(True)
                 End If
 
             End If
@@ -707,7 +707,7 @@ Partial Public Class MainWindow
 
 
     Private Sub LstInventar_OnMouseDoubleClick(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs)
-        Me.KF()
+        Me.EditPlayerInventory()
 
     End Sub
     Private Sub MnuEditOAM_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
@@ -723,7 +723,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub mnuEditInventP_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
-        KF()
+        EditPlayerInventory()
     End Sub
 
 End Class
