@@ -21,7 +21,7 @@ Public Class DepositCheckWindow
     End Sub
 
 
-    Private IL As List(Of clsDepositCheck)
+    Private Deposits As List(Of clsDepositCheck)
 
 #Region "Reload"
 
@@ -61,20 +61,20 @@ Public Class DepositCheckWindow
 
         Try
 
-            ' On failure IL keeps its previous list, or Nothing on the first load.
-            IL = DepositCheck.GetDeposits("")
+            ' On failure Deposits keeps its previous list, or Nothing on the first load.
+            Deposits = DepositCheck.GetDeposits("")
 
         Catch ex As Exception
             Log_Exception(ex, GB.L(613), "")
         End Try
 
     End Sub
-    Private Delegate Sub _T_Fertig()
+    Private Delegate Sub Laden_Fertig()
     Public Sub Update_Form()
 
         Try
 
-            Dim D As New _T_Fertig(AddressOf _F__Entladen)
+            Dim D As New Laden_Fertig(AddressOf Daten_Anzeigen)
 
             ' This runs on the worker thread, so the controls are only touched through the
             ' dispatcher.
@@ -85,7 +85,7 @@ Public Class DepositCheckWindow
         End Try
 
     End Sub
-    Private Sub _F__Entladen()
+    Private Sub Daten_Anzeigen()
 
         'Cursor definitiv auf standard 
         Mouse.OverrideCursor = Nothing
@@ -93,7 +93,7 @@ Public Class DepositCheckWindow
         Panel.SetZIndex(txtOverlay, 0)
 
         'Daten anzeigen
-        dtgDaten.ItemsSource = IL
+        dtgDaten.ItemsSource = Deposits
 
         Dim Col As CollectionView = CollectionViewSource.GetDefaultView(dtgDaten.ItemsSource)
         ' With no list (the first load failed) there is no view to group.

@@ -11,7 +11,7 @@ Public Class PlayerActivityWindow
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         Sys.Sys.DStore.WindowSize_Col.Load(Me, "")
-        Dim t As Task = LD_Data()
+        Dim t As Task = Load_Data_Async()
     End Sub
 
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
@@ -22,7 +22,7 @@ Public Class PlayerActivityWindow
         Me.Close()
     End Sub
 
-    Function LD_Data() As Task
+    Function Load_Data_Async() As Task
         Mouse.OverrideCursor = Cursors.Wait
         txtOverlay.Visibility = System.Windows.Visibility.Visible
         Panel.SetZIndex(txtOverlay, 1000)

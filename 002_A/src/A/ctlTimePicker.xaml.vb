@@ -9,8 +9,8 @@ Namespace A
 ''' 6-7, colons at 2 and 5. Every change raises Date_Changed.
 ''' </summary>
 Public Class ctlTimePicker
-    Public Delegate Sub YK()
-    Public Event Date_Changed As YK
+    Public Delegate Sub Date_ChangedHandler()
+    Public Event Date_Changed As Date_ChangedHandler
     Public Shared ReadOnly SelectedDateProperty As DependencyProperty = DependencyProperty.Register(GB.I(10171), GetType(Date), GetType(ctlTimePicker))
     Public Shared ReadOnly Date_Visibility As DependencyProperty = DependencyProperty.Register(GB.I(10196), GetType(Visibility), GetType(ctlTimePicker))
 
@@ -106,12 +106,12 @@ Public Class ctlTimePicker
                     ' place value. Example: caret 3 on 12:34:56, typing 5 adds (5 - 3) * 10 = 20
                     ' minutes, giving 12:54:56. Values past a field's range carry over: typing 9
                     ' there adds 60 minutes, giving 13:34:56.
-                    Case 0 : dOriginalChain = dOriginalChain.AddHours((CInt(F(e.Key)) - CDbl(tmPicker.SelectedText)) * 10)
-                    Case 1, 2 : dOriginalChain = dOriginalChain.AddHours(CInt(F(e.Key)) - CDbl(tmPicker.SelectedText))
-                    Case 3 : dOriginalChain = dOriginalChain.AddMinutes((CInt(F(e.Key)) - CDbl(tmPicker.SelectedText)) * 10)
-                    Case 4, 5 : dOriginalChain = dOriginalChain.AddMinutes(CInt(F(e.Key)) - CDbl(tmPicker.SelectedText))
-                    Case 6 : dOriginalChain = dOriginalChain.AddSeconds((CInt(F(e.Key)) - CDbl(tmPicker.SelectedText)) * 10)
-                    Case 7, 8 : dOriginalChain = dOriginalChain.AddSeconds(CInt(F(e.Key)) - CDbl(tmPicker.SelectedText))
+                    Case 0 : dOriginalChain = dOriginalChain.AddHours((KeyDigit(e.Key) - CDbl(tmPicker.SelectedText)) * 10)
+                    Case 1, 2 : dOriginalChain = dOriginalChain.AddHours(KeyDigit(e.Key) - CDbl(tmPicker.SelectedText))
+                    Case 3 : dOriginalChain = dOriginalChain.AddMinutes((KeyDigit(e.Key) - CDbl(tmPicker.SelectedText)) * 10)
+                    Case 4, 5 : dOriginalChain = dOriginalChain.AddMinutes(KeyDigit(e.Key) - CDbl(tmPicker.SelectedText))
+                    Case 6 : dOriginalChain = dOriginalChain.AddSeconds((KeyDigit(e.Key) - CDbl(tmPicker.SelectedText)) * 10)
+                    Case 7, 8 : dOriginalChain = dOriginalChain.AddSeconds(KeyDigit(e.Key) - CDbl(tmPicker.SelectedText))
                 End Select
                 e.Handled = True
                 tmPicker.Text = dOriginalChain.TimeOfDay.ToString
@@ -130,7 +130,7 @@ Public Class ctlTimePicker
     ''' <summary>
     ''' Digit value of a number-row or keypad key; any other key gives 0.
     ''' </summary>
-    Public Function F(pKey As Key) As Integer
+    Public Function KeyDigit(pKey As Key) As Integer
         Select Case pKey
             Case Key.D0, Key.NumPad0 : Return 0
             Case Key.D1, Key.NumPad1 : Return 1

@@ -27,7 +27,7 @@ Namespace A
 
             ' The returned Task is not awaited, so Loaded returns at once while the data is still
             ' loading.
-            Call Q()
+            Call Daten_Laden_Async()
 
         End Sub
 
@@ -41,13 +41,13 @@ Namespace A
 
 #Region "Start"
 
-        Public Function Q() As Task
+        Public Function Daten_Laden_Async() As Task
             Mouse.OverrideCursor = Cursors.Wait
             Me.txtOverlay.Visibility = Visibility.Visible
             ' The overlay is declared before the grid and would otherwise be drawn under it.
             Panel.SetZIndex(Me.txtOverlay, 1000) ''*** in den Vordergrund holen
 
-            ' Loading runs on a pool thread. M sits in Finally, so the overlay and cursor are
+            ' Loading runs on a pool thread. Daten_Laden_Ende sits in Finally, so the overlay and cursor are
             ' reset even if loading throws.
             Return Task.Factory.StartNew(Sub()
                                              Try
@@ -55,7 +55,7 @@ Namespace A
                                              Catch ex As Exception
                                                  Log.Log_Exception(ex, GB.I(19602))
                                              Finally
-                                                 M()
+                                                 Daten_Laden_Ende()
                                              End Try
                                          End Sub)
         End Function
@@ -74,7 +74,7 @@ Namespace A
 
 #Region "Ende"
 
-        Public Sub M()
+        Public Sub Daten_Laden_Ende()
 
             Try
                 Dim LoadCompletedMessageFunc As New LoadCompletedHandler(AddressOf Daten_Anzeigen)
