@@ -119,7 +119,7 @@ Partial Public Class MainWindow
                     End If
                 Else
                     Dim _s As String = ""
-                    VE.Backup_Async(_s, True, True, labOverlay)
+                    BackupUI.Backup_Async(_s, True, True, labOverlay)
                 End If
             End If
         End If

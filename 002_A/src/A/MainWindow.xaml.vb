@@ -420,7 +420,7 @@ Partial Public Class MainWindow
     Private Sub RunBackup(Backup_Flag As Boolean)
         Dim R As String = ""
 
-        Dim Erfolg As Boolean = VE.P(R, True, Backup_Flag, Me.labOverlay)
+        Dim Erfolg As Boolean = BackupUI.Run_Backup(R, True, Backup_Flag, Me.labOverlay)
 
 
     End Sub

@@ -6,12 +6,12 @@ Imports System.Windows.Threading
 Imports EmpAdminHelper
 
 Namespace A
-Public Module VE
+Public Module BackupUI
     ''' <summary>
     ''' Returns False without backing up when FTP is active or no backup path is set; otherwise
     ''' returns the result of Backup_Game.
     ''' </summary>
-    Public Function P(Optional ByRef sFile As String = "", Optional bShowWait As Boolean = True, Optional bBackupOption As Boolean = True, Optional lblWait As Label = Nothing) As Boolean
+    Public Function Run_Backup(Optional ByRef sFile As String = "", Optional bShowWait As Boolean = True, Optional bBackupOption As Boolean = True, Optional lblWait As Label = Nothing) As Boolean
         Log.Log(GB.I(10352))
         Dim bSuccess As Boolean = False
         If Sys.Sys.DStore.Config.FTP_Active Then
@@ -50,7 +50,7 @@ Public Module VE
     End Function
 
     ''' <summary>
-    ''' P on a worker task: the same checks and the same wait label, but Backup_Game runs off the window's
+    ''' Run_Backup on a worker task: the same checks and the same wait label, but Backup_Game runs off the window's
     ''' thread; the label and the wait cursor are cleared on the window's dispatcher when it ended. The task
     ''' gives Backup_Game's result. sFile is the backup name handed to Backup_Game (the name it picks is not
     ''' given back, as the caller has gone on by then).

@@ -2,13 +2,13 @@ Imports System.Threading
 Imports EmpAdminHelper
 
 Namespace A
-Public Class PE
+Public Class MainThreadJobs
     Private MainThread As Thread = Nothing
     Private bRunning As Boolean = False
 
     Private Jobs As New List(Of clsMainThreadJob)
 
-    Public Sub A()
+    Public Sub StartThread()
         ' Any earlier worker is aborted first, so only one loop runs.
         If MainThread IsNot Nothing Then MainThread.Abort()
         MainThread = New Thread(AddressOf Sub_Main_Thread_Job)
@@ -16,7 +16,7 @@ Public Class PE
         MainThread.Start()
     End Sub
 
-    Public Sub T()
+    Public Sub StopThread()
         bRunning = False
         If Sys.Sys.DStore.Config.Detailed_Logs Then Log.Log(GB.I(10286))
         If MainThread IsNot Nothing Then MainThread.Abort()
