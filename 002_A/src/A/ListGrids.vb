@@ -3,10 +3,10 @@ Imports System.Windows.Data
 
 Namespace A
 ''' <summary>
-''' The player-warnings list (PlayerWarningsWindow, and the dossier PlayerDossierWindow): a read-only grid of the rows its window gives it as
-''' DataContext.
+''' A read-only grid of the rows its window gives it as DataContext; as it is, the player-warnings list
+''' (PlayerWarningsWindow, and the dossier PlayerDossierWindow).
 ''' </summary>
-Public Class WG
+Public Class ReadOnlyListGrid
     Inherits DataGrid
 
     Public Sub New()
@@ -16,12 +16,12 @@ Public Class WG
 End Class
 
 ''' <summary>The faction-activity list (FactionActivityWindow): a read-only grid of the rows its window gives it as DataContext.</summary>
-Public Class ZG
-    Inherits WG
+Public Class FactionActivityList
+    Inherits ReadOnlyListGrid
 End Class
 
 ''' <summary>The structure-activity list (StructureActivityWindow): a read-only grid of the rows its window gives it as DataContext.</summary>
 Public Class StructureActivityList
-    Inherits WG
+    Inherits ReadOnlyListGrid
 End Class
 End Namespace
