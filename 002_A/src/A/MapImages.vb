@@ -3,10 +3,10 @@ Imports System.Windows.Media.Imaging
 
 Namespace A
 ''' <summary>
-''' The map images of the playfield map (PlayfieldMapWindow). PlayfieldMapWindow names them through NameOf(R.xxx); the images are not shipped, so
+''' The map images of the playfield map (PlayfieldMapWindow). The images are not shipped, so
 ''' each one is the same blank (one transparent pixel) image.
 ''' </summary>
-Public Class R
+Public Class MapImages
 
     Private Shared ReadOnly m_Blank As ImageSource = CreateBlank()
 
@@ -16,79 +16,79 @@ Public Class R
         Return Image
     End Function
 
-    Public Shared ReadOnly Property Maps_singleComma_Planet_dot_jpgDoublequote As ImageSource
+    Public Shared ReadOnly Property Planet As ImageSource
         Get
             Return m_Blank
         End Get
     End Property
 
-    Public Shared ReadOnly Property Maps_singleComma_Planet_dot__namegjpgDoublequote As ImageSource
+    Public Shared ReadOnly Property PlanetBackground As ImageSource
         Get
             Return m_Blank
         End Get
     End Property
 
-    Public Shared ReadOnly Property Maps_singleComma_Playfield_dot_jpgDoublequote As ImageSource
+    Public Shared ReadOnly Property PlayfieldBackground As ImageSource
         Get
             Return m_Blank
         End Get
     End Property
 
-    Public Shared ReadOnly Property Maps_singleComma_Icon_dot_Container_jpgDoublequote As ImageSource
+    Public Shared ReadOnly Property Icon_Container As ImageSource
         Get
             Return m_Blank
         End Get
     End Property
 
-    Public Shared ReadOnly Property Maps_singleComma_Icon_dot_Drop_jpgDoublequote As ImageSource
+    Public Shared ReadOnly Property Icon_Drop As ImageSource
         Get
             Return m_Blank
         End Get
     End Property
 
-    Public Shared ReadOnly Property Maps_singleComma_Icon_dot_Energy_jpgDoublequote As ImageSource
+    Public Shared ReadOnly Property Icon_Energy As ImageSource
         Get
             Return m_Blank
         End Get
     End Property
 
-    Public Shared ReadOnly Property Maps_singleComma_Icon_dot_Industry_jpgDoublequote As ImageSource
+    Public Shared ReadOnly Property Icon_Industry As ImageSource
         Get
             Return m_Blank
         End Get
     End Property
 
-    Public Shared ReadOnly Property Maps_singleComma_Icon_dot_Planet_jpgDoublequote As ImageSource
+    Public Shared ReadOnly Property Icon_Planet As ImageSource
         Get
             Return m_Blank
         End Get
     End Property
 
-    Public Shared ReadOnly Property Maps_singleComma_Icon_dot_PlayerOnline_jpgDoublequote As ImageSource
+    Public Shared ReadOnly Property Icon_PlayerOnline As ImageSource
         Get
             Return m_Blank
         End Get
     End Property
 
-    Public Shared ReadOnly Property Maps_singleComma_Icon_dot_Player_jpgDoublequote As ImageSource
+    Public Shared ReadOnly Property Icon_Player As ImageSource
         Get
             Return m_Blank
         End Get
     End Property
 
-    Public Shared ReadOnly Property Maps_singleComma_Icon_dot_Research_jpgDoublequote As ImageSource
+    Public Shared ReadOnly Property Icon_Research As ImageSource
         Get
             Return m_Blank
         End Get
     End Property
 
-    Public Shared ReadOnly Property Maps_singleComma_Icon_dot_Resource_jpgDoublequote As ImageSource
+    Public Shared ReadOnly Property Icon_Resource As ImageSource
         Get
             Return m_Blank
         End Get
     End Property
 
-    Public Shared ReadOnly Property Maps_singleComma_Icon_dot_Weapon_jpgDoublequote As ImageSource
+    Public Shared ReadOnly Property Icon_Weapon As ImageSource
         Get
             Return m_Blank
         End Get

@@ -146,9 +146,9 @@ Public Class PlayfieldMapWindow
             slider_y.Minimum = clsCoordinates.GetMaxPlanetSize_EW(myPlayfield.PlanetSize) * -1
 
 
-            imgBackground.Source = R.Maps_singleComma_Planet_dot__namegjpgDoublequote
+            imgBackground.Source = MapImages.PlanetBackground
         Else '**** Planets
-            imgBackground.Source = R.Maps_singleComma_Playfield_dot_jpgDoublequote
+            imgBackground.Source = MapImages.PlayfieldBackground
         End If
 
 
@@ -246,7 +246,7 @@ Public Class PlayfieldMapWindow
     Private Sub Map_Draw_Planet(ByVal P As clsPlayfield)
         Try
             Dim newImage As New Image
-            newImage.Source = R.Maps_singleComma_Icon_dot_Planet_jpgDoublequote
+            newImage.Source = MapImages.Icon_Planet
             newImage.Width = 20
             newImage.Height = 20
             newImage.ToolTip = P.Name
@@ -279,26 +279,26 @@ Public Class PlayfieldMapWindow
 
             Select Case Get_BuildingTyp(P.Typ)
                 Case eBuilding_General.Industry
-                    newImage.Source = R.Maps_singleComma_Icon_dot_Industry_jpgDoublequote
+                    newImage.Source = MapImages.Icon_Industry
 
                 Case eBuilding_General.Res
-                    newImage.Source = R.Maps_singleComma_Icon_dot_Resource_jpgDoublequote
+                    newImage.Source = MapImages.Icon_Resource
 
                 Case eBuilding_General.Research
-                    newImage.Source = R.Maps_singleComma_Icon_dot_Research_jpgDoublequote
+                    newImage.Source = MapImages.Icon_Research
 
                 Case eBuilding_General.Energy
-                    newImage.Source = R.Maps_singleComma_Icon_dot_Energy_jpgDoublequote
+                    newImage.Source = MapImages.Icon_Energy
 
                 Case eBuilding_General.Drop
-                    newImage.Source = R.Maps_singleComma_Icon_dot_Drop_jpgDoublequote
+                    newImage.Source = MapImages.Icon_Drop
 
 
                 Case eBuilding_General.Weapon
-                    newImage.Source = R.Maps_singleComma_Icon_dot_Weapon_jpgDoublequote
+                    newImage.Source = MapImages.Icon_Weapon
 
                 Case eBuilding_General.Special
-                    newImage.Source = R.Maps_singleComma_Icon_dot_Container_jpgDoublequote
+                    newImage.Source = MapImages.Icon_Container
 
                 ' Types that map to None are never added to the map.
                 Case eBuilding_General.None
@@ -363,12 +363,12 @@ Public Class PlayfieldMapWindow
 
             If P.Online Then
 
-                newImage.Source = R.Maps_singleComma_Icon_dot_PlayerOnline_jpgDoublequote
+                newImage.Source = MapImages.Icon_PlayerOnline
 
 
             Else
 
-                newImage.Source = R.Maps_singleComma_Icon_dot_Player_jpgDoublequote
+                newImage.Source = MapImages.Icon_Player
 
             End If
             newImage.Width = 20
@@ -453,7 +453,7 @@ Public Class PlayfieldMapWindow
                 ' Lines and TextBlocks without a Tag (the axes and edge labels from the XAML) or whose
                 ' Name matches one of these resource names are kept. Every other child is removed
                 ' before the map is drawn again.
-                If myLine.Tag Is Nothing Or myLine.Name = NameOf(R.Maps_singleComma_Planet_dot_jpgDoublequote) Or myLine.Name = NameOf(R.Maps_singleComma_Playfield_dot_jpgDoublequote) Then
+                If myLine.Tag Is Nothing Or myLine.Name = NameOf(MapImages.Planet) Or myLine.Name = NameOf(MapImages.PlayfieldBackground) Then
                     'do nothing
                 Else
                     grdMap.Children.Remove(grdMap.Children(I))
@@ -461,7 +461,7 @@ Public Class PlayfieldMapWindow
                 End If
             ElseIf TypeOf grdMap.Children(I) Is TextBlock Then
                 Dim myTextBlock As TextBlock = grdMap.Children(I)
-                If myTextBlock.Tag Is Nothing Or myTextBlock.Name = NameOf(R.Maps_singleComma_Planet_dot_jpgDoublequote) Or myTextBlock.Name = NameOf(R.Maps_singleComma_Planet_dot_jpgDoublequote) Or myTextBlock.Name = NameOf(R.Maps_singleComma_Planet_dot_jpgDoublequote) Or myTextBlock.Name = NameOf(R.Maps_singleComma_Planet_dot_jpgDoublequote) Then
+                If myTextBlock.Tag Is Nothing Or myTextBlock.Name = NameOf(MapImages.Planet) Or myTextBlock.Name = NameOf(MapImages.Planet) Or myTextBlock.Name = NameOf(MapImages.Planet) Or myTextBlock.Name = NameOf(MapImages.Planet) Then
                     'do nothing
                 Else
                     grdMap.Children.Remove(grdMap.Children(I))
