@@ -9,11 +9,11 @@ Partial Public Class BeliebigerStruktur
     ''' Must be set before the dialog is shown; it is used without a null check and becomes the
     ''' DataContext.
     ''' </summary>
-    Public P As clsStructure
+    Public Entity As clsStructure
     Private Playfields As List(Of String) = Playfield_DataAccess.GetPlayfields_s
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         Sys.DStore.WindowSize_Col.Load(Me, cns.SignOnly)
-        Me.DataContext = P
+        Me.DataContext = Entity
         ' Playfield selection needs a direct connection, so the button is only enabled with
         ' Direct_Connect.
         If Sys.DStore.Config.Direct_Connect = False Then btnSelectPlayfield.IsEnabled = False
@@ -26,9 +26,9 @@ Partial Public Class BeliebigerStruktur
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
         ' A Null ownership is stored as Kein_Owner with ID 0, so the confirmed result never
         ' carries Null.
-        If P.Owner_Typ = eOwnership.Null Then
-            P.Owner_Typ = eOwnership.Kein_Owner
-            P.Owner_ID = 0
+        If Entity.Owner_Typ = eOwnership.Null Then
+            Entity.Owner_Typ = eOwnership.Kein_Owner
+            Entity.Owner_ID = 0
         End If
         Sys.DStore.WindowSize_Col.Save(Me, cns.SignOnly)
         Me.DialogResult = True
@@ -37,12 +37,12 @@ Partial Public Class BeliebigerStruktur
         If Sys.Saved_Coordinates IsNot Nothing Then
             ' Without a direct connection only the three coordinate axes are taken over and the
             ' current playfield stays.
-            If Sys.DStore.Config.Direct_Connect = True Then P.Playfield = Sys.Saved_Coordinates.Playfield
-            P.Coordinates.NS = Sys.Saved_Coordinates.Koord.NS
-            P.Coordinates.Height = Sys.Saved_Coordinates.Koord.Height
-            P.Coordinates.EW = Sys.Saved_Coordinates.Koord.EW
+            If Sys.DStore.Config.Direct_Connect = True Then Entity.Playfield = Sys.Saved_Coordinates.Playfield
+            Entity.Coordinates.NS = Sys.Saved_Coordinates.Koord.NS
+            Entity.Coordinates.Height = Sys.Saved_Coordinates.Koord.Height
+            Entity.Coordinates.EW = Sys.Saved_Coordinates.Koord.EW
             ' Called only after all three axes are set.
-            P.Refresh_Coordinates()
+            Entity.Refresh_Coordinates()
         End If
     End Sub
     Private Sub Txt_SelectAll(ByVal sender As Object, ByVal e As RoutedEventArgs)
@@ -59,7 +59,7 @@ Partial Public Class BeliebigerStruktur
         End If
     End Sub
     Private Sub btnSelectPlayfield_Click(sender As Object, e As RoutedEventArgs)
-        P.Playfield = PlayfieldSelectWindow.Select(Me, Playfields, P.Playfield)
+        Entity.Playfield = PlayfieldSelectWindow.Select(Me, Playfields, Entity.Playfield)
     End Sub
 End Class
 End Namespace

@@ -3,7 +3,7 @@ Imports EmpAdminHelper
 
 Namespace A
 Public Class ChoosePrivateWindow
-    Public P As New clsPlayer
+    Public Player As New clsPlayer
 
     Sub New()
 
@@ -20,7 +20,7 @@ Public Class ChoosePrivateWindow
     Public Shared Function ChoosePlayer() As clsPlayer
         Dim ddFeld As New ChoosePrivateWindow
         If ddFeld.ShowDialog Then
-            Return ddFeld.P
+            Return ddFeld.Player
         Else
             Return New clsPlayer
         End If
@@ -34,9 +34,9 @@ Public Class ChoosePrivateWindow
 
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
         Try
-            ' With no row selected, P keeps its initial empty clsPlayer and OK still confirms.
+            ' With no row selected, Player keeps its initial empty clsPlayer and OK still confirms.
             If dtgPlayer.SelectedItem IsNot Nothing Then
-                P = dtgPlayer.SelectedItem
+                Player = dtgPlayer.SelectedItem
             End If
         Catch ex As Exception
 

@@ -162,7 +162,7 @@ Public Class DevLogCreateWindow
         End If
 
         ' FileName_DevLogs was set by the worker before this call was queued.
-        Dim Dlg As New wdSR_Letzten_Bericht_Infos With {.P = Me.FileName_DevLogs, .Owner = Me}
+        Dim Dlg As New wdSR_Letzten_Bericht_Infos With {.FileName = Me.FileName_DevLogs, .Owner = Me}
         Dim A = Dlg.ShowDialog
     End Sub
 

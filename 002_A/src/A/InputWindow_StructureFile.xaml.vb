@@ -3,7 +3,7 @@ Imports EmpAdminHelper
 
 Namespace A
 Public Class InputWindow_StructureFile
-    Public P As clsStructure
+    Public Entity As clsStructure
     Private PList As List(Of String) = Playfield_DataAccess.GetPlayfields_s
 
     Public ReadOnly Property Blueprint As String
@@ -27,7 +27,7 @@ Public Class InputWindow_StructureFile
             Exit Sub
         End If
 
-        Me.DataContext = P
+        Me.DataContext = Entity
 
         ' The playfield can only be changed with Direct_Connect, matching the load handler below.
         If Sys.DStore.Config.Direct_Connect = False Then btnSelectPlayfield.IsEnabled = False
@@ -40,9 +40,9 @@ Public Class InputWindow_StructureFile
 
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
         ' On confirm, an Exploiter-owned structure becomes Player-owned with owner ID 0.
-        If P.Owner_Typ = eOwnership.Exploiter Then
-            P.Owner_Typ = eOwnership.Player
-            P.Owner_ID = 0
+        If Entity.Owner_Typ = eOwnership.Exploiter Then
+            Entity.Owner_Typ = eOwnership.Player
+            Entity.Owner_ID = 0
         End If
 
         Sys.DStore.WindowSize_Col.Save(Me, "")
@@ -53,13 +53,13 @@ Public Class InputWindow_StructureFile
     Private Sub btnLoadSavedCoordinates_OnClick(sender As Object, e As RoutedEventArgs)
         If Sys.Saved_Coordinates Is Nothing = False Then
             If Sys.DStore.Config.Direct_Connect Then
-                P.Playfield = Sys.Saved_Coordinates.Playfield
+                Entity.Playfield = Sys.Saved_Coordinates.Playfield
             End If
-            P.Coordinates.NS = Sys.Saved_Coordinates.Koord.NS
-            P.Coordinates.Height = Sys.Saved_Coordinates.Koord.Height
-            P.Coordinates.EW = Sys.Saved_Coordinates.Koord.EW
+            Entity.Coordinates.NS = Sys.Saved_Coordinates.Koord.NS
+            Entity.Coordinates.Height = Sys.Saved_Coordinates.Koord.Height
+            Entity.Coordinates.EW = Sys.Saved_Coordinates.Koord.EW
 
-            P.Refresh_Coordinates()
+            Entity.Refresh_Coordinates()
         End If
     End Sub
 
@@ -80,7 +80,7 @@ Public Class InputWindow_StructureFile
     End Sub
 
     Private Sub btnSelectPlayfield_Click(sender As Object, e As RoutedEventArgs)
-        P.Playfield = PlayfieldSelectWindow.Select(Me, PList, P.Playfield)
+        Entity.Playfield = PlayfieldSelectWindow.Select(Me, PList, Entity.Playfield)
     End Sub
 End Class
 End Namespace

@@ -419,18 +419,18 @@ Partial Public Class MainWindow
                 Exit Function
             End If
 
-            _win.P = Sys.DStore.Dedicated_Config
+            _win.Dedicated_Config = Sys.DStore.Dedicated_Config
             _win.Owner = Me
             If _win.ShowDialog() Then
                 Try
-                    Sys.DStore.Dedicated_Config = _win.P
+                    Sys.DStore.Dedicated_Config = _win.Dedicated_Config
 
                     'Backup AutoSave-Dedi
                     Dim _i = Sys.Copy_File(Sys.Pfad_GameDat, Sys.Pfad_GameDat, Sys.DStore.Config.Dedicated, True, "")
 
                     ' The copy above runs before this overwrites the file, so the previous version
                     ' is kept.
-                    Dim _bl = DedicatedYamlData.Serialize(Sys.Pfad_GameDat & Sys.DStore.Config.Dedicated, _win.P.ToDedicatedConfig)
+                    Dim _bl = DedicatedYamlData.Serialize(Sys.Pfad_GameDat & Sys.DStore.Config.Dedicated, _win.Dedicated_Config.ToDedicatedConfig)
                     Sys.FTransfer.Upload_DedicatedYaml(True)
 
                     ' A running game is not restarted; the new values apply at its next start.

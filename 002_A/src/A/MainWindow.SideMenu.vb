@@ -164,7 +164,7 @@ Partial Public Class MainWindow
                         Dim WD_Rep As New wdSetPlayerFactionRep
                         ' The player must be assigned before ShowDialog, because the dialog blocks
                         ' until it closes.
-                        WD_Rep.P = thisplayer
+                        WD_Rep.Player = thisplayer
                         WD_Rep.ShowDialog()
 
                     Else

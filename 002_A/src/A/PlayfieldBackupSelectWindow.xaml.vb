@@ -4,7 +4,7 @@ Imports EmpAdminHelper
 
 Namespace A
 Public Class PlayfieldBackupSelectWindow
-    Public P As Window
+    Public ParentWindow As Window
     Public OrgPlayfield As String = ""
     Public NewPlayfield As String = ""
 

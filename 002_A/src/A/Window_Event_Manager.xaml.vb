@@ -7,7 +7,7 @@ Imports EmpAdminHelper.Sys
 Namespace A
 Public Class Window_Event_Manager
 
-  Public P As clsEvent
+  Public MyEntity As clsEvent
 
   Private M_Dao As Event_Position_DataAccess                    ' Unique instance for each event detail.
   Private WithEvents dtgEdit_Positions As DataGridEditor
@@ -23,7 +23,7 @@ Public Class Window_Event_Manager
 
     ' Key 0 means the event is not stored yet, so positions cannot be tied to it and the grid
     ' stays disabled.
-    If Me.P.Key <> 0 Then
+    If Me.MyEntity.Key <> 0 Then
       Me.M_Dao = New Event_Position_DataAccess()
       Me.dtgEdit_Positions = New DataGridEditor(Me, Me.M_Dao, LockTableName, Me.dtgEvents_Positions, Me.txtOverlay)
 
@@ -34,7 +34,7 @@ Public Class Window_Event_Manager
       Me.txbPositionInfo.Text = GB.I(14980)
     End If
 
-    Me.DataContext = Me.P
+    Me.DataContext = Me.MyEntity
   End Sub
 
   Private Sub Window_Closed(sender As Object, e As EventArgs)
@@ -56,7 +56,7 @@ Public Class Window_Event_Manager
 
   ' The dtgEvents_Positions will not yet have an object to work with as the event yet does not exist. 
   Private Sub Preload_Target(ByRef Handled As Boolean) Handles dtgEdit_Positions.LoadValues
-    Me.dtgEdit_Positions.Data = Me.M_Dao.Get_Event(Me.P.Key)
+    Me.dtgEdit_Positions.Data = Me.M_Dao.Get_Event(Me.MyEntity.Key)
     Handled = True
   End Sub
 
@@ -66,7 +66,7 @@ Public Class Window_Event_Manager
         ' Positions added while editing still have Event_ID 0 and receive this event's key before
         ' saving.
         If Pos.Event_ID = 0 Then
-          Pos.Event_ID = Me.P.Key
+          Pos.Event_ID = Me.MyEntity.Key
         End If
       Next
     End If
@@ -90,7 +90,7 @@ Public Class Window_Event_Manager
   End Sub
 
   Private Sub btnSelectPlayfield_Click(sender As Object, e As RoutedEventArgs)
-    Me.P.Playfield = PlayfieldSelectWindow.Select(Me, Me.M_Playfields, Me.P.Playfield)
+    Me.MyEntity.Playfield = PlayfieldSelectWindow.Select(Me, Me.M_Playfields, Me.MyEntity.Playfield)
   End Sub
 
   Private Sub Fill_cmb_InventoryTemplates()

@@ -6,14 +6,14 @@ Imports EmpAdminHelper
 
 Namespace A
 Public Class ZerhackerAnalysisWindow
-    Public P As Window
+    Public ParentWindow As Window
     Private Delegate Sub UpTDelegate()
     Private StructureList As List(Of clsStructure)
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         Sys.DStore.WindowSize_Col.Load(Me, "")
 
-        cntStructures.ParentWindow = P
+        cntStructures.ParentWindow = ParentWindow
 
         ' Not awaited, so the window shows at once while the analysis runs in the background.
         Dim _task = R_Proc()

@@ -380,7 +380,7 @@ Partial Public Class ucStructures
     Dim struct As New clsStructure
     struct.Typ = eStruct_Type.Hand_Add
 
-    Dim wd As New BeliebigerStruktur With {.P = struct, .Owner = Me.ParentWindow}
+    Dim wd As New BeliebigerStruktur With {.Entity = struct, .Owner = Me.ParentWindow}
 
     If wd.ShowDialog() = True Then
       ' A load failure aborts only on a slave tool. Otherwise the spawn request is sent anyway.
@@ -496,7 +496,7 @@ Partial Public Class ucStructures
                      MsgBoxStyle.OkOnly, "Select XML file with structure configuration")
     Dim struct As New clsStructure
     struct.Typ = eStruct_Type.Hand_Add
-    Dim wd As New InputWindow_StructureFile() With {.P = struct, .Owner = Me.ParentWindow}
+    Dim wd As New InputWindow_StructureFile() With {.Entity = struct, .Owner = Me.ParentWindow}
 
     If wd.ShowDialog() = True Then
       If wd.Blueprint <> "" Then

@@ -4,7 +4,7 @@ Imports EmpAdminHelper
 
 Namespace A
 Partial Public Class wdEditDedicated
-    Public P As WELLEVAN.EAH_DedicatedConfig
+    Public Dedicated_Config As WELLEVAN.EAH_DedicatedConfig
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         ' ____________________________ Me-Initialisierung __________________________________________________
         Sys.DStore.WindowSize_Col.Load(Me, cns.SignOnly)
@@ -14,19 +14,19 @@ Partial Public Class wdEditDedicated
         cmbCustomScenario.ItemsSource = GetCustomScenario_List()
 
         ' Setting DialogResult in Loaded closes the dialog immediately with False.
-        If P Is Nothing Then
+        If Dedicated_Config Is Nothing Then
             DialogResult = False
             Exit Sub
         End If
 
-        Me.DataContext = P
+        Me.DataContext = Dedicated_Config
 
-        cmbCustomScenario.Text = P.GameConfig.CustomScenario
+        cmbCustomScenario.Text = Dedicated_Config.GameConfig.CustomScenario
     End Sub
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)
         Sys.DStore.WindowSize_Col.Save(Me, cns.SignOnly)
 
-        P.GameConfig.CustomScenario = cmbCustomScenario.Text
+        Dedicated_Config.GameConfig.CustomScenario = cmbCustomScenario.Text
 
         Me.DialogResult = True
     End Sub

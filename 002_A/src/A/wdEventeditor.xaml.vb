@@ -244,10 +244,10 @@ Namespace A
 #Region "Add/Modify/Delete Event"
 
         Private Sub mnuAddEvent_Click(sender As Object, e As RoutedEventArgs)
-            Dim fnc As New Window_Event_Manager With {.P = New clsEvent}
+            Dim fnc As New Window_Event_Manager With {.MyEntity = New clsEvent}
             If fnc.ShowDialog() <> True Then Exit Sub
 
-            Event_DA.Write(fnc.P, True)
+            Event_DA.Write(fnc.MyEntity, True)
 
             dtgEdit_Events.LoadData()
         End Sub
@@ -274,7 +274,7 @@ Namespace A
                     Dim d = CType(dtgEvents.SelectedItem, clsEvent)
                     ' SaveChanges after the dialog stores what the dialog changed on the entity
                     ' returned by GetEntity.
-                    Dim fnc As New Window_Event_Manager With {.P = Event_DA.GetEntity(d.Key)}
+                    Dim fnc As New Window_Event_Manager With {.MyEntity = Event_DA.GetEntity(d.Key)}
                     fnc.ShowDialog()
                     Event_DA.SaveChanges()
 

@@ -6,7 +6,7 @@ Imports EmpAdminHelper.Sys
 Namespace A
 Public Class wdItem_Edit
 
-    Public P As Long = 0
+    Public SelectedItemID As Long = 0
     Dim Search_Text As String = ""
     Dim Show_All As Boolean = True
     Dim Item_DA As Item_DataAccess
@@ -71,10 +71,10 @@ Public Class wdItem_Edit
         DStore.WindowSize_Col.Save(Me)
 
         Try
-            ' P takes the ID of the selected item only; with no selection, P keeps its previous
+            ' SelectedItemID takes the ID of the selected item only; with no selection, SelectedItemID keeps its previous
             ' value (0 by default).
             If (Not dtgItem.SelectedItem Is Nothing) Then
-                P = DirectCast(dtgItem.SelectedItem, clsItem).ID
+                SelectedItemID = DirectCast(dtgItem.SelectedItem, clsItem).ID
             End If
         Catch ex As Exception
 

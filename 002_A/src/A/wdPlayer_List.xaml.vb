@@ -5,16 +5,16 @@ Imports EmpAdminHelper.Player_Edit
 
 Namespace A
 Public Class wdPlayer_List
-    Public P As clsPlayer_Col
+    Public Players As clsPlayer_Col
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         DStore.WindowSize_Col.Load(Me)
 
 
-        ' Clearing ItemsSource first makes the grid rebind and regenerate its columns even when P
+        ' Clearing ItemsSource first makes the grid rebind and regenerate its columns even when Players
         ' is the same collection instance as before.
         dtgPlayer.ItemsSource = Nothing
-        dtgPlayer.ItemsSource = P
+        dtgPlayer.ItemsSource = Players
     End Sub
 
     Private Sub btnÜbernehmen_Click(sender As Object, e As RoutedEventArgs)

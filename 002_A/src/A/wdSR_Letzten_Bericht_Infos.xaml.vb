@@ -2,13 +2,13 @@ Namespace A
     Public Class wdSR_Letzten_Bericht_Infos
 
         ''' <summary>
-        ''' P is read only in Window_Loaded, so set it before the window is shown.
+        ''' FileName is read only in Window_Loaded, so set it before the window is shown.
         ''' </summary>
-        Public P As String = ""
+        Public FileName As String = ""
 
         Private Sub Window_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs)
 
-            txtOutput.Text = GB.I(20400) & P & GB.I(20471) & Environment.NewLine &
+            txtOutput.Text = GB.I(20400) & FileName & GB.I(20471) & Environment.NewLine &
                              GB.I(20476) & Environment.NewLine &
                              GB.I(20732)
         End Sub

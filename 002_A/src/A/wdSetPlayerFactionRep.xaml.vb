@@ -7,7 +7,7 @@ Namespace A
 
 Public Class wdSetPlayerFactionRep
 
-  Public P As clsPlayer
+  Public Player As clsPlayer
 
   Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
     DStore.WindowSize_Col.Load(Me)
@@ -26,7 +26,7 @@ Public Class wdSetPlayerFactionRep
       Exit Sub
     End If
 
-    If P Is Nothing OrElse P.Online = False Then
+    If Player Is Nothing OrElse Player.Online = False Then
       Dim DR As MsgBoxResult = MsgBox(GB.I(14704), MsgBoxStyle.Exclamation, Me.Title)
       Exit Sub
     End If
@@ -34,7 +34,7 @@ Public Class wdSetPlayerFactionRep
     ' Window size is saved only once all three checks have passed.
     DStore.WindowSize_Col.Save(Me)
 
-    Dim B As Boolean = TMD_Server.ChangeFactionReputation(P, Me.txtFaction.Text, CInt(Val(Me.txtValue.Text)))
+    Dim B As Boolean = TMD_Server.ChangeFactionReputation(Player, Me.txtFaction.Text, CInt(Val(Me.txtValue.Text)))
     Me.Close()
   End Sub
 
