@@ -59,7 +59,7 @@ Public Class clsCoordinates
     End Function
 
 #Region "Planet map"
-    ' The playfield map (WN) draws a planet with grid lines MapGrid apart, offset by half of it, from -N to N grid
+    ' The playfield map (PlayfieldMapWindow) draws a planet with grid lines MapGrid apart, offset by half of it, from -N to N grid
     ' steps on each axis: N = 8 * multiplicator east-west (17 lines at EW -3750 to 4250 for multiplicator 1) and
     ' N = 3 * multiplicator + 8 north-south. The planet's half extents below are those N steps; the map's squares lie
     ' between the lines, centred on multiples of MapGrid.

@@ -1,4 +1,4 @@
-''' <summary>The choice of the fresh-start window (wdWipeType.wFreshStart, the DataContext of FreshStartWindow).</summary>
+''' <summary>The choice of the fresh-start window (the DataContext of FreshStartWindow).</summary>
 Public Class clsFreshStart
     ''' <summary>What the new game wiped; all (the default) is a new save game.</summary>
     Public Property WipeType As eWipeOption = eWipeOption.all
