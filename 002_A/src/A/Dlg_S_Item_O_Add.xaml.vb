@@ -6,7 +6,7 @@ Namespace A
 ''' <summary>
 ''' Shows Element through TableCntrl. Setting DialogResult closes a window opened with ShowDialog.
 ''' </summary>
-Public Class UN
+Public Class Dlg_S_Item_O_Add
 
 	Public Element As clsPlayer
 

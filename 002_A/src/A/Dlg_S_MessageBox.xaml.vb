@@ -6,7 +6,7 @@ Namespace A
 ''' <summary>
 ''' Shows Element through TableCntrl. Setting DialogResult closes a window opened with ShowDialog.
 ''' </summary>
-Public Class QN
+Public Class Dlg_S_MessageBox
 
 	Public Element As clsPlayer
 

@@ -4,7 +4,7 @@ Imports System.Windows.Controls
 
 Namespace EmpAdminHelper.Controls
 ''' <summary>
-''' Shows one object as a table (QN, UN): a read-only row per public property, its name and value. The
+''' Shows one object as a table (Dlg_S_MessageBox, Dlg_S_Item_O_Add): a read-only row per public property, its name and value. The
 ''' object comes through Properties (the windows bind it to their DataContext).
 ''' </summary>
 Public Class TableCntrl
